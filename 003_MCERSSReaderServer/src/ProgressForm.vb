@@ -1,0 +1,5 @@
+Option Compare Text
+
+Public Class ProgressForm
+
+End Class

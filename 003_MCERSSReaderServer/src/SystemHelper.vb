@@ -1,0 +1,38 @@
+Option Compare Text
+
+Imports System.IO
+
+Friend Module SystemHelper
+#Region "Thread Execution State functions"
+    Friend Const SystemRequiredFlag As Integer = &H1
+    Friend Const DisplayRequiredFlag As Integer = &H2
+    Friend Const ContinuousFlag As Integer = &H80000000
+
+    Friend Declare Auto Function SetThreadExecutionState Lib "kernel32.dll" (ByVal esFlags As Integer) As Integer
+#End Region
+
+    Private mstrDataDirectory As String = ""
+
+    Friend Function GetDataDirectory() As String
+        If mstrDataDirectory = "" Then
+            mstrDataDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & ""
+            If Not Directory.Exists(mstrDataDirectory) Then
+                Directory.CreateDirectory(mstrDataDirectory)
+            End If
+            mstrDataDirectory &= ""
+            If Not Directory.Exists(mstrDataDirectory) Then
+                Directory.CreateDirectory(mstrDataDirectory)
+            End If
+            mstrDataDirectory &= ""
+        End If
+        Return mstrDataDirectory & ""
+    End Function
+
+    Friend Function FormatTimestamp(ByRef dtValue As Date) As String
+        Return Format(dtValue, "")
+    End Function
+
+    Friend Function FormatLogTime(ByRef dtValue As Date) As String
+        Return Format(dtValue, "")
+    End Function
+End Module

@@ -1,0 +1,174 @@
+Imports System.Timers
+
+Friend Module TrayApplication
+    <STAThread()> Public Sub Main()
+
+        moContextMenu = New ContextMenu()
+        With moContextMenu
+            .MenuItems.Add(0, New MenuItem("Show", New EventHandler(AddressOf ShowSettings)))
+            .MenuItems.Add(1, New MenuItem("-"))
+            .MenuItems.Add(2, New MenuItem("About MCERS RSS Reader...", _
+                New EventHandler(AddressOf ShowStatus)))
+            .MenuItems.Add(3, New MenuItem("-"))
+            .MenuItems.Add(4, New MenuItem("Exit", New EventHandler(AddressOf ExitApplication)))
+        End With
+
+        Dim oResources As AppResources = New AppResources
+        moTrayIcon = New NotifyIcon
+        With moTrayIcon
+            .Text = "MCERS RSS Reader"
+            .Visible = True
+            .Icon = oResources.Icon
+            .ContextMenu = moContextMenu
+        End With
+
+        Config.Load()
+
+        moTimer = New Timers.Timer(15 * 60 * 1000)
+
+        AddHandler moTimer.Elapsed, AddressOf OnMainTimerElapsed
+        moTimer.Enabled = True
+        moTimerDelay = New Timers.Timer(30 * 1000)
+        AddHandler moTimerDelay.Elapsed, AddressOf OnDelayTimerElapsed
+        moTimerDelay.Enabled = False
+        moTimerRetry = New Timers.Timer(1000)
+        AddHandler moTimerRetry.Elapsed, AddressOf OnRetryTimerElapsed
+        moTimerRetry.Enabled = False
+
+        UpdateDisplay(False)
+
+        'Start the application
+        Application.Run()
+    End Sub
+    Friend Sub OnMainTimerElapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs)
+        moTimerDelay.Enabled = True
+    End Sub
+    Friend Sub OnDelayTimerElapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs)
+        moTimerDelay.Enabled = False
+        UpdateDisplay(False)
+    End Sub
+    Friend Sub OnRetryTimerElapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs)
+        If Not mbRunning Then
+            moTimerRetry.Enabled = False
+            UpdateDisplay(mbShowing)
+        End If
+    End Sub
+    Private WithEvents moTimer As Timers.Timer
+    Private WithEvents moTimerRetry As Timers.Timer
+    Private WithEvents moTimerDelay As Timers.Timer
+    Private mbRunning As Boolean = False
+    Private WithEvents moTrayIcon As NotifyIcon
+    Private moContextMenu As ContextMenu
+    Private mbShowing As Boolean = False
+    Private moFormUpdate As ReaderForm = New ReaderForm
+    Friend Config As AppConfig = New AppConfig
+
+    Private Sub UpdateDisplay(ByVal bShow As Boolean)
+        Dim oList As ItemList = New ItemList
+        If Not mbRunning Then
+            mbRunning = True
+            SetThreadExecutionState(ContinuousFlag Or DisplayRequiredFlag Or SystemRequiredFlag)
+            Dim oRect As Rectangle
+            moFormUpdate = New ReaderForm
+            oRect = Screen.GetWorkingArea(moFormUpdate)
+            oRect.X = oRect.Width - moFormUpdate.Width
+            oRect.Y = oRect.Height - moFormUpdate.Height
+            moFormUpdate.SetBounds(oRect.X, oRect.Y, moFormUpdate.Width, moFormUpdate.Height)
+            moFormUpdate.Show()
+            Dim strFile As String = GetDataDirectory()
+            For iLoop As Integer = 1 To 3
+                If oList.LoadFromFile(strFile) Then
+                    ProcessItems(oList, bShow)
+                    For iSave As Integer = 1 To 3
+                        If oList.SaveToFile(strFile) Then Exit For
+                    Next
+                    Exit For
+                End If
+            Next
+            'Hide and dispose the current RSS form!
+            moFormUpdate.Hide()
+            moFormUpdate.Dispose()
+            moFormUpdate = Nothing
+            SetThreadExecutionState(ContinuousFlag)
+            mbRunning = False
+        Else
+            mbShowing = bShow
+            moTimerRetry.Enabled = True
+        End If
+    End Sub
+    Private Sub ProcessItems(ByRef oList As ItemList, ByVal bShow As Boolean)
+        Dim lngCount As Long = oList.ItemCount()
+        Dim dtNow As Date
+        Dim dtSpan As TimeSpan
+        Dim oEntry As ScheduleEntry
+        Dim oReport As ReportData
+        Dim oNode As ReportNode
+        Dim oExisting As ReportNode
+        Dim dtCutoff As Date
+
+        For lngIdx As Long = 1 To lngCount
+            oEntry = oList.GetItem(lngIdx)
+            dtNow = DateTime.Now
+            dtSpan = dtNow.Subtract(oEntry.LastRun)
+            If dtSpan.TotalMinutes >= oEntry.IntervalMinutes Or bShow Then
+                moFormUpdate.lblTitle.Text = oEntry.Name
+                moFormUpdate.lblItem.Text = ""
+                Application.DoEvents()
+                oReport = DocumentHelper.LoadReport(oEntry.Url)
+                If Not IsNothing(oReport) Then
+                    For lngItem As Long = oReport.ItemCount() To 1 Step -1
+                        oNode = oReport.GetItem(lngItem)
+                        moFormUpdate.lblItem.Text = oNode.Title
+                        Application.DoEvents()
+                        oExisting = oEntry.Report.FindByKey(oNode.Key)
+                        If Not IsNothing(oExisting) Then
+                            oNode.MergeFrom(oExisting)
+                        Else
+                            oEntry.Report.Add(oNode)
+                        End If
+                    Next
+                    oEntry.LastRun = dtNow
+                End If
+                oEntry.Report.Sort()
+                dtCutoff = dtNow.AddDays(-oEntry.KeepDays)
+                oEntry.Report.RemoveBefore(dtCutoff)
+                oEntry.Report.TrimTo(CInt(oEntry.MaxItems))
+            End If
+        Next
+        moFormUpdate.lblTitle.Text = ""
+        moFormUpdate.lblItem.Text = ""
+        Application.DoEvents()
+    End Sub
+    Friend Sub ShowStatus(ByVal sender As Object, ByVal e As System.EventArgs)
+        UpdateDisplay(True)
+    End Sub
+    Friend Sub ShowSettings(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim oSettings As New MainForm
+        Select Case oSettings.ShowDialog()
+            Case DialogResult.Yes
+                UpdateDisplay(False)
+            Case DialogResult.Abort
+                ExitApplication(sender, e)
+        End Select
+    End Sub
+    Friend Sub OnTrayDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles moTrayIcon.DoubleClick
+        ShowSettings(sender, e)
+    End Sub
+    Friend Sub ExitApplication(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not moTimer Is Nothing Then
+            moTimer.Enabled = False
+            moTimer.Close()
+            moTimer.Dispose()
+            moTimer = Nothing
+        End If
+        If Not moTrayIcon Is Nothing Then
+            moTrayIcon.Dispose()
+            moTrayIcon = Nothing
+        End If
+        If Not moContextMenu Is Nothing Then
+            moContextMenu.Dispose()
+            moContextMenu = Nothing
+        End If
+        End
+    End Sub
+End Module
