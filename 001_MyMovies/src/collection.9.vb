@@ -123,7 +123,7 @@ Partial Public Class collection
                     strDirector = ""
                     xmlChildNode = xmlNode.SelectSingleNode("Persons/Person[@Role = 'Director']")
                     If xmlChildNode Is Nothing = False Then
-                        Dim strActualDirector As String = collection.GetNodeAttribute(xmlChildNode, "Name")
+                        Dim strActualDirector As String = collection.GetNodeAttribute(xmlChildNode, "Name", "")
                         strDirector = strActualDirector
                         strSQL = "SELECT intID FROM tblDirectors WHERE nvcName = '" & collection.SecureSQL(strActualDirector) & "'"
                         ' The recordset opened for the certification lookup must be closed before
@@ -134,7 +134,7 @@ Partial Public Class collection
                         ' reused, and the provider is not contacted.
                         If rstRecordset.EOF Then
                             'We need to add the director, retrieve the necesary data and add it
-                            Dim strRemoteDirectorIdentifier As String = collection.GetNodeAttribute(xmlChildNode, "Identifier")
+                            Dim strRemoteDirectorIdentifier As String = collection.GetNodeAttribute(xmlChildNode, "Identifier", "")
                             strProcessDescription = collection.LocalizationStringShared(10461) & " '" & strActualDirector & "'."
                             Dim xmlDirector As XmlDocument
                             xmlDirector = New XmlDocument
@@ -258,7 +258,7 @@ Partial Public Class collection
                         For Each xmlChildNode In xmlNodes
                             Dim strActualActor As String, strRole As String, strRemoteActorIdentifier As String
                             Dim intActor As Integer
-                            strActualActor = collection.GetNodeAttribute(xmlChildNode, "Name")
+                            strActualActor = collection.GetNodeAttribute(xmlChildNode, "Name", "")
                             ' Each actor element must have a Character child.
                             strRole = xmlChildNode.SelectSingleNode("Character").InnerText
                             'Get the actor's data if we need to
@@ -269,7 +269,7 @@ Partial Public Class collection
                             ' yet in tblActors causes the provider to be queried.
                             If rstRecordset.EOF Then
                                 'We need to add the actor, retrieve the necesary data and add it
-                                strRemoteActorIdentifier = collection.GetNodeAttribute(xmlChildNode, "Identifier")
+                                strRemoteActorIdentifier = collection.GetNodeAttribute(xmlChildNode, "Identifier", "")
                                 strProcessDescription = collection.LocalizationStringShared(10460) & " '" & strActualActor & "'."
                                 Dim xmlActor As XmlDocument
                                 xmlActor = New XmlDocument

@@ -1,0 +1,23 @@
+''' <summary>
+''' The interface that every data-provider module in the Modules folder implements.
+''' </summary>
+Public Interface DataProvider
+    ReadOnly Property ProviderName() As String
+    ReadOnly Property ProviderDescription() As String
+    ReadOnly Property RequiresLogin() As Boolean
+    ReadOnly Property SupportsTitleSearch() As Boolean
+    ReadOnly Property SupportsDiscIDSearch() As Boolean
+    ReadOnly Property SupportsUINSearch() As Boolean
+    Function SearchTitle(ByVal strTitle As String, Optional ByVal strUsername As String = Nothing, Optional ByVal strPassword As String = Nothing) As System.Xml.XmlDocument
+    Function SearchDiscID(ByVal intId As Integer, Optional ByVal strUsername As String = Nothing, Optional ByVal strPassword As String = Nothing) As System.Xml.XmlDocument
+    Function SearchUIN(ByVal intUin As Integer, Optional ByVal strUsername As String = Nothing, Optional ByVal strPassword As String = Nothing) As System.Xml.XmlDocument
+    Property ProcessCompleted() As Boolean
+    ReadOnly Property ProcessCompletePercentage() As Integer
+    ReadOnly Property CurrentProcessDescription() As String
+    Function RetrieveTitle(ByVal strIdentifier As String, Optional ByVal strUsername As String = Nothing, Optional ByVal strPassword As String = Nothing) As System.Xml.XmlDocument
+    Sub ReleaseTitle(ByVal strIdentifier As String)
+    Function RetrievePerson(ByVal strIdentifier As String, Optional ByVal strUsername As String = Nothing, Optional ByVal strPassword As String = Nothing) As System.Xml.XmlDocument
+    Sub ReleasePerson(ByVal strIdentifier As String)
+    WriteOnly Property TemporaryStorage() As String
+    ReadOnly Property LastError() As String
+End Interface
