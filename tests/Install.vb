@@ -1,31 +1,72 @@
-Imports Microsoft.Win32
+Imports Mono.Data.Sqlite
 
 ''' <summary>
-''' Lays out the install folder as the installer leaves it, in a temporary folder, and names it in
-''' the registry key that GetInstallPath and GetDatabasePath read.
+''' Lays out the install and database folders with the start command (004_mymovies/start.sh
+''' --install-only), in a temporary folder and a registry of the tests' own.
 ''' </summary>
 Public Module Install
 
     Public ReadOnly Root As String = IO.Path.Combine(IO.Path.GetTempPath(), "mymovies-tests") & "/"
     Public ReadOnly InstallPath As String = Root & "install/"
     Public ReadOnly DatabasePath As String = Root & "database/"
+    Public ReadOnly Repository As String = FindRepository()
     Private bolDone As Boolean = False
+
+    Private Function FindRepository() As String
+        Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until IO.File.Exists(IO.Path.Combine(strFolder, "MyMovies.slnx"))
+            strFolder = IO.Path.GetDirectoryName(strFolder.TrimEnd("/"c))
+        Loop
+        Return strFolder & "/"
+    End Function
 
     Public Sub Setup()
         If bolDone Then Return
-        Dim strOutput As String = AppDomain.CurrentDomain.BaseDirectory
         ' MONO_IOMAP finds MyMovies.dll for a reference to mymovies, so the program is loaded by
         ' its path before a test names one of its types.
-        Reflection.Assembly.LoadFrom(IO.Path.Combine(strOutput, "mymovies.exe"))
-        IO.Directory.CreateDirectory(InstallPath & "Modules")
-        IO.Directory.CreateDirectory(InstallPath & "Temp")
-        IO.File.Copy(IO.Path.Combine(strOutput, "renvivan.dll"), InstallPath & "Modules/renvivan.dll", True)
-        Using regKey As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\My Movies")
-            regKey.SetValue("InstallPath", InstallPath)
-            regKey.SetValue("DatabasePath", DatabasePath)
-        End Using
+        Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mymovies.exe"))
+        ' Read by Mono at the first registry call, which has not happened yet.
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Root & "registry")
+        Environment.SetEnvironmentVariable("MYMOVIES_HOME", Root)
+        If IO.Directory.Exists(Root) Then IO.Directory.Delete(Root, True)
+        RunStart()
         bolDone = True
     End Sub
+
+    Private Sub RunStart()
+        Dim objStart As New ProcessStartInfo("bash", """" & Repository & "004_mymovies/start.sh"" --install-only")
+        objStart.UseShellExecute = False
+        Using objProcess As Process = Process.Start(objStart)
+            objProcess.WaitForExit()
+            If objProcess.ExitCode <> 0 Then Throw New Exception("start.sh failed")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' An empty database as the installer ships it, with the given rows.
+    ''' </summary>
+    Public Sub FreshDatabase(ByVal ParamArray astrRows() As String)
+        For Each strFile As String In IO.Directory.GetFiles(DatabasePath, "mymovies.mdb*")
+            IO.File.Delete(strFile)
+        Next
+        RunStart()
+        For Each strRow As String In astrRows
+            Sql(strRow)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs SQLite's own SQL on the database, past the program's code.
+    ''' </summary>
+    Public Function Sql(ByVal strSql As String) As Object
+        Using cnn As New SqliteConnection("Data Source=" & DatabasePath & "mymovies.mdb;Journal Mode=WAL")
+            cnn.Open()
+            Using cmd As SqliteCommand = cnn.CreateCommand()
+                cmd.CommandText = strSql
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
 
     ''' <summary>
     ''' Calls a member of the form that its own handlers call, whatever its access.
@@ -37,7 +78,9 @@ Public Module Install
 
     Public Function GetPrivate(ByVal obj As Object, ByVal strName As String) As Object
         Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
-        Return obj.GetType().GetField(strName, flags).GetValue(obj)
+        Dim objField As Reflection.FieldInfo = obj.GetType().GetField(strName, flags)
+        If objField IsNot Nothing Then Return objField.GetValue(obj)
+        Return obj.GetType().GetProperty(strName, flags).GetValue(obj, Nothing)
     End Function
 
 End Module

@@ -1,0 +1,36 @@
+#!/usr/bin/env bash
+# Starts mymovies.exe as its installer leaves it: lays out the install folder (the build output,
+# renvivan.dll in Modules, the localization and images) and the database folder (mymovies.mdb made
+# from src/mymovies.sql, kept when it exists, Covers and Photos), names both in Mono's registry
+# (InstallPath and DatabasePath under HKLM\Software\My Movies) and runs the program under Mono.
+#   MYMOVIES_HOME   the folder that holds install/ and database/ (default ~/mymovies)
+#   --install-only  lays everything out and stops there
+set -euo pipefail
+here=$(cd "$(dirname "$0")" && pwd)
+home=${MYMOVIES_HOME:-$HOME/mymovies}
+home=${home%/}
+install=$home/install/
+database=$home/database/
+build=$here/src/bin/Debug/net48
+
+mkdir -p "$install/Modules" "$install/Temp" "$install/Localization" "$install/Images" \
+         "$database/Covers" "$database/Photos"
+cp "$build"/*.exe "$build"/*.dll "$build"/mymovies.exe.config "$install"
+cp "$here/../002_renvivan/src/bin/Debug/net48/renvivan.dll" "$install/Modules/"
+cp "$here"/src/Localization/*.xml "$install/Localization/"
+cp "$here"/src/Images/*.png "$install/Images/"
+[ -f "$database/mymovies.mdb" ] || sqlite3 "$database/mymovies.mdb" < "$here/src/mymovies.sql"
+
+registry="${MONO_REGISTRY_PATH:-/etc/mono/registry}/LocalMachine/software/my movies"
+mkdir -p "$registry"
+cat > "$registry/values.xml" <<VALUES
+<values>
+<value name="InstallPath" type="string">$install</value>
+<value name="DatabasePath" type="string">$database</value>
+</values>
+VALUES
+
+[ "${1:-}" = --install-only ] && exit 0
+export MONO_IOMAP=all
+cd "$install"
+exec mono mymovies.exe

@@ -1,0 +1,71 @@
+''' <summary>
+''' mymovies.exe as the start command lays it out: its main window, the database upgrade on first
+''' activation, File > Exit and Support > About.
+''' </summary>
+Public Class Start : Inherits InstalledTest
+
+    Private Shared Sub Pump()
+        For intCount As Integer = 1 To 10
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowOpensWithItsTextsProviderAndTitles()
+        FreshDatabase("INSERT INTO tblTitles (nvcLocalTitle) VALUES ('Blade Runner')", _
+                      "INSERT INTO tblTitles (nvcLocalTitle) VALUES ('alien')", _
+                      "INSERT INTO tblActors (nvcName) VALUES ('Sigourney Weaver')", _
+                      "INSERT INTO tblDirectors (nvcName) VALUES ('Ridley Scott')")
+        Using frm As New mymovies.AddMovie
+            frm.Show()
+            Pump()
+            Assert.Equal("Search", frm.Controls("lblSearch").Text)
+            Assert.Equal("Add title", frm.Controls("btnAddTitle").Text)
+            Assert.Equal(New Object() {"DVD-venner.dk"}, CType(frm.Controls("cmbProvider"), ComboBox).Items.Cast(Of Object).ToArray())
+            ' Jet sorts text without regard to case.
+            Assert.Equal(New Object() {"alien", "Blade Runner"}, CType(frm.Controls("cmbMovies"), ComboBox).Items.Cast(Of Object).ToArray())
+            Assert.Equal("Titles: 2", CType(GetPrivate(frm, "sbpTotalMovies"), StatusBarPanel).Text)
+            Assert.Equal("Actors: 1", CType(GetPrivate(frm, "sbpTotalActors"), StatusBarPanel).Text)
+            Assert.Equal("Directors: 1", CType(GetPrivate(frm, "sbpTotalDirectors"), StatusBarPanel).Text)
+            frm.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpgradeOnFirstActivationLeavesACurrentDatabaseAsItIs()
+        FreshDatabase()
+        Dim strBefore As String = Sql("SELECT group_concat(nvcName || intSort) FROM tblCertifications")
+        Using frm As New mymovies.AddMovie
+            frm.Show()
+            ' Xvfb has no window manager to activate the window, so its handler is called.
+            CallPrivate(frm, "AddMovie_Activated", frm, EventArgs.Empty)
+            Assert.False(CBool(GetPrivate(frm, "bolFirstLoad")))
+            frm.Close()
+        End Using
+        Assert.Equal(18L, Sql("SELECT intVersion FROM tblDatabase"))
+        Assert.Equal(strBefore, Sql("SELECT group_concat(nvcName || intSort) FROM tblCertifications"))
+        Assert.Equal(30L, Sql("SELECT COUNT(*) FROM tblGenres"))
+    End Sub
+
+    <Fact>
+    Public Sub ExitClosesTheMainWindow()
+        FreshDatabase()
+        Dim frm As New mymovies.AddMovie
+        frm.Show()
+        Pump()
+        CallPrivate(frm, "mitExit_Click", Nothing, EventArgs.Empty)
+        Assert.True(frm.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheVersionAndClosesOnAClick()
+        Dim frm As New mymovies.About
+        frm.Show()
+        Pump()
+        Assert.Equal("My Movies - Version 2.50", frm.Controls("lblVersion").Text)
+        CallPrivate(frm, "About_Click", Nothing, EventArgs.Empty)
+        Assert.True(frm.IsDisposed)
+    End Sub
+
+End Class
