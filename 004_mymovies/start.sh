@@ -5,6 +5,8 @@
 # (InstallPath and DatabasePath under HKLM\Software\My Movies) and runs the program under Mono.
 #   MYMOVIES_HOME   the folder that holds install/ and database/ (default ~/mymovies)
 #   --install-only  lays everything out and stops there
+#   WEBSITE_PORT    the port of the stand-in web site (stubs/WebSite), started when nothing
+#                   listens there yet, and the http_proxy of the program (default 8118)
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 home=${MYMOVIES_HOME:-$HOME/mymovies}
@@ -31,6 +33,15 @@ cat > "$registry/values.xml" <<VALUES
 VALUES
 
 [ "${1:-}" = --install-only ] && exit 0
+
+# The web sites that the data provider and the update check read: the stand-in site in stubs/,
+# started once, as the program's proxy.
+port=${WEBSITE_PORT:-8118}
+if ! (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null; then
+  nohup mono "$here/../stubs/WebSite/bin/Debug/net48/WebSite.exe" "$port" >/dev/null 2>&1 &
+  sleep 1
+fi
+export http_proxy=http://127.0.0.1:$port
 export MONO_IOMAP=all
 cd "$install"
 exec mono mymovies.exe

@@ -11,6 +11,7 @@ Public Module Install
     Public ReadOnly DatabasePath As String = Root & "database/"
     Public ReadOnly Repository As String = FindRepository()
     Private bolDone As Boolean = False
+    Private objServer As Process
 
     Private Function FindRepository() As String
         Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory
@@ -30,7 +31,26 @@ Public Module Install
         Environment.SetEnvironmentVariable("MYMOVIES_HOME", Root)
         If IO.Directory.Exists(Root) Then IO.Directory.Delete(Root, True)
         RunStart()
+        StartWebSite()
         bolDone = True
+    End Sub
+
+    ''' <summary>
+    ''' The stand-in web site on a free port, as the programs' proxy.
+    ''' </summary>
+    Private Sub StartWebSite()
+        Dim objPort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objPort.Start()
+        Dim intPort As Integer = CType(objPort.LocalEndpoint, Net.IPEndPoint).Port
+        objPort.Stop()
+        Dim objStart As New ProcessStartInfo("mono", """" & Repository & "stubs/WebSite/bin/Debug/net48/WebSite.exe"" " & intPort & " stdin")
+        objStart.UseShellExecute = False
+        objStart.RedirectStandardOutput = True
+        objStart.RedirectStandardInput = True
+        ' The site stops when this process ends and its standard input closes.
+        objServer = Process.Start(objStart)
+        objServer.StandardOutput.ReadLine()
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & intPort)
     End Sub
 
     Private Sub RunStart()

@@ -341,7 +341,7 @@ Public Class IMDB
         If intStartPosition > 0 Then strOriginalTitle = Trim(Mid(strHtmlCode, intStartPosition, intEndPosition - intStartPosition))
 
         nodOriginalTitle = xmlResultDocument.CreateElement("OriginalTitle")
-        nodOriginalTitle.InnerText = strContents
+        nodOriginalTitle.InnerText = strOriginalTitle
         nodTitle.AppendChild(nodOriginalTitle)
 
         '4.	TagLine
@@ -778,7 +778,7 @@ Public Class IMDB
           Try
             ' DOWNLOAD TRAILER PAGE
             strCurrentProcessDescription = "Downloader trailer side."
-            strHtmlCode3 = DownloadWebDataString("http://www.imdb.com/title/" & strIdentifier & "/trailers")
+            strHtmlCode3 = DownloadWebDataString(strMoreInfoLink & "trailers")
           Catch ex As Exception
 
           End Try
@@ -881,6 +881,7 @@ Public Class IMDB
                 req.AllowAutoRedirect = False
                 Dim resp As WebResponse = req.GetResponse()
                 Dim strLocation As String = resp.Headers("Location")
+                resp.Close()
                 strCurrentProcessDescription = "Downloader cover side."
                 strCoverHtmlCode = DownloadWebDataString(strLocation)
               Catch ex As Exception
@@ -1326,6 +1327,7 @@ Public Class IMDB
       Dim readStream As New StreamReader(streamResponse, objEncoding)
       If Not resp Is Nothing Then
         DownloadWebDataString = readStream.ReadToEnd
+        resp.Close()
       Else
         Dim loadException As New Exception("Could not load data from URL: " & strUrl)
         Throw loadException
@@ -1351,9 +1353,12 @@ Public Class IMDB
       req.Timeout = 10000
       Dim resp As WebResponse = req.GetResponse()
       If Not resp Is Nothing Then
-        ' The response stream is handed to the caller, which reads it, for example through
-        ' Image.FromStream.
-        DownloadWebDataStream = resp.GetResponseStream()
+        ' The data is handed to the caller, which reads it, for example through Image.FromStream;
+        ' the response is closed so that its connection is free for the next request.
+        DownloadWebDataStream = New MemoryStream
+        resp.GetResponseStream().CopyTo(DownloadWebDataStream)
+        resp.Close()
+        DownloadWebDataStream.Position = 0
       Else
         Dim loadException As New Exception("Could not load data from URL: " & strUrl)
         Throw loadException
