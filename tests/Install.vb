@@ -89,6 +89,67 @@ Public Module Install
     End Function
 
     ''' <summary>
+    ''' Lets the windows handle what is waiting for them.
+    ''' </summary>
+    Public Sub Pump()
+        For intCount As Integer = 1 To 10
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The main window of mymovies.exe, open on the database.
+    ''' </summary>
+    Public Function MainWindow() As Form
+        Dim frm As New mymovies.AddMovie
+        frm.Show()
+        Pump()
+        Return frm
+    End Function
+
+    ''' <summary>
+    ''' A control of a window by its field name.
+    ''' </summary>
+    Public Function Field(ByVal frm As Form, ByVal strName As String) As Object
+        Return GetPrivate(frm, strName)
+    End Function
+
+    ''' <summary>
+    ''' Runs a job of a window as the user answers its dialogs: a message box gets objAnswer, an
+    ''' input box, or the file dialog dlgFile, gets strInput and OK. Returns the texts of the message
+    ''' boxes, one a line.
+    ''' </summary>
+    Public Function Answering(ByVal action As Action, Optional ByVal objAnswer As DialogResult = DialogResult.OK, Optional ByVal strInput As String = "", Optional ByVal dlgFile As FileDialog = Nothing) As String
+        Dim strShown As String = ""
+        Dim tmrAnswer As New Timer With {.Interval = 50}
+        AddHandler tmrAnswer.Tick, _
+            Sub()
+                For Each frm As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                    If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible Then
+                        strShown &= CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm)) & vbLf
+                        frm.DialogResult = objAnswer
+                    ElseIf dlgFile IsNot Nothing AndAlso frm.Modal AndAlso frm.Visible Then
+                        ' Mono's file dialog: its file name box and its Open button.
+                        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                        CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dlgFile), ComboBox).Text = strInput
+                        CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dlgFile), Button).PerformClick()
+                    ElseIf frm.Modal AndAlso frm.Visible AndAlso frm.AcceptButton IsNot Nothing Then
+                        frm.Controls.OfType(Of TextBox).First().Text = strInput
+                        frm.AcceptButton.PerformClick()
+                    End If
+                Next
+            End Sub
+        tmrAnswer.Start()
+        Try
+            action()
+        Finally
+            tmrAnswer.Stop()
+        End Try
+        Return strShown
+    End Function
+
+    ''' <summary>
     ''' Calls a member of the form that its own handlers call, whatever its access.
     ''' </summary>
     Public Function CallPrivate(ByVal obj As Object, ByVal strName As String, ByVal ParamArray args() As Object) As Object

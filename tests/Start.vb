@@ -4,13 +4,6 @@
 ''' </summary>
 Public Class Start : Inherits InstalledTest
 
-    Private Shared Sub Pump()
-        For intCount As Integer = 1 To 10
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Next
-    End Sub
-
     <Fact>
     Public Sub MainWindowOpensWithItsTextsProviderAndTitles()
         FreshDatabase("INSERT INTO tblTitles (nvcLocalTitle) VALUES ('Blade Runner')", _

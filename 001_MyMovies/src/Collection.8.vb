@@ -100,7 +100,7 @@ Partial Class collection
         Dim strOutImagePath As String
         strOutImagePath = "out" + strGuid + ".jpg"
 
-        imgImage.Save(GetDatabasePath() & "Covers\" & strImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
+        imgImage.Save(GetDatabasePath() & "Covers/" & strImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
 
         Dim origWidth As Integer = 1
         Dim origHeight As Integer = 1
@@ -122,7 +122,7 @@ Partial Class collection
         g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g.DrawImage(imgImage, 0, 0, origWidth, origHeight)
 
-        thumb.Save(GetDatabasePath() & "Covers\" & pmgCleanImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
+        thumb.Save(GetDatabasePath() & "Covers/" & pmgCleanImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumb.Dispose()
 
         ' create online image
@@ -133,9 +133,9 @@ Partial Class collection
         g1.DrawImage(imgImage, 0, 0, origWidth, origHeight)
         ' The 56x56 badge sits in the top-right corner, which assumes the thumbnail is at least 56
         ' wide.
-        g1.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), origWidth - 56, 0, 56, 56)
+        g1.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), origWidth - 56, 0, 56, 56)
 
-        thumbOnline.Save(GetDatabasePath() & "Covers\" & strOnlineImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
+        thumbOnline.Save(GetDatabasePath() & "Covers/" & strOnlineImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumbOnline.Dispose()
 
         ' create out image
@@ -144,9 +144,9 @@ Partial Class collection
 
         g2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g2.DrawImage(imgImage, 0, 0, origWidth, origHeight)
-        g2.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), origWidth - 56, 0, 56, 56)
+        g2.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), origWidth - 56, 0, 56, 56)
 
-        thumbOut.Save(GetDatabasePath() & "Covers\" & strOutImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
+        thumbOut.Save(GetDatabasePath() & "Covers/" & strOutImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumbOut.Dispose()
     End Sub
     ''' <summary>

@@ -30,7 +30,7 @@ Partial Public Class collection
         If Not objDataProvider Is Nothing Then
             ' The provider is late-bound, so TemporaryStorage and RetrieveTitle are resolved at
             ' run time. The temp folder is set before each retrieval.
-            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
             ' --- Get the Title
             xmlDoc = New XmlDocument
             xmlDoc = objDataProvider.RetrieveTitle(strIdentifier)

@@ -51,7 +51,7 @@ Partial Public Class collection
             ' Reset before the loader thread starts, so the wait loop below cannot exit early on a
             ' value left over from an earlier run.
             objDataProvider.ProcessCompleted = False
-            objDataProvider.TemporaryStorage = collection.GetInstallPath & "Temp\"
+            objDataProvider.TemporaryStorage = collection.GetInstallPath & "Temp" & IO.Path.DirectorySeparatorChar
 			oThread = New Thread(AddressOf objLoadLocalTitleInformation.Start)
 			oThread.Start()
 
@@ -156,7 +156,7 @@ Partial Public Class collection
                                     ' The photo is re-saved as JPEG under Photos with a new GUID
                                     ' as its file name. Only the GUID goes into nvcImage, and the
                                     ' size is read before Dispose.
-                                    imgImage.Save(collection.GetDatabasePath & "Photos\" & strImagePath & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    imgImage.Save(collection.GetDatabasePath & "Photos/" & strImagePath & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
                                     intImageWidth = imgImage.Width
                                     intImageHeight = imgImage.Height
                                     imgImage.Dispose()
@@ -288,7 +288,7 @@ Partial Public Class collection
                                         imgImage = System.Drawing.Image.FromFile(xmlChildNode.SelectSingleNode("Location").InnerText)
                                         strImageIdentifier = Guid.NewGuid.ToString
                                         strImagePath = strImageIdentifier
-                                        imgImage.Save(collection.GetDatabasePath & "Photos\" & strImagePath & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgImage.Save(collection.GetDatabasePath & "Photos/" & strImagePath & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
                                         intImageWidth = imgImage.Width
                                         intImageHeight = imgImage.Height
                                         imgImage.Dispose()

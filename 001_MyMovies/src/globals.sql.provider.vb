@@ -63,7 +63,7 @@ Partial Public Class collection
             ' ProcessCompleted is reset before the load thread starts, so a True left over from an
             ' earlier run cannot end the wait loop at once.
             objDataProvider.ProcessCompleted = False
-            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
             Dim LoadThread As New System.Threading.Thread(AddressOf LoadThreadArgs.Start)
 
             LoadThread.Start()
@@ -230,7 +230,7 @@ Partial Public Class collection
                                     strPhoto = strFilename
 
                                     ' und Bild abspeichern
-                                    imgPoster.Save(GetDatabasePath() & "Photos\" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    imgPoster.Save(GetDatabasePath() & "Photos/" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                     ' Bild darf niemals verschoben werden
 
@@ -472,7 +472,7 @@ Partial Public Class collection
                                         strPhoto = strFilename
 
                                         ' und Bild abspeichern
-                                        imgPoster.Save(GetDatabasePath() & "Photos\" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgPoster.Save(GetDatabasePath() & "Photos/" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                         ' Bild nicht verschieben
 

@@ -189,6 +189,8 @@ Partial Public Class AddMovie
     Private Sub LoadData()
 
         picCover.Image = Nothing
+        ' The cover file name is what AddTitle takes as the sign that there is a cover.
+        OpenCoverFile.FileName = ""
         lstActors.Items.Clear()
         aryActorDataProviders.Clear()
         aryActorIdentifiers.Clear()
@@ -210,7 +212,7 @@ Partial Public Class AddMovie
             ' Reset before starting the thread; a flag left True by an earlier load would end the
             ' wait loop at once.
             objDataProvider.ProcessCompleted = False
-            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
 
             StatusBar.progressBar.Minimum = 0
             StatusBar.progressBar.Maximum = 100
@@ -228,6 +230,9 @@ Partial Public Class AddMovie
                 Application.DoEvents()
                 System.Threading.Thread.Sleep(100)
             Loop
+            ' The provider reports completion just before RetrieveTitle returns, so the worker is
+            ' waited for until it has stored the result.
+            thrDataLoad.Join()
 
             ' Shows the provider's final description and resets the bar after completion.
             sbpStatus.Text = objDataProvider.CurrentProcessDescription
@@ -235,8 +240,6 @@ Partial Public Class AddMovie
             Application.DoEvents()
 
             Dim xmlTitleDocument As New XmlDocument
-            ' Read only after ProcessCompleted is True, so the worker has finished writing the
-            ' result.
             xmlTitleDocument = objThreadArguments.xmlDocument
 
             If xmlTitleDocument IsNot Nothing Then
@@ -299,6 +302,9 @@ Partial Public Class AddMovie
                         End If
                     Next
 
+                    ' A title without a director must not keep the previous title's.
+                    strDirectorName = ""
+                    strDirectorIdentifier = ""
                     Dim xmlDirector As XmlNode = xmlMovieDetails.SelectSingleNode("Persons/Person[@Role = 'Director']")
                     If xmlDirector IsNot Nothing Then
                         strDirectorName = GetNodeAttribute(xmlDirector, "Name", "")

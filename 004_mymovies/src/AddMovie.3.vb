@@ -10,10 +10,10 @@ Partial Public Class AddMovie
                     Dim folder As String = OpenCoverFile.FileName
                     If folder <> Nothing Then
                         If folder <> "" Then
-                            ' Keeps the path up to and including the last backslash, so the folder
-                            ' dialog opens where the cover was picked. With no backslash, InStrRev
+                            ' Keeps the path up to and including the last separator, so the folder
+                            ' dialog opens where the cover was picked. With no separator, InStrRev
                             ' returns 0 and the result is empty.
-                            folder = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\"))
+                            folder = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, IO.Path.DirectorySeparatorChar))
                         End If
                     Else
                         folder = ""
@@ -59,7 +59,7 @@ Partial Public Class AddMovie
                             Dim filename_out As String = "out" & Newfilename & ".jpg"
                             ' The path is joined without a separator, so the database path must
                             ' end with a backslash.
-                            picCover.Image.Save(GetDatabasePath() & "Covers\" & filename, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            picCover.Image.Save(GetDatabasePath() & "Covers/" & filename, System.Drawing.Imaging.ImageFormat.Jpeg)
 
                             Dim imgWidth As Integer = 1
                             Dim imgHeight As Integer = 1
@@ -87,7 +87,7 @@ Partial Public Class AddMovie
                             gr = System.Drawing.Graphics.FromImage(myNewBitmap1)
                             gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            myNewBitmap1.Save(GetDatabasePath() & "Covers\" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            myNewBitmap1.Save(GetDatabasePath() & "Covers/" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
                             myNewBitmap1.Dispose()
 
 
@@ -100,8 +100,8 @@ Partial Public Class AddMovie
                             ' The 56x56 badge is placed in the top-right corner of the thumbnail.
                             ' On a thumbnail narrower than 56 pixels the badge runs past the left
                             ' edge and is clipped.
-                            gr3.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), imgWidth - 56, 0, 56, 56)
-                            p.Save(GetDatabasePath() & "Covers\" & filename_onl, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr3.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), imgWidth - 56, 0, 56, 56)
+                            p.Save(GetDatabasePath() & "Covers/" & filename_onl, System.Drawing.Imaging.ImageFormat.Jpeg)
                             p.Dispose()
 
                             Dim p1 As System.Drawing.Bitmap
@@ -110,8 +110,8 @@ Partial Public Class AddMovie
                             gr4 = System.Drawing.Graphics.FromImage(p1)
                             gr4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr4.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            gr4.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), imgWidth - 56, 0, 56, 56)
-                            p1.Save(GetDatabasePath() & "Covers\" & filename_out, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr4.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), imgWidth - 56, 0, 56, 56)
+                            p1.Save(GetDatabasePath() & "Covers/" & filename_out, System.Drawing.Imaging.ImageFormat.Jpeg)
                             p1.Dispose()
                             ' From here on, the dialog's file name refers to the copy in the
                             ' Covers folder rather than the file the user picked.
@@ -133,7 +133,7 @@ Partial Public Class AddMovie
                             Dim filename_tmb As String = "tmb" & Newfilename & ".jpg"
                             Dim filename_onl As String = "onl" & Newfilename & ".jpg"
                             Dim filename_out As String = "out" & Newfilename & ".jpg"
-                            picCover.Image.Save(GetDatabasePath() & "Covers\" & filename, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            picCover.Image.Save(GetDatabasePath() & "Covers/" & filename, System.Drawing.Imaging.ImageFormat.Jpeg)
 
                             Dim imgWidth As Integer = 1
                             Dim imgHeight As Integer = 1
@@ -157,7 +157,7 @@ Partial Public Class AddMovie
                             gr = System.Drawing.Graphics.FromImage(myNewBitmap1)
                             gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            myNewBitmap1.Save(GetDatabasePath() & "Covers\" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            myNewBitmap1.Save(GetDatabasePath() & "Covers/" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
                             myNewBitmap1.Dispose()
 
 
@@ -167,8 +167,8 @@ Partial Public Class AddMovie
                             gr3 = System.Drawing.Graphics.FromImage(p)
                             gr3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr3.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            gr3.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), imgWidth - 56, 0, 56, 56)
-                            p.Save(GetDatabasePath() & "Covers\" & filename_onl, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr3.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), imgWidth - 56, 0, 56, 56)
+                            p.Save(GetDatabasePath() & "Covers/" & filename_onl, System.Drawing.Imaging.ImageFormat.Jpeg)
                             p.Dispose()
 
                             Dim p1 As System.Drawing.Bitmap
@@ -177,8 +177,8 @@ Partial Public Class AddMovie
                             gr4 = System.Drawing.Graphics.FromImage(p1)
                             gr4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr4.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            gr4.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), imgWidth - 56, 0, 56, 56)
-                            p1.Save(GetDatabasePath() & "Covers\" & filename_out, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr4.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), imgWidth - 56, 0, 56, 56)
+                            p1.Save(GetDatabasePath() & "Covers/" & filename_out, System.Drawing.Imaging.ImageFormat.Jpeg)
                             p1.Dispose()
                             OpenCoverFile.FileName = GetDatabasePath() & "Covers\" & filename
                         End If
@@ -208,14 +208,14 @@ CancelOffl2:
                 Dim thisvid_path As String = OpenCoverFile.FileName
                 If thisvid_path IsNot Nothing Then
                     If thisvid_path <> "" Then
-                        ' Cuts off the file name and its trailing backslash, leaving the folder
+                        ' Cuts off the file name and the separator before it, leaving the folder
                         ' that holds the cover.
-                        thisvid_path = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\") - 1)
+                        thisvid_path = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, IO.Path.DirectorySeparatorChar) - 1)
                     End If
                     If thisvid_path <> "" Then
                         ' Keeps only the last folder name as the suggested search term. For
                         ' example, C:\Films\Alien\cover.jpg gives Alien.
-                        thisvid_path = Mid(thisvid_path, InStrRev(thisvid_path, "\") + 1, Len(thisvid_path) - InStrRev(thisvid_path, "\"))
+                        thisvid_path = Mid(thisvid_path, InStrRev(thisvid_path, IO.Path.DirectorySeparatorChar) + 1, Len(thisvid_path) - InStrRev(thisvid_path, IO.Path.DirectorySeparatorChar))
                     End If
                 Else
                     thisvid_path = ""

@@ -316,7 +316,7 @@ Partial Public Class AddMovie
                     If (File.Exists(GetDatabasePath() & "Covers\" & dbrMovies.GetString(8) & ".jpg")) Then
                         ' OpenCoverFile.FileName doubles as the path of the current cover, which
                         ' is why load and CancelEdit reset it to "".
-                        OpenCoverFile.FileName = GetDatabasePath() & "Covers\" & dbrMovies.GetString(8) & ".jpg"
+                        OpenCoverFile.FileName = GetDatabasePath() & "Covers/" & dbrMovies.GetString(8) & ".jpg"
                         ' Image.FromFile keeps the file open until the image is disposed, which is
                         ' why the delete handler disposes the picture before removing the cover
                         ' files.

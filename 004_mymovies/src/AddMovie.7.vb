@@ -647,7 +647,7 @@ Partial Public Class AddMovie
                         sThumbList = "tmb" & sGuid & ".jpg"
                         sOnLoan = "onl" & sGuid & ".jpg"
                         sOut = "out" & sGuid & ".jpg"
-                        picCover.Image.Save(GetDatabasePath() & "NewCovers\" & sDefaultPic, Drawing.Imaging.ImageFormat.Jpeg)
+                        picCover.Image.Save(GetDatabasePath() & "NewCovers/" & sDefaultPic, Drawing.Imaging.ImageFormat.Jpeg)
                         intImageWidth = picCover.Image.Width
                         intImageHeight = picCover.Image.Height
                         intThumbWidth = 1
@@ -667,7 +667,7 @@ Partial Public Class AddMovie
                         thumbnail = Graphics.FromImage(newImage)
                         thumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         thumbnail.DrawImage(picCover.Image, 0, 0, intThumbWidth, intThumbHeight)
-                        newImage.Save(GetDatabasePath() & "NewCovers\" & sThumbList, Drawing.Imaging.ImageFormat.Jpeg)
+                        newImage.Save(GetDatabasePath() & "NewCovers/" & sThumbList, Drawing.Imaging.ImageFormat.Jpeg)
                         newImage.Dispose()
                         ' Online thumbnail
                         thumbnailLoanOnline = New Bitmap(picCover.Image, intThumbWidth, intThumbHeight)
@@ -676,16 +676,16 @@ Partial Public Class AddMovie
                         thumbnailLoanOnlineGraphics.DrawImage(picCover.Image, 0, 0, intThumbWidth, intThumbHeight)
                         ' The online and out variants overlay a 56 x 56 badge from the install
                         ' Images folder in the top-right corner, at x = width - 56.
-                        thumbnailLoanOnlineGraphics.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), intThumbWidth - 56, 0, 56, 56)
-                        thumbnailLoanOnline.Save(GetDatabasePath() & "NewCovers\" & sOnLoan, Drawing.Imaging.ImageFormat.Jpeg)
+                        thumbnailLoanOnlineGraphics.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intThumbWidth - 56, 0, 56, 56)
+                        thumbnailLoanOnline.Save(GetDatabasePath() & "NewCovers/" & sOnLoan, Drawing.Imaging.ImageFormat.Jpeg)
                         thumbnailLoanOnline.Dispose()
                         ' Out thumbnail
                         thumbnailLoanOut = New Bitmap(picCover.Image, intThumbWidth, intThumbHeight)
                         thumbnailLoanOutGraphics = Graphics.FromImage(thumbnailLoanOut)
                         thumbnailLoanOutGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         thumbnailLoanOutGraphics.DrawImage(picCover.Image, 0, 0, intThumbWidth, intThumbHeight)
-                        thumbnailLoanOutGraphics.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), intThumbWidth - 56, 0, 56, 56)
-                        thumbnailLoanOut.Save(GetDatabasePath() & "NewCovers\" & sOut, Drawing.Imaging.ImageFormat.Jpeg)
+                        thumbnailLoanOutGraphics.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intThumbWidth - 56, 0, 56, 56)
+                        thumbnailLoanOut.Save(GetDatabasePath() & "NewCovers/" & sOut, Drawing.Imaging.ImageFormat.Jpeg)
                         thumbnailLoanOut.Dispose()
                         objCmd2 = objConn2.CreateCommand
                         objCmd2.CommandText = "UPDATE tblTitles SET nvcCover = '" & SecureSQL(sGuid) & "' WHERE intId = " & intTitleId

@@ -328,7 +328,7 @@ Partial Public Class AddMovie
                                                 Dim NewFile As String = Guid.NewGuid.ToString
                                                 ' Photos are always saved as JPEG under a new GUID
                                                 ' name, whatever the source format.
-                                                picActor.Image.Save(GetDatabasePath() & "Photos\" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
+                                                picActor.Image.Save(GetDatabasePath() & "Photos/" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
                                                 Dim Width As Integer = picActor.Image.Width, Height As Integer = picActor.Image.Height
                                                 movieDBCommand = movieDBConnection.CreateCommand
                                                 movieDBCommand.CommandText = "UPDATE tblDirectors SET nvcImage = '" & NewFile & "', intImageWidth = " & Width & ", intImageHeight = " & Height & " WHERE intId = " & intDirector
@@ -364,7 +364,7 @@ Partial Public Class AddMovie
                                                     End If
                                                     If Not picActor.Image Is Nothing Then
                                                         Dim NewFile As String = Guid.NewGuid.ToString
-                                                        picActor.Image.Save(GetDatabasePath() & "Photos\" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
+                                                        picActor.Image.Save(GetDatabasePath() & "Photos/" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
                                                         Dim Width As Integer = picActor.Image.Width, Height As Integer = picActor.Image.Height
                                                         movieDBCommand = movieDBConnection.CreateCommand
                                                         movieDBCommand.CommandText = "UPDATE tblDirectors SET nvcImage = '" & NewFile & "', intImageWidth = " & Width & ", intImageHeight = " & Height & " WHERE intId = " & intDirector
@@ -423,7 +423,7 @@ Partial Public Class AddMovie
                                             ' title.
                                             nCover = NewFile & ".jpg" : nCoverThumbnail = "tmb" & NewFile & ".jpg" : nCoverOnline = "onl" & NewFile & ".jpg" : nCoverOut = "out" & NewFile & ".jpg"
 
-                                            picCover.Image.Save(GetDatabasePath() & "Covers\" & nCover, Imaging.ImageFormat.Jpeg)
+                                            picCover.Image.Save(GetDatabasePath() & "Covers/" & nCover, Imaging.ImageFormat.Jpeg)
 
 
                                             ' ------------------------------
@@ -452,7 +452,7 @@ Partial Public Class AddMovie
                                             ' the default scaling done by the Bitmap constructor.
                                             myGraphic.DrawImage(picCover.Image, 0, 0, x, y)
 
-                                            MyBitmap.Save(GetDatabasePath() & "Covers\" & nCoverThumbnail, Imaging.ImageFormat.Jpeg)
+                                            MyBitmap.Save(GetDatabasePath() & "Covers/" & nCoverThumbnail, Imaging.ImageFormat.Jpeg)
 
                                             MyBitmap.Dispose()
 
@@ -468,9 +468,9 @@ Partial Public Class AddMovie
                                             ' A 56 x 56 badge is drawn in the top-right corner of
                                             ' the online variant. The out variant below uses the
                                             ' same placement.
-                                            myGraphic.DrawImage(Image.FromFile(GetInstallPath() & "Images\Online.png"), x - 56, 0, 56, 56)
+                                            myGraphic.DrawImage(Image.FromFile(GetInstallPath() & "Images/Online.png"), x - 56, 0, 56, 56)
 
-                                            MyBitmap.Save(GetDatabasePath() & "Covers\" & nCoverOnline, Imaging.ImageFormat.Jpeg)
+                                            MyBitmap.Save(GetDatabasePath() & "Covers/" & nCoverOnline, Imaging.ImageFormat.Jpeg)
                                             MyBitmap.Dispose()
 
                                             ' ---------------------------------
@@ -482,9 +482,9 @@ Partial Public Class AddMovie
 
                                             myGraphic.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                                             myGraphic.DrawImage(picCover.Image, 0, 0, x, y)
-                                            myGraphic.DrawImage(Image.FromFile(GetInstallPath() & "Images\Out.png"), x - 56, 0, 56, 56)
+                                            myGraphic.DrawImage(Image.FromFile(GetInstallPath() & "Images/Out.png"), x - 56, 0, 56, 56)
 
-                                            MyBitmap.Save(GetDatabasePath() & "Covers\" & nCoverOut, Imaging.ImageFormat.Jpeg)
+                                            MyBitmap.Save(GetDatabasePath() & "Covers/" & nCoverOut, Imaging.ImageFormat.Jpeg)
                                             MyBitmap.Dispose()
 
 
@@ -645,7 +645,7 @@ Partial Public Class AddMovie
                                                     End If
                                                     If Not picActor.Image Is Nothing Then
                                                         Dim NewFile As String = Guid.NewGuid.ToString
-                                                        picActor.Image.Save(GetDatabasePath() & "Photos\" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
+                                                        picActor.Image.Save(GetDatabasePath() & "Photos/" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
                                                         Dim Width As Integer = picActor.Image.Width, Height As Integer = picActor.Image.Height
                                                         movieDBCommand = movieDBConnection.CreateCommand
                                                         movieDBCommand.CommandText = "UPDATE tblActors SET nvcImage = '" & NewFile & "', intImageWidth = " & Width & ", intImageHeight = " & Height & " WHERE intId = " & intActor
@@ -674,7 +674,7 @@ Partial Public Class AddMovie
                                                     End If
                                                     If Not picActor.Image Is Nothing Then
                                                         Dim NewFile As String = Guid.NewGuid.ToString
-                                                        picActor.Image.Save(GetDatabasePath() & "Photos\" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
+                                                        picActor.Image.Save(GetDatabasePath() & "Photos/" & NewFile & ".jpg", Imaging.ImageFormat.Jpeg)
                                                         Dim Width As Integer = picActor.Image.Width, Height As Integer = picActor.Image.Height
                                                         movieDBCommand = movieDBConnection.CreateCommand
                                                         movieDBCommand.CommandText = "UPDATE tblActors SET nvcImage = '" & NewFile & "', intImageWidth = " & Width & ", intImageHeight = " & Height & " WHERE intId = " & intActor

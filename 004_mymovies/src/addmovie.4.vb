@@ -28,7 +28,7 @@ Partial Public Class AddMovie
             Dim strOnline As String = "onl" & strGUID & ".jpg"
             Dim strOut As String = "out" & strGUID & ".jpg"
 
-            picCover.Image.Save(GetDatabasePath() & "Covers\" & strCoverFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+            picCover.Image.Save(GetDatabasePath() & "Covers/" & strCoverFile, System.Drawing.Imaging.ImageFormat.Jpeg)
 
             Dim intNewWidth, intNewHeight As Integer
 
@@ -55,7 +55,7 @@ Partial Public Class AddMovie
             grxThumbnailCover.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
 
             grxThumbnailCover.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
-            bmpThumbnailCover.Save(GetDatabasePath() & "Covers\" & strThumbnail, System.Drawing.Imaging.ImageFormat.Jpeg)
+            bmpThumbnailCover.Save(GetDatabasePath() & "Covers/" & strThumbnail, System.Drawing.Imaging.ImageFormat.Jpeg)
             bmpThumbnailCover.Dispose()
 
             Dim bmpOnlineCover As New Bitmap(picCover.Image, intNewWidth, intNewHeight)
@@ -64,9 +64,9 @@ Partial Public Class AddMovie
 
             grxOnlineCover.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
             ' The 56x56 badge goes in the top-right corner; at width 100 it starts at x = 44.
-            grxOnlineCover.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Online.png"), intNewWidth - 56, 0, 56, 56)
+            grxOnlineCover.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intNewWidth - 56, 0, 56, 56)
 
-            bmpOnlineCover.Save(GetDatabasePath() & "Covers\" & strOnline, System.Drawing.Imaging.ImageFormat.Jpeg)
+            bmpOnlineCover.Save(GetDatabasePath() & "Covers/" & strOnline, System.Drawing.Imaging.ImageFormat.Jpeg)
             bmpOnlineCover.Dispose()
 
             Dim bmpOutCover As New Bitmap(picCover.Image, intNewWidth, intNewHeight)
@@ -74,9 +74,9 @@ Partial Public Class AddMovie
             grxOutCover.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
 
             grxOutCover.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
-            grxOutCover.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images\Out.png"), intNewWidth - 56, 0, 56, 56)
+            grxOutCover.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intNewWidth - 56, 0, 56, 56)
 
-            bmpOutCover.Save(GetDatabasePath() & "Covers\" & strOut, System.Drawing.Imaging.ImageFormat.Jpeg)
+            bmpOutCover.Save(GetDatabasePath() & "Covers/" & strOut, System.Drawing.Imaging.ImageFormat.Jpeg)
             bmpOutCover.Dispose()
 
             ' Later code reads this path as the sign that a cover exists: it sets the cover size
@@ -176,7 +176,7 @@ Partial Public Class AddMovie
                     ' nvcImage keeps only the GUID; the file on disk is Photos\<GUID>.jpg.
                     strDirectorImage = strGUID
 
-                    imgPhoto.Save(GetDatabasePath() & "Photos\" & strGUID & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                    imgPhoto.Save(GetDatabasePath() & "Photos/" & strGUID & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                     intImageWidth = imgPhoto.Width
                     intImageHeight = imgPhoto.Height
@@ -305,7 +305,7 @@ Partial Public Class AddMovie
             objConnection.Execute(strSQL)
 
             ' Genres are pipe-separated, so "Action|Drama" gives two. An empty field gives one
-            ' empty entry, which is reported as invalid unless aryGenres holds "".
+            ' empty entry, which is skipped as UpdateTitle skips it.
             Dim strGanres() As String = txtGenre.Text.Split("|")
             Dim strTempGanre As String
 
@@ -326,7 +326,7 @@ Partial Public Class AddMovie
 
                         objConnection.Execute(strSQL)
                     End If
-                Else
+                ElseIf strTempGanre <> "" Then
                     MsgBox("The genre '" & strTempGanre & "' is not a valid genre. The genre won't be stored.")
                 End If
             Next
@@ -369,7 +369,7 @@ Partial Public Class AddMovie
                             Dim strGUID As String = Guid.NewGuid().ToString()
                             strActorImage = strGUID
 
-                            imgPhoto.Save(GetDatabasePath() & "Photos\" & strGUID & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                            imgPhoto.Save(GetDatabasePath() & "Photos/" & strGUID & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                             intImageWidth = imgPhoto.Width
                             intImageHeight = imgPhoto.Height

@@ -44,6 +44,8 @@ Public Module Server
             Dim stmNetwork As NetworkStream = objClient.GetStream()
             Dim objReader As New StreamReader(stmNetwork, Encoding.ASCII)
             Dim astrRequest() As String = Split(objReader.ReadLine(), " ")
+            ' A connection closed before it sent a request is let go.
+            If astrRequest.Length < 3 Then Return
             Dim strHost As String = ""
             Dim intLength As Integer = 0
             Dim strLine As String = objReader.ReadLine()
@@ -60,7 +62,13 @@ Public Module Server
 
             ' A proxy is sent the whole address; a plain request names its host in a header.
             Dim objUrl As Uri = If(astrRequest(1).StartsWith("http://"), New Uri(astrRequest(1)), New Uri("http://" & strHost & astrRequest(1)))
-            Dim objResponse As Response = Route(objUrl, HttpUtility.ParseQueryString(New String(achrBody)))
+            Dim objResponse As Response
+            Try
+                objResponse = Route(objUrl, HttpUtility.ParseQueryString(New String(achrBody)))
+            Catch ex As Exception
+                ' An address the site doesn't have, such as /name/ without an id.
+                objResponse = NotFound()
+            End Try
             Dim strHead As String = "HTTP/1.1 " & objResponse.Status & vbCrLf & _
                 "Content-Type: " & objResponse.ContentType & vbCrLf & _
                 "Content-Length: " & objResponse.Body.Length & vbCrLf & _
