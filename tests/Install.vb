@@ -30,6 +30,8 @@ Public Module Install
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Root & "registry")
         Environment.SetEnvironmentVariable("MYMOVIES_HOME", Root)
         If IO.Directory.Exists(Root) Then IO.Directory.Delete(Root, True)
+        ' Mono's file dialog starts on the desktop folder, which a new machine may lack.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         RunStart()
         StartWebSite()
         bolDone = True
@@ -117,11 +119,12 @@ Public Module Install
 
     ''' <summary>
     ''' Runs a job of a window as the user answers its dialogs: a message box gets objAnswer, an
-    ''' input box, or the file dialog dlgFile, gets strInput and OK. Returns the texts of the message
-    ''' boxes, one a line.
+    ''' input box, or the file dialog dlgFile, gets strInput and OK, another dialog is answered by
+    ''' answer or else closed. Returns the texts of the message boxes, one a line.
     ''' </summary>
-    Public Function Answering(ByVal action As Action, Optional ByVal objAnswer As DialogResult = DialogResult.OK, Optional ByVal strInput As String = "", Optional ByVal dlgFile As FileDialog = Nothing) As String
+    Public Function Answering(ByVal action As Action, Optional ByVal objAnswer As DialogResult = DialogResult.OK, Optional ByVal strInput As String = "", Optional ByVal dlgFile As FileDialog = Nothing, Optional ByVal answer As Action(Of Form) = Nothing) As String
         Dim strShown As String = ""
+        Dim intFileAnswers As Integer = 0
         Dim tmrAnswer As New Timer With {.Interval = 50}
         AddHandler tmrAnswer.Tick, _
             Sub()
@@ -129,14 +132,26 @@ Public Module Install
                     If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible Then
                         strShown &= CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm)) & vbLf
                         frm.DialogResult = objAnswer
-                    ElseIf dlgFile IsNot Nothing AndAlso frm.Modal AndAlso frm.Visible Then
-                        ' Mono's file dialog: its file name box and its Open button.
-                        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
-                        CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dlgFile), ComboBox).Text = strInput
-                        CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dlgFile), Button).PerformClick()
+                    ElseIf dlgFile IsNot Nothing AndAlso frm.Modal AndAlso frm.Visible AndAlso DialogField(dlgFile, "fileNameComboBox").FindForm() Is frm Then
+                        ' Mono's file dialog: the file name and Open the first time, then Cancel.
+                        If intFileAnswers = 0 Then
+                            DialogField(dlgFile, "fileNameComboBox").Text = strInput
+                            Click(CType(DialogField(dlgFile, "openSaveButton"), Button))
+                        Else
+                            Click(CType(DialogField(dlgFile, "cancelButton"), Button))
+                        End If
+                        intFileAnswers += 1
+                    ElseIf answer IsNot Nothing AndAlso frm.Modal AndAlso frm.Visible Then
+                        answer(frm)
                     ElseIf frm.Modal AndAlso frm.Visible AndAlso frm.AcceptButton IsNot Nothing Then
-                        frm.Controls.OfType(Of TextBox).First().Text = strInput
-                        frm.AcceptButton.PerformClick()
+                        For Each txtInput As TextBox In frm.Controls.OfType(Of TextBox).Take(1)
+                            txtInput.Text = strInput
+                        Next
+                        Click(frm.AcceptButton)
+                    ElseIf frm.Modal AndAlso frm.Visible Then
+                        ' A dialog without an accept button, such as the folder browser: its OK.
+                        Dim btnOk As Button = Descendants(frm).OfType(Of Button).FirstOrDefault(Function(b) b.Text = "OK")
+                        If btnOk IsNot Nothing Then Click(btnOk) Else frm.Close()
                     End If
                 Next
             End Sub
@@ -147,6 +162,22 @@ Public Module Install
             tmrAnswer.Stop()
         End Try
         Return strShown
+    End Function
+
+    ''' <summary>
+    ''' Clicks after the timer's tick, so that a dialog the click opens is answered too.
+    ''' </summary>
+    Private Sub Click(ByVal btnClick As IButtonControl)
+        Dim ctlButton As Control = btnClick
+        ctlButton.BeginInvoke(New Action(AddressOf btnClick.PerformClick))
+    End Sub
+
+    Private Function DialogField(ByVal dlgFile As FileDialog, ByVal strName As String) As Control
+        Return GetType(FileDialog).GetField(strName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(dlgFile)
+    End Function
+
+    Private Function Descendants(ByVal ctlParent As Control) As IEnumerable(Of Control)
+        Return ctlParent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Descendants(c)))
     End Function
 
     ''' <summary>

@@ -185,9 +185,9 @@ Partial Public Class AddMovie
 
             'for each folder in the array
             For Each strDirectory As String In strDirectories
-                ' This is the text after the last backslash. A path with no backslash is returned
+                ' This is the text after the last separator. A path with no separator is returned
                 ' whole.
-                strDirectoryName = Strings.Right(strDirectory, Len(strDirectory) - InStrRev(strDirectory, "\"))
+                strDirectoryName = Strings.Right(strDirectory, Len(strDirectory) - InStrRev(strDirectory, IO.Path.DirectorySeparatorChar))
 
                 'if directory found with files that can be imported
                 If Me.VideosFound(strDirectory) Then

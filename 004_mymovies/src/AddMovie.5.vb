@@ -451,7 +451,7 @@ Partial Public Class AddMovie
                 Dim strTemp As String
 
                 ' get folder for file
-                strTemp = Microsoft.VisualBasic.Left(OpenDatabaseFile.FileName, InStrRev(OpenDatabaseFile.FileName, "\", , CompareMethod.Binary))
+                strTemp = Microsoft.VisualBasic.Left(OpenDatabaseFile.FileName, InStrRev(OpenDatabaseFile.FileName, IO.Path.DirectorySeparatorChar, , CompareMethod.Binary))
 
                 ' check if folder contains covers and photos folder
                 If IO.Directory.Exists(strTemp & "Covers") And IO.Directory.Exists(strTemp & "Photos") Then

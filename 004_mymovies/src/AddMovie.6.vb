@@ -116,6 +116,8 @@ Partial Public Class AddMovie
     End Sub
 
     Private Sub PopulateCmbMPAARating()
+        ' Database > Open fills the list again.
+        cmbMPAARating.Items.Clear()
         cmbMPAARating.Items.Add("Unrated")
         cmbMPAARating.Items.Add("G")
         cmbMPAARating.Items.Add("PG")

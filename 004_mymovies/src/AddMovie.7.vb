@@ -1004,7 +1004,7 @@ Partial Public Class AddMovie
                             End If
                         Else
                             If Len(strDirectorThumb) = "36" Then
-                                If System.IO.File.Exists(GetDatabasePath() & "Photos\" & strDirectorThumb & ".jpg") = False And System.IO.File.Exists(GetDatabasePath() & "Photos\" & strDirectorThumb & ".jpg") = False Then
+                                If System.IO.File.Exists(GetDatabasePath() & "Photos\" & strDirectorThumb) = False And System.IO.File.Exists(GetDatabasePath() & "Photos\" & strDirectorThumb & ".jpg") = False Then
                                     intCoverError = intCoverError + 1
                                 End If
                             End If
@@ -1035,7 +1035,7 @@ Partial Public Class AddMovie
                             End If
                         Else
                             If Len(strActorThumb) = "36" Then
-                                If System.IO.File.Exists(GetDatabasePath() & "Photos\" & strActorThumb & ".jpg") = False And System.IO.File.Exists(GetDatabasePath() & "Photos\" & strActorThumb & ".jpg") = False Then
+                                If System.IO.File.Exists(GetDatabasePath() & "Photos\" & strActorThumb) = False And System.IO.File.Exists(GetDatabasePath() & "Photos\" & strActorThumb & ".jpg") = False Then
                                     intCoverError = intCoverError + 1
                                 End If
                             End If

@@ -320,9 +320,9 @@ Partial Public Class AddMovie
                                             ' for example HEADSHOTS\First Middle Last.gif. A GIF
                                             ' is preferred over a JPG.
                                             If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".gif") Then
-                                                picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".gif")
+                                                picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtCrew & ".gif")
                                             ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".jpg") Then
-                                                picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".jpg")
+                                                picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtCrew & ".jpg")
                                             End If
                                             If Not picActor.Image Is Nothing Then
                                                 Dim NewFile As String = Guid.NewGuid.ToString
@@ -358,9 +358,9 @@ Partial Public Class AddMovie
                                                 If nvcImage = "" Then
                                                     picActor.Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".gif") Then
-                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".gif")
+                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtCrew & ".gif")
                                                     ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".jpg") Then
-                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".jpg")
+                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtCrew & ".jpg")
                                                     End If
                                                     If Not picActor.Image Is Nothing Then
                                                         Dim NewFile As String = Guid.NewGuid.ToString
@@ -411,7 +411,7 @@ Partial Public Class AddMovie
                                         ' an existing title's cover reference is cleared by the
                                         ' update below.
                                         If File.Exists(SelectImportFolder.SelectedPath & "\IMAGES\" & txtImportId & "f.jpg") Then
-                                            picCover.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\IMAGES\" & txtImportId & "f.jpg")
+                                            picCover.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/IMAGES/" & txtImportId & "f.jpg")
                                             Dim NewFile As String = Guid.NewGuid.ToString
                                             cw = picCover.Image.Width
                                             ch = picCover.Image.Height
@@ -639,9 +639,9 @@ Partial Public Class AddMovie
                                                 If nvcImage = "" Then
                                                     picActor.Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".gif") Then
-                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".gif")
+                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtActor & ".gif")
                                                     ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".jpg") Then
-                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".jpg")
+                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtActor & ".jpg")
                                                     End If
                                                     If Not picActor.Image Is Nothing Then
                                                         Dim NewFile As String = Guid.NewGuid.ToString
@@ -668,9 +668,9 @@ Partial Public Class AddMovie
                                                     movieDBReader.Close()
                                                     picActor.Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".gif") Then
-                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".gif")
+                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtActor & ".gif")
                                                     ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".jpg") Then
-                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".jpg")
+                                                        picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtActor & ".jpg")
                                                     End If
                                                     If Not picActor.Image Is Nothing Then
                                                         Dim NewFile As String = Guid.NewGuid.ToString
@@ -785,7 +785,7 @@ Partial Public Class AddMovie
                         ' The folder and extension are stripped, then a "tmb", "onl" or "out"
                         ' prefix. For example, ...\Covers\tmbABC.jpg becomes tmbABC and then ABC,
                         ' the value matched against nvcCover.
-                        Dim Test As String = Strings.Right(Path, Len(Path) - InStrRev(Path, "\", -1, CompareMethod.Binary))
+                        Dim Test As String = Strings.Right(Path, Len(Path) - InStrRev(Path, IO.Path.DirectorySeparatorChar, -1, CompareMethod.Binary))
                         Test = Strings.Left(Test, InStrRev(Test, ".", -1, CompareMethod.Binary) - 1)
                         If Strings.Left(Test, 3) = "tmb" Or Strings.Left(Test, 3) = "onl" Or Strings.Left(Test, 3) = "out" Then
                             Test = Strings.Right(Test, Len(Test) - 3)

@@ -8,6 +8,8 @@ Public Class FileImport
     End Sub
 
     Private Sub FileImport_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' A file chosen in an earlier dialog is not imported again.
+        strImportFile = Nothing
         SetLocalizationStrings()
         ' Each button carries a DialogResult, so clicking either one closes the dialog; Enter and
         ' Esc press them.
@@ -27,8 +29,7 @@ Public Class FileImport
 
     Private Sub btnSelectFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectFile.Click
         If dlgOpenFile.ShowDialog(Me) = DialogResult.OK Then
-            ' Shared, so the last chosen path stays readable after the dialog closes and across
-            ' instances.
+            ' Shared, so the chosen path stays readable after the dialog closes.
             strImportFile = dlgOpenFile.FileName
             Dim sr As New IO.StreamReader(strImportFile)
             Dim sValue As String = Nothing
