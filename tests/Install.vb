@@ -11,7 +11,7 @@ Public Module Install
     Public ReadOnly DatabasePath As String = Root & "database/"
     Public ReadOnly Repository As String = FindRepository()
     Private bolDone As Boolean = False
-    Private objServer As Process
+    Private lstServers As New List(Of Process)
 
     Private Function FindRepository() As String
         Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory
@@ -33,27 +33,28 @@ Public Module Install
         ' Mono's file dialog starts on the desktop folder, which a new machine may lack.
         IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         RunStart()
-        StartWebSite()
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & StartWebSite(Repository & "stubs/WebSite/bin/Debug/net48/WebSite.exe"))
         bolDone = True
     End Sub
 
     ''' <summary>
-    ''' The stand-in web site on a free port, as the programs' proxy.
+    ''' A stand-in web site on a free port; it stops when this process ends and its standard
+    ''' input closes.
     ''' </summary>
-    Private Sub StartWebSite()
+    Public Function StartWebSite(ByVal strProgram As String) As Integer
         Dim objPort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         objPort.Start()
         Dim intPort As Integer = CType(objPort.LocalEndpoint, Net.IPEndPoint).Port
         objPort.Stop()
-        Dim objStart As New ProcessStartInfo("mono", """" & Repository & "stubs/WebSite/bin/Debug/net48/WebSite.exe"" " & intPort & " stdin")
+        Dim objStart As New ProcessStartInfo("mono", """" & strProgram & """ " & intPort & " stdin")
         objStart.UseShellExecute = False
         objStart.RedirectStandardOutput = True
         objStart.RedirectStandardInput = True
-        ' The site stops when this process ends and its standard input closes.
-        objServer = Process.Start(objStart)
+        Dim objServer As Process = Process.Start(objStart)
         objServer.StandardOutput.ReadLine()
-        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & intPort)
-    End Sub
+        lstServers.Add(objServer)
+        Return intPort
+    End Function
 
     Private Sub RunStart()
         Dim objStart As New ProcessStartInfo("bash", """" & Repository & "004_mymovies/start.sh"" --install-only")
