@@ -21,6 +21,8 @@ cp "$build"/*.exe "$build"/*.dll "$build"/mymovies.exe.config "$install"
 cp "$here/../002_renvivan/src/bin/Debug/net48/renvivan.dll" "$install/Modules/"
 cp "$here"/src/Localization/*.xml "$install/Localization/"
 cp "$here"/src/Images/*.png "$install/Images/"
+mkdir -p "$install/ListViews"
+cp "$here"/src/ListViews/*.xml "$install/ListViews/"
 [ -f "$database/mymovies.mdb" ] || sqlite3 "$database/mymovies.mdb" < "$here/src/mymovies.sql"
 
 registry="${MONO_REGISTRY_PATH:-/etc/mono/registry}/LocalMachine/software/my movies"

@@ -267,8 +267,9 @@ Partial Public Class collection
 
         OleDbCnRS.Close()
 
-        ' Drops the trailing "|" separator. At least one entry is needed: with zero matches or an
-        ' unmatched search mode the length is -1, and Mid then throws.
+        ' Drops the trailing "|" separator. With zero matches or an unmatched search mode the list
+        ' is empty.
+        If strFocusList = "" Then Return ""
         Return Mid(strFocusList, 1, Len(strFocusList) - 1)
 
     End Function

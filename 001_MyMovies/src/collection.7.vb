@@ -497,6 +497,27 @@ Partial Public Class collection
 #Region "Add Title"
 
     ''' <summary>
+    ''' Starts adding the provider's title to the collection on a worker thread, online with its
+    ''' folder or offline with its disc number; AddTitleProcessDescription, AddTitleFinished and
+    ''' AddTitleFailed follow it. A provider that isn't loaded fails at once.
+    ''' </summary>
+    Public Sub AddTitle(ByVal strDataProviderName As String, ByVal strIdentifier As String, ByVal bolOnline As Boolean, ByVal strFolder As String, ByVal intDiscNumber As Integer)
+        If hshDataProviders.Count = 0 Then LoadDataProviders()
+        objAddThreadArguments = New AddTitleThreadArguments
+        objAddThreadArguments.objDataProvider = hshDataProviders.Item(strDataProviderName)
+        objAddThreadArguments.strIdentifier = strIdentifier
+        objAddThreadArguments.bolOnline = bolOnline
+        objAddThreadArguments.strFolder = strFolder
+        objAddThreadArguments.intDiscNumber = intDiscNumber
+        If objAddThreadArguments.objDataProvider Is Nothing Then
+            objAddThreadArguments.bolFinished = True
+            objAddThreadArguments.bolFailed = True
+        Else
+            Call New System.Threading.Thread(AddressOf objAddThreadArguments.Start).Start()
+        End If
+    End Sub
+
+    ''' <summary>
     ''' These accessors, like the Update ones below, throw if the thread arguments object has not
     ''' been set.
     ''' </summary>
@@ -521,6 +542,25 @@ Partial Public Class collection
 #End Region
 
 #Region "Update Title"
+
+    ''' <summary>
+    ''' Starts updating title intTitleId from the provider's title on a worker thread;
+    ''' UpdateTitleProcessDescription, UpdateTitleFinished and UpdateTitleFailed follow it. A
+    ''' provider that isn't loaded fails at once.
+    ''' </summary>
+    Public Sub UpdateTitle(ByVal strDataProviderName As String, ByVal strIdentifier As String, ByVal intTitleId As Integer)
+        If hshDataProviders.Count = 0 Then LoadDataProviders()
+        objUpdateThreadArguments = New UpdateTitleThreadArguments
+        objUpdateThreadArguments.objDataProvider = hshDataProviders.Item(strDataProviderName)
+        objUpdateThreadArguments.strIdentifier = strIdentifier
+        objUpdateThreadArguments.intTitleId = intTitleId
+        If objUpdateThreadArguments.objDataProvider Is Nothing Then
+            objUpdateThreadArguments.bolFinished = True
+            objUpdateThreadArguments.bolFailed = True
+        Else
+            Call New System.Threading.Thread(AddressOf objUpdateThreadArguments.Start).Start()
+        End If
+    End Sub
 
     Public Function UpdateTitleProcessDescription() As String
 

@@ -61,6 +61,9 @@ Partial Public Class collection
                 strProcessDescription = collection.LocalizationStringShared(10468) & objDataProvider.CurrentProcessDescription
 				Thread.Sleep(100)
 			Loop
+            ' The provider reports completion just before RetrieveTitle returns, so the loader is
+            ' waited for until it has stored the result.
+            oThread.Join()
             strProcessDescription = collection.LocalizationStringShared(10468) & objDataProvider.CurrentProcessDescription
 
             Dim xmlNode As XmlNode, xmlNodes As XmlNodeList, xmlChildNode As XmlNode

@@ -74,6 +74,9 @@ Partial Public Class collection
                 strProcessDescription = LocalizationStringShared(10468, "") & objDataProvider.CurrentProcessDescription
                 Thread.Sleep(100)
             End While
+            ' The provider reports completion just before RetrieveTitle returns, so the loader is
+            ' waited for until it has stored the result.
+            LoadThread.Join()
 
             ' Copied once more after the loop so the provider's last progress text is shown.
             strProcessDescription = LocalizationStringShared(10468, "") & objDataProvider.CurrentProcessDescription

@@ -1,0 +1,131 @@
+''' <summary>
+''' 001's collection as the Media Center pages call it, on the installed layout.
+''' </summary>
+Public Class CollectionJobs : Inherits InstalledTest
+
+    ''' <summary>
+    ''' Polls a worker of the collection to its end, as the pages do.
+    ''' </summary>
+    Private Shared Function Poll(ByVal Finished As Func(Of Boolean)) As Boolean
+        Dim datTimeout As Date = Now.AddSeconds(60)
+        Do Until Finished() OrElse Now > datTimeout
+            Threading.Thread.Sleep(100)
+        Loop
+        Return Finished()
+    End Function
+
+    <Fact>
+    Public Sub AddingAndUpdatingATitleRunOnTheWorkers()
+        FreshDatabase()
+        Dim objCollection As New MyMovies.collection
+        Assert.Equal("DVD-venner.dk", objCollection.GetDataProviderNames())
+
+        objCollection.AddTitle("DVD-venner.dk", "1002", True, "/films/Aliens", 0)
+        Assert.True(Poll(AddressOf objCollection.AddTitleFinished))
+        Assert.False(objCollection.AddTitleFailed())
+        Assert.Equal("Aliens - Rumvæsnerne vender tilbage|Aliens|/films/Aliens|-1|137|R|James Cameron", Sql("SELECT nvcLocalTitle || '|' || nvcOriginalTitle || '|' || nvcFolder || '|' || bitOnline || '|' || intRuntime || '|' || tblCertifications.nvcName || '|' || tblDirectors.nvcName FROM tblTitles, tblCertifications, tblDirectors WHERE tblCertifications.intId = intCertification AND tblDirectors.intId = intDirector"))
+        Assert.Equal(2L, CLng(Sql("SELECT COUNT(*) FROM tblTitleActor")))
+        Dim strCover As String = Sql("SELECT nvcCover FROM tblTitles")
+        Assert.Equal(4, IO.Directory.GetFiles(DatabasePath & "Covers", "*" & strCover & "*").Length)
+
+        objCollection.AddTitle("DVD-venner.dk", "1003", False, "", 7)
+        Assert.True(Poll(AddressOf objCollection.AddTitleFinished))
+        Assert.Equal("0|7", Sql("SELECT bitOnline || '|' || intOfflineNumber FROM tblTitles WHERE nvcLocalTitle = 'Blade Runner'"))
+
+        Sql("UPDATE tblTitles SET nvcOriginalTitle = 'x', intRuntime = 0 WHERE nvcLocalTitle LIKE 'Aliens%'")
+        objCollection.UpdateTitle("DVD-venner.dk", "1002", CInt(Sql("SELECT intId FROM tblTitles WHERE nvcLocalTitle LIKE 'Aliens%'")))
+        Assert.True(Poll(AddressOf objCollection.UpdateTitleFinished))
+        Assert.False(objCollection.UpdateTitleFailed())
+        Assert.Equal("Aliens|137", Sql("SELECT nvcOriginalTitle || '|' || intRuntime FROM tblTitles WHERE nvcLocalTitle LIKE 'Aliens%'"))
+
+        objCollection.AddTitle("No such provider", "1002", True, "", 0)
+        Assert.True(objCollection.AddTitleFinished() And objCollection.AddTitleFailed())
+    End Sub
+
+    ''' <summary>
+    ''' Two titles with every column filled, as the programs add them.
+    ''' </summary>
+    Private Shared Sub TwoTitles()
+        Const Title As String = "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcTagLine, nvcDirector, intDirector, intProductionYear, intCertification, nvcCertificationCause, bitOnline, bitWatched, nvcCover, intCoverWidth, intCoverHeight, nvcFolder, intOfflineNumber, intRating, intRuntime, nvcTrailerUrl, nvcDataProvider, nvcDataProviderId) VALUES "
+        FreshDatabase("INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography) VALUES ('Ridley Scott', '', 0, 0, '')", _
+                      "INSERT INTO tblActors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography) VALUES ('Sigourney Weaver', '', 0, 0, '')", _
+                      Title & "('Alien', 'Alien', 'In space.', '', 'Ridley Scott', 1, 1979, 5, '', -1, 0, '', 0, 0, '/films/Alien', 0, 8, 117, '', '', '')", _
+                      Title & "('Blade Runner', 'Blade Runner', 'In LA.', '', 'Ridley Scott', 1, 1982, 3, '', 0, 0, '', 0, 0, '', 4, 6, 117, '', '', '')", _
+                      "INSERT INTO tblTitleActor (intTitle, intActor, nvcCharacter) VALUES (1, 1, 'Ripley')", _
+                      "INSERT INTO tblTitleActor (intTitle, intActor, nvcCharacter) VALUES (2, 1, 'Zhora')", _
+                      "INSERT INTO tblTitleGenre (intTitle, intGenre) VALUES (1, 22)", _
+                      "INSERT INTO tblFilters (nvcName, intOnline, intWatched, intLentOut, intMinProductionYear, intMaxProductionYear, intMinRuntime, intMaxRuntime, intMinRating, intMaxRating, intMinCertification, intMaxCertification) VALUES ('Old', 0, 0, 0, 1900, 1980, 0, 0, 0, 0, 0, 0)")
+    End Sub
+
+    <Fact>
+    Public Sub EveryViewModeBuildsItsFocusTable()
+        TwoTitles()
+        Dim objCollection As New MyMovies.collection
+        For Each astrView() As String In {New String() {"Titles", "", "", "nvcLocalTitle", "Alien"}, _
+                                         New String() {"Titles", "Actor", "1", "nvcLocalTitle", "Alien"}, _
+                                         New String() {"Titles", "Director", "1", "nvcLocalTitle", "Blade&nbsp;Runner"}, _
+                                         New String() {"Titles", "Genre", "22", "nvcLocalTitle", "Alien"}, _
+                                         New String() {"Titles", "Year", "1982", "nvcLocalTitle", "Blade&nbsp;Runner"}, _
+                                         New String() {"DirectorAndActors", "Title", "1", "nvcName", "Sigourney&nbsp;Weaver"}, _
+                                         New String() {"Actors", "", "", "nvcName", "Sigourney&nbsp;Weaver"}, _
+                                         New String() {"Directors", "", "", "nvcName", "Ridley&nbsp;Scott"}, _
+                                         New String() {"TopActors", "", "", "nvcName", "Sigourney&nbsp;Weaver"}, _
+                                         New String() {"TopDirectors", "", "", "nvcName", "Ridley&nbsp;Scott"}, _
+                                         New String() {"Genres", "", "", "tblGenres.nvcName", "Science&#8209;Fiction"}, _
+                                         New String() {"Years", "", "", "intID", "1979"}, _
+                                         New String() {"Filters", "", "", "nvcName", "Old"}}
+            Dim strItems As String = objCollection.GetFocusTable(astrView(0), astrView(0), astrView(3), "ASC", astrView(1), astrView(2), 4, 0, bolRestricted:=False)
+            Assert.True(strItems.StartsWith("new Array("), String.Join(" ", astrView))
+            Assert.Contains(astrView(4), objCollection.GetFocusTableHTML())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SearchingTheCollectionListsMatchesOrNothing()
+        TwoTitles()
+        Dim objCollection As New MyMovies.collection
+        Assert.Equal(1, objCollection.GetSearchCollectionItems("Titles", "blade", False))
+        Assert.Contains("'Blade Runner'", objCollection.GetFocusSearchTable("Titles", "blade", False))
+        Assert.Contains("Blade&nbsp;Runner", objCollection.GetFocusSearchTableHTML())
+        Assert.Equal("", objCollection.GetFocusSearchTable("Titles", "casablanca", False))
+    End Sub
+
+    <Fact>
+    Public Sub LocalizationConfigurationAndRestrictions()
+        TwoTitles()
+        Dim objCollection As New MyMovies.collection
+        Assert.Equal("Add title", objCollection.LocalizationString(10022))
+        Assert.Equal("Title added.", MyMovies.collection.LocalizationStringShared(10464))
+        Assert.Equal("Science-Fiction", objCollection.LocalizationGenreString("Science-Fiction"))
+        Assert.Equal("'English'", objCollection.GetLanguageNames())
+        Assert.Equal("'en'", objCollection.GetLanguageIds())
+        Assert.Equal("2.50", objCollection.GetVersion())
+
+        objCollection.SetConfiguration("TrailerQuality", "300")
+        Assert.Equal("300", objCollection.GetTrailerQuality())
+        objCollection.SetConfiguration("TrailerQuality", "56")
+
+        ' A restriction of PG-13 (sort 3) allows Blade Runner (PG-13) and not Alien (R); the pages'
+        ' own scale puts PG-13 at 4.
+        objCollection.SetRestriction("*", "PG-13")
+        Assert.Equal("PG-13", objCollection.GetRestriction("*"))
+        Assert.Equal("3", objCollection.GetMaxRestriction())
+        Assert.True(objCollection.ParentalTitleAllowed(2, False, 4))
+        Assert.False(objCollection.ParentalTitleAllowed(1, False, 4))
+        objCollection.SetRestriction("*", "")
+    End Sub
+
+    <Fact>
+    Public Sub RemoveTitleDeletesTheRowAndItsCovers()
+        TwoTitles()
+        For Each strPrefix As String In New String() {"", "tmb", "onl", "out"}
+            IO.File.WriteAllText(DatabasePath & "Covers/" & strPrefix & "c0ver.jpg", "")
+        Next
+        Sql("UPDATE tblTitles SET nvcCover = 'c0ver' WHERE intId = 1")
+        Dim objCollection As New MyMovies.collection
+        Assert.True(objCollection.RemoveTitle(1, False))
+        Assert.Equal("Blade Runner", Sql("SELECT group_concat(nvcLocalTitle) FROM tblTitles"))
+        Assert.Empty(IO.Directory.GetFiles(DatabasePath & "Covers", "*c0ver.jpg"))
+    End Sub
+
+End Class
