@@ -439,7 +439,10 @@ Partial Public Class AddMovie
             Dim encResponse As Encoding = Encoding.GetEncoding("utf-8")
             Dim recResponse As New StreamReader(stmResponse, encResponse)
             If Not objWebResponse Is Nothing Then
-                Return recResponse.ReadToEnd()
+                ' Closed once read, so that its connection is free for the next request.
+                Using objWebResponse
+                    Return recResponse.ReadToEnd()
+                End Using
             Else
                 Throw New Exception("Could not load data from URL: " & strUrl)
             End If
