@@ -116,6 +116,44 @@ Public Class CollectionJobs : Inherits InstalledTest
     End Sub
 
     <Fact>
+    Public Sub LoadTitleFillsTheItemAndTheWatchedStatusIsStored()
+        TwoTitles()
+        Dim objCollection As New MyMovies.collection
+        objCollection.SetTitleWatchedStatus(1, 1)
+        objCollection.LoadTitle(1)
+        Assert.Equal("Alien|In space.|Ridley Scott|1979|8|117|R|/films/Alien", String.Join("|", objCollection.ItemTitle(), objCollection.ItemDescription(), objCollection.ItemDirector(), objCollection.ItemYear(), objCollection.ItemRating(), objCollection.ItemRuntime(), objCollection.ItemMPAARating(), objCollection.ItemFolder()))
+        Assert.True(objCollection.ItemOnline())
+        Assert.True(objCollection.ItemWatched())
+        Assert.Equal("it\'s \(a\)\n", objCollection.EscapeJavaScript("it's (a)" & vbCrLf))
+    End Sub
+
+    <Fact>
+    Public Sub TheProvidersSearchAndTitleReachThePages()
+        FreshDatabase()
+        Dim objCollection As New MyMovies.collection
+        Assert.Contains("Aliens&nbsp;", objCollection.GetDataProviderSearchTable("Titles", "DVD-venner.dk", "alien", 0) & objCollection.GetFocusSearchTableHTML() & objCollection.GetFocusTableHTML())
+        Dim xmlTitle As New XmlDocument
+        xmlTitle.LoadXml(objCollection.GetDataProviderTitle("DVD-venner.dk", "1003"))
+        Assert.Equal("Blade Runner", xmlTitle.SelectSingleNode("/Title/Title").InnerText)
+        Assert.Null(objCollection.GetDataProviderTitle("No such provider", "1003"))
+    End Sub
+
+    <Fact>
+    Public Sub StartMenuShortcutsKeepTheThreeNewest()
+        FreshDatabase()
+        Dim objCollection As New MyMovies.collection
+        For intTitle As Integer = 1 To 3
+            Assert.Equal("", objCollection.GetUnregistrerShortcuts(intTitle, "guid" & intTitle))
+        Next
+        ' A fourth pushes out the oldest; opening one of the three again moves it to the front
+        ' under its new shortcut, and its old one is to be unregistered.
+        Assert.Equal("guid1", objCollection.GetUnregistrerShortcuts(4, "guid4"))
+        Assert.Equal("guid2", objCollection.GetUnregistrerShortcuts(2, "guid2b"))
+        Assert.Equal("guid3", objCollection.GetUnregistrerShortcuts(5, "guid5"))
+        Assert.Equal("5|2|4", Sql("SELECT group_concat(intTitle, '|') FROM (SELECT intTitle FROM tblStartMenu ORDER BY intPosition)"))
+    End Sub
+
+    <Fact>
     Public Sub RemoveTitleDeletesTheRowAndItsCovers()
         TwoTitles()
         For Each strPrefix As String In New String() {"", "tmb", "onl", "out"}
