@@ -12,4 +12,44 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal(-1, objCollection.IsValidDVD("/"))
     End Sub
 
+    Private Shared Sub Touch(ByVal strFile As String)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
+        IO.File.WriteAllText(strFile, "")
+    End Sub
+
+    <Fact>
+    Public Sub PlaybackFindsTheFirstVideoOfATitlesFolder()
+        ' The file types as Windows registers them.
+        Using regAvi As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".avi")
+            regAvi.SetValue("PerceivedType", "video")
+        End Using
+        Dim strFilms As String = Root & "playback/"
+        If IO.Directory.Exists(strFilms) Then IO.Directory.Delete(strFilms, True)
+        Touch(strFilms & "Alien/VIDEO_TS/VIDEO_TS.IFO")
+        Touch(strFilms & "Blade Runner/part1.avi")
+        Touch(strFilms & "Blade Runner/part2.avi")
+        Touch(strFilms & "Casablanca/film.iso")
+        Touch(strFilms & "Notes/readme.txt")
+        FreshDatabase()
+        For Each strFolder As String In New String() {"Alien", "Blade Runner", "Casablanca", "Notes", "Gone"}
+            Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcFolder) VALUES ('" & strFolder & "', '" & strFilms & strFolder & "')")
+        Next
+        Dim objCollection As New MyMovies.collection
+        Assert.Equal("Video", objCollection.GetPerceivedType(".avi"))
+        Assert.Equal("None", objCollection.GetPerceivedType(".txt"))
+
+        ' A PC plays the DVD folder, a playlist of the videos, a disc image.
+        Assert.Equal(strFilms & "Alien\VIDEO_TS\VIDEO_TS.IFO", objCollection.GetFirstCompatibleVideo(1, False, True, False))
+        Assert.Equal(strFilms & "Blade Runner\mymovies.wpl", objCollection.GetFirstCompatibleVideo(2, False, True, False))
+        Assert.Contains("part2.avi", IO.File.ReadAllText(strFilms & "Blade Runner/mymovies.wpl"))
+        Assert.Equal(strFilms & "Casablanca/film.iso", objCollection.GetFirstCompatibleVideo(3, False, True, False))
+        Assert.Equal("", objCollection.GetFirstCompatibleVideo(4, False, True, False))
+        Assert.StartsWith("-2|", objCollection.GetFirstCompatibleVideo(5, False, True, False))
+        Assert.Equal("-5", objCollection.GetFirstCompatibleVideo(99, False, True, False))
+
+        ' An Xbox 360 extender gets the playlist written anew; another extender the first video.
+        Assert.Equal(strFilms & "Blade Runner\mymovies.wpl", objCollection.GetFirstCompatibleVideo(2, True, False, True))
+        Assert.Equal(strFilms & "Blade Runner/part1.avi", objCollection.GetFirstCompatibleVideo(2, True, False, False))
+    End Sub
+
 End Class
