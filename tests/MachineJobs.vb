@@ -12,6 +12,35 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal(-1, objCollection.IsValidDVD("/"))
     End Sub
 
+    <Fact>
+    Public Sub HandlersAndTheStartMenuLinkAreRegisteredInMediaCentersKeys()
+        ' The keys that Media Center's installation leaves.
+        Const MediaCenter As String = "Software\Microsoft\Windows\CurrentVersion\Media Center"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(MediaCenter & "\Extensibility").Close()
+        Dim objCollection As New MyMovies.collection
+
+        objCollection.RegisterCopy()
+        Assert.True(objCollection.CheckCopy())
+        objCollection.UnregisterCopy()
+        Assert.False(objCollection.CheckCopy())
+
+        objCollection.RegisterPlayback()
+        Using regHandler As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(MediaCenter & "\AutoPlayHandlers\Handlers\MyMovies")
+            Assert.Equal("Play with My Movies", regHandler.GetValue("Action"))
+            Assert.Equal(InstallPath & "mymovies.mcl", regHandler.GetValue("InvokeMCL"))
+        End Using
+        Using regEvent As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(MediaCenter & "\AutoPlayHandlers\EventHandlers\PlayDVDMovieOnArrival")
+            Assert.Contains("MyMovies", regEvent.GetValueNames())
+        End Using
+        objCollection.UnregisterPlayback()
+        Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(MediaCenter & "\AutoPlayHandlers\Handlers\MyMovies"))
+
+        objCollection.RegisterStartMenuLink()
+        Assert.True(objCollection.CheckStartMenuLink())
+        objCollection.UnregisterStartMenuLink()
+        Assert.False(objCollection.CheckStartMenuLink())
+    End Sub
+
     Private Shared Sub Touch(ByVal strFile As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
         IO.File.WriteAllText(strFile, "")
