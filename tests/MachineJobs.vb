@@ -41,6 +41,27 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.False(objCollection.CheckStartMenuLink())
     End Sub
 
+    <Fact>
+    Public Sub DiscImagesAreMountedWithTheVirtualDriveProgram()
+        Dim objCollection As New MyMovies.collection
+        Dim strLog As String = Root & "stub.log"
+        IO.File.Delete(strLog)
+        Environment.SetEnvironmentVariable("STUB_LOG", strLog)
+        objCollection.SetConfiguration("D-Tools", Repository & "stubs/Players/daemon.sh")
+        Assert.Equal("", objCollection.MountISOFile(Root & "films/Alien.iso"))
+        Dim datWait As Date = Now.AddSeconds(10)
+        Do While Now < datWait AndAlso (Not IO.File.Exists(strLog) OrElse IO.File.ReadAllLines(strLog).Length < 2)
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal(New String() {"daemon -unmount 0", "daemon -mount 0," & Root & "films/Alien.iso"}, IO.File.ReadAllLines(strLog))
+
+        objCollection.SetConfiguration("D-Tools", Root & "no-such-program")
+        Assert.Equal("The disc image program is not configured.", objCollection.MountISOFile(Root & "films/Alien.iso"))
+        objCollection.SetConfiguration("D-Tools", "")
+        ' A player that isn't there is reported the same way.
+        Assert.Equal("The external player is not configured.", objCollection.StartExternalPlayer(Root & "films/Alien.avi"))
+    End Sub
+
     Private Shared Sub Touch(ByVal strFile As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
         IO.File.WriteAllText(strFile, "")
