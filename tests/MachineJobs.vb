@@ -62,6 +62,76 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal("The external player is not configured.", objCollection.StartExternalPlayer(Root & "films/Alien.avi"))
     End Sub
 
+    <Fact>
+    Public Sub ADiscIsCopiedWithItsProgress()
+        Dim strDisc As String = Root & "disc"
+        Dim strTarget As String = Root & "copies/Alien"
+        For Each strFolder As String In New String() {strDisc, Root & "copies"}
+            If IO.Directory.Exists(strFolder) Then IO.Directory.Delete(strFolder, True)
+        Next
+        IO.Directory.CreateDirectory(strDisc & "/VIDEO_TS")
+        IO.File.WriteAllBytes(strDisc & "/VIDEO_TS/VIDEO_TS.IFO", New Byte(9999) {})
+        IO.File.WriteAllBytes(strDisc & "/VIDEO_TS/VTS_01_1.VOB", New Byte(99999) {})
+        Dim objCollection As New MyMovies.collection
+        ' The disc in the drive is not a compact disc here.
+        Assert.Equal(-1, objCollection.IsCopyAllowed(strDisc, strTarget))
+        Assert.True(objCollection.CreateTargetFolder(strTarget))
+
+        objCollection.Copy(strDisc, strTarget)
+        Dim datWait As Date = Now.AddSeconds(20)
+        Do Until objCollection.IsFinished() OrElse Now > datWait
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.False(objCollection.IsFailed())
+        Assert.Equal(100, objCollection.ProgressPercentage())
+        Assert.Equal(100000, New IO.FileInfo(strTarget & "/VIDEO_TS/VTS_01_1.VOB").Length)
+        Assert.Equal(10000, New IO.FileInfo(strTarget & "/VIDEO_TS/VIDEO_TS.IFO").Length)
+    End Sub
+
+    <Fact>
+    Public Sub CopyTargetsComeFromTheMachineConfigurationAndTheDrives()
+        Dim objCollection As New MyMovies.collection
+        objCollection.SetMachineConfigurationString("FolderCount", "1", "MediaFolders\DVDCopy")
+        objCollection.SetMachineConfigurationString("Folder0", Root & "copies", "MediaFolders\DVDCopy")
+        objCollection.SetMachineConfigurationString("DVDCopySource-DriveRoots", "1")
+        Assert.Equal("1", objCollection.GetMachineConfigurationString("DVDCopySource-DriveRoots"))
+        ' The root file system is this machine's one local disk.
+        Assert.Equal(Root & "copies|/\", objCollection.CopyFolders())
+        Assert.Equal("/\", objCollection.SubDirectories(""))
+        objCollection.SetMachineConfigurationString("DVDCopySource-DriveRoots", "0")
+        Assert.Equal(Root & "copies", objCollection.CopyFolders())
+    End Sub
+
+    <Fact>
+    Public Sub MediaCenterSettingsAndDevicesAreReadFromTheRegistry()
+        ' Mono keeps HKEY_CURRENT_USER in the user's own folder, outside the tests' registry.
+        Const Settings As String = "Software\Microsoft\Windows\CurrentVersion\Media Center\Settings\MCE.PerUserSettings"
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Settings, False)
+        Dim objCollection As New MyMovies.collection
+        ' Without Media Center's settings: sounds on, not on top, no extender, no TheaterTek.
+        Assert.Equal("True", objCollection.ButtonSoundsEnabled())
+        Assert.Equal("False", objCollection.AlwaysOnTopEnabled())
+        Assert.Equal("", objCollection.GetExtenderDevices())
+        Assert.Null(objCollection.GetTheaterTekInstallPath())
+
+        Using regSettings As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Settings)
+            regSettings.SetValue("soundEffectsEnabled", "0")
+            regSettings.SetValue("enableAlwaysOnTop", "1")
+        End Using
+        Using regDevice As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\MediaCenterPeripheral\DeviceTable\Xbox")
+            regDevice.SetValue("DvcFN", "Xbox 360")
+            regDevice.SetValue("DvcUserAcct", "Mcx1")
+        End Using
+        Using regCommand As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("TheaterTek.playback\shell\open\command")
+            regCommand.SetValue("", "/opt/theatertek/tt %1")
+        End Using
+        Assert.Equal("False", objCollection.ButtonSoundsEnabled())
+        Assert.Equal("True", objCollection.AlwaysOnTopEnabled())
+        Assert.Equal("new Array('Xbox 360','Mcx1')", objCollection.GetExtenderDevices())
+        Assert.Equal("/opt/theatertek/tt", objCollection.GetTheaterTekInstallPath())
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Settings, False)
+    End Sub
+
     Private Shared Sub Touch(ByVal strFile As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
         IO.File.WriteAllText(strFile, "")

@@ -657,7 +657,7 @@ Partial Public Class collection
         For Each strSourceFile In strFiles
 
             ' get only the filename
-            strFile = Right$(strSourceFile, Len(strSourceFile) - InStrRev(strSourceFile, "\"))
+            strFile = Right$(strSourceFile, Len(strSourceFile) - InStrRev(strSourceFile, IO.Path.DirectorySeparatorChar))
 
             ' This takes the text after the last backslash. For example,
             ' "D:\VIDEO_TS\VTS_01_1.VOB" (24 chars, last "\" at 12) gives "VTS_01_1.VOB".
