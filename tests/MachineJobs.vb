@@ -10,6 +10,7 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal("Local Disk", objCollection.Drive_GetType("/"))
         Assert.Equal("", objCollection.DVDDrives())
         Assert.Equal(-1, objCollection.IsValidDVD("/"))
+        Assert.Equal(New IO.DriveInfo("/").VolumeLabel, objCollection.GetVolumeName("/"))
     End Sub
 
     <Fact>
@@ -84,6 +85,9 @@ Public Class MachineJobs : Inherits InstalledTest
         Loop
         Assert.False(objCollection.IsFailed())
         Assert.Equal(100, objCollection.ProgressPercentage())
+        Assert.Equal("107 KB / 107 KB", objCollection.ProgressKiloBytes())
+        Assert.Equal("0 MB / 0 MB", objCollection.ProgressMegaBytes())
+        Assert.Equal("0:00", objCollection.TimeRemaining())
         Assert.Equal(100000, New IO.FileInfo(strTarget & "/VIDEO_TS/VTS_01_1.VOB").Length)
         Assert.Equal(10000, New IO.FileInfo(strTarget & "/VIDEO_TS/VIDEO_TS.IFO").Length)
     End Sub
