@@ -24,7 +24,7 @@ Public Class MainForm
             For i As Integer = 1 To .Count()
                 feed = .GetFeed(i)
                 Dim item As ListViewItem = Me.FeedsListView.Items.Add(feed.Title)
-                item.SubItems.Add(CStr(feed.Statistics.Count()))
+                item.SubItems.Add(CStr(feed.Statistics.ItemCount()))
                 item.Tag = feed.Url
             Next
 
@@ -88,7 +88,7 @@ Public Class MainForm
         Me.Hide()
     End Sub
 
-    Private Sub mnuFeedAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFeedAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFeedAdd.Click
 
         Dim frm As New FeedEditDialog()
 
@@ -116,7 +116,7 @@ Public Class MainForm
 
     End Sub
 
-    Private Sub FeedRemoveMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FeedRemoveMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FeedRemoveMenuItem.Click
 
         If (Me.FeedsListView.SelectedItems.Count > 0) Then
 
@@ -193,7 +193,7 @@ Public Class MainForm
             For Each itemIndex In Me.FeedsListView.SelectedItems
                 feed = Me._manager.FindFeed(itemIndex.Tag)
                 feed.StartDate = DateTime.Now.AddDays(-1)
-                feed.Statistics = New FeedStatistics()
+                feed.Statistics = New ReportData()
                 itemIndex.SubItems(1).Text = ""
             Next
 

@@ -8,7 +8,21 @@ Friend Module SystemHelper
     Friend Const DisplayRequiredFlag As Integer = &H2
     Friend Const ContinuousFlag As Integer = &H80000000
 
-    Friend Declare Auto Function SetThreadExecutionState Lib "kernel32.dll" (ByVal esFlags As Integer) As Integer
+    Private Declare Auto Function SetThreadExecutionStateNative Lib "kernel32.dll" Alias "SetThreadExecutionState" (ByVal esFlags As Integer) As Integer
+
+    ''' <summary>
+    ''' Keeps the machine and the display awake while feeds are read; where there is no kernel32
+    ''' (Mono on Linux) there is nothing to keep awake.
+    ''' </summary>
+    Friend Function SetThreadExecutionState(ByVal esFlags As Integer) As Integer
+        Try
+            Return SetThreadExecutionStateNative(esFlags)
+        Catch ex As DllNotFoundException
+            Return 0
+        Catch ex As EntryPointNotFoundException
+            Return 0
+        End Try
+    End Function
 #End Region
 
     Private mstrDataDirectory As String = ""

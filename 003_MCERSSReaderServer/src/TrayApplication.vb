@@ -64,7 +64,7 @@ Friend Module TrayApplication
     Friend Config As AppConfig = New AppConfig
 
     Private Sub UpdateDisplay(ByVal bShow As Boolean)
-        Dim oList As ItemList = New ItemList
+        Dim oList As FeedManager = New FeedManager
         If Not mbRunning Then
             mbRunning = True
             SetThreadExecutionState(ContinuousFlag Or DisplayRequiredFlag Or SystemRequiredFlag)
@@ -77,10 +77,10 @@ Friend Module TrayApplication
             moFormUpdate.Show()
             Dim strFile As String = GetDataDirectory()
             For iLoop As Integer = 1 To 3
-                If oList.LoadFromFile(strFile) Then
+                If oList.LoadFeeds(strFile) Then
                     ProcessItems(oList, bShow)
                     For iSave As Integer = 1 To 3
-                        If oList.SaveToFile(strFile) Then Exit For
+                        If oList.SaveFeedList() Then Exit For
                     Next
                     Exit For
                 End If
@@ -96,22 +96,22 @@ Friend Module TrayApplication
             moTimerRetry.Enabled = True
         End If
     End Sub
-    Private Sub ProcessItems(ByRef oList As ItemList, ByVal bShow As Boolean)
-        Dim lngCount As Long = oList.ItemCount()
+    Private Sub ProcessItems(ByRef oList As FeedManager, ByVal bShow As Boolean)
+        Dim lngCount As Long = oList.Count()
         Dim dtNow As Date
         Dim dtSpan As TimeSpan
-        Dim oEntry As ScheduleEntry
+        Dim oEntry As FeedEntry
         Dim oReport As ReportData
         Dim oNode As ReportNode
         Dim oExisting As ReportNode
         Dim dtCutoff As Date
 
         For lngIdx As Long = 1 To lngCount
-            oEntry = oList.GetItem(lngIdx)
+            oEntry = oList.GetFeed(lngIdx)
             dtNow = DateTime.Now
-            dtSpan = dtNow.Subtract(oEntry.LastRun)
-            If dtSpan.TotalMinutes >= oEntry.IntervalMinutes Or bShow Then
-                moFormUpdate.lblTitle.Text = oEntry.Name
+            dtSpan = dtNow.Subtract(oEntry.StartDate)
+            If dtSpan.TotalMinutes >= oEntry.MsgTTL Or bShow Then
+                moFormUpdate.FeedLabel.Text = oEntry.Title
                 moFormUpdate.lblItem.Text = ""
                 Application.DoEvents()
                 oReport = DocumentHelper.LoadReport(oEntry.Url)
@@ -120,22 +120,23 @@ Friend Module TrayApplication
                         oNode = oReport.GetItem(lngItem)
                         moFormUpdate.lblItem.Text = oNode.Title
                         Application.DoEvents()
-                        oExisting = oEntry.Report.FindByKey(oNode.Key)
+                        oExisting = oEntry.Statistics.FindByKey(oNode.Key)
                         If Not IsNothing(oExisting) Then
                             oNode.MergeFrom(oExisting)
                         Else
-                            oEntry.Report.Add(oNode)
+                            oEntry.Statistics.Add(oNode)
                         End If
                     Next
-                    oEntry.LastRun = dtNow
+                    oEntry.StartDate = dtNow
                 End If
-                oEntry.Report.Sort()
-                dtCutoff = dtNow.AddDays(-oEntry.KeepDays)
-                oEntry.Report.RemoveBefore(dtCutoff)
-                oEntry.Report.TrimTo(CInt(oEntry.MaxItems))
+                oEntry.Statistics.Sort()
+                dtCutoff = dtNow.AddDays(-oEntry.MsgLifeTime)
+                ' A lifetime of 0 keeps the articles.
+                If oEntry.MsgLifeTime > 0 Then oEntry.Statistics.RemoveBefore(dtCutoff)
+                oEntry.Statistics.TrimTo(CInt(oEntry.MaxItems))
             End If
         Next
-        moFormUpdate.lblTitle.Text = ""
+        moFormUpdate.FeedLabel.Text = ""
         moFormUpdate.lblItem.Text = ""
         Application.DoEvents()
     End Sub
