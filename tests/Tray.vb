@@ -101,4 +101,52 @@ Public Class Tray : Inherits InstalledTest
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheSettingsWindowEditsClearsAndRemovesFeedsAndSavesTheProxy()
+        IO.Directory.CreateDirectory(Root & "rss")
+        Dim oList As New FeedManager
+        oList.LoadFeeds(strData)
+        Do While oList.Count() > 0
+            oList.RemoveFeed(oList.GetFeed(1).Url)
+        Loop
+        Dim oFeed As FeedEntry = Feed("Old", Root & "rss/old.xml", "<rss><channel><item><title>A</title></item></channel></rss>")
+        oFeed.Statistics.Add(New ReportNode With {.Title = "A", .Key = "A"})
+        oList.AddFeed(oFeed)
+        oList.AddFeed(Feed("Gone", Root & "rss/gone.xml", "<rss/>"))
+        oList.SaveFeedList()
+
+        Using frm As New MainForm
+            frm.Show()
+            Pump()
+            Dim lvwFeeds As ListView = GetPrivate(frm, "FeedsListView")
+            lvwFeeds.Items(0).Selected = True
+            Answering(Sub() CallPrivate(frm, "mnuFeedEdit_Click", Nothing, EventArgs.Empty), answer:=Sub(f)
+                                                                                                   Dim dlg As FeedEditDialog = f
+                                                                                                   dlg.Title = "New"
+                                                                                                   dlg.MsgTTL = 30
+                                                                                                   dlg.AcceptButton.PerformClick()
+                                                                                               End Sub)
+            CallPrivate(frm, "mnuFeedClear_Click", Nothing, EventArgs.Empty)
+            lvwFeeds.Items(0).Selected = False
+            lvwFeeds.Items(1).Selected = True
+            CallPrivate(frm, "FeedRemoveMenuItem_Click", Nothing, EventArgs.Empty)
+            CallPrivate(frm, "SaveMenuItem_Click", Nothing, EventArgs.Empty)
+
+            ' The proxy settings are saved with OK.
+            Answering(Sub() CallPrivate(frm, "SettingsMenuItem_Click", Nothing, EventArgs.Empty), answer:=Sub(f)
+                                                                                                        f.Controls.OfType(Of CheckBox).First().Checked = True
+                                                                                                        f.Controls.OfType(Of TextBox).First().Text = "proxy.example"
+                                                                                                        f.AcceptButton.PerformClick()
+                                                                                                    End Sub)
+        End Using
+        Dim oStored As FeedManager = Stored()
+        Assert.Equal(1, oStored.Count())
+        Assert.Equal("New|30|0", oStored.GetFeed(1).Title & "|" & oStored.GetFeed(1).MsgTTL & "|" & oStored.GetFeed(1).Statistics.ItemCount())
+        Dim oConfig As New AppConfig
+        oConfig.Load()
+        Assert.True(oConfig.UseProxy)
+        Assert.Equal("proxy.example", oConfig.ProxyServer)
+        IO.File.Delete(strData & "/settings.xml")
+    End Sub
+
 End Class
