@@ -8,7 +8,6 @@ Imports Mono.Data.Sqlite
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
-        Implements IDisposable
 
         Friend ReadOnly objSqlite As SqliteConnection
 
@@ -41,14 +40,9 @@ Namespace Global.System.Data.OleDb
             Return cmd
         End Function
 
-        Public Sub Dispose() Implements IDisposable.Dispose
-            objSqlite.Dispose()
-        End Sub
-
     End Class
 
     Public Class OleDbCommand
-        Implements IDisposable
 
         Public Property CommandText As String = ""
         Public Property Connection As OleDbConnection
@@ -92,9 +86,6 @@ Namespace Global.System.Data.OleDb
                 objReader.Close()
             End Try
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
 
     End Class
 
