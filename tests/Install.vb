@@ -11,6 +11,9 @@ Public Module Install
     Public ReadOnly DatabasePath As String = Root & "database/"
     Public ReadOnly Repository As String = FindRepository()
     Private bolDone As Boolean = False
+    ''' <summary>
+    ''' The stand-in sites started, held so that their standard input stays open while the tests run.
+    ''' </summary>
     Private lstServers As New List(Of Process)
 
     Private Function FindRepository() As String
