@@ -32,14 +32,21 @@ Public Class Tray : Inherits InstalledTest
         Return oList
     End Function
 
-    <Fact>
-    Public Sub DueFeedsAreReadIntoTheStoredListAndAFeedThatFailsKeepsItsArticles()
-        IO.Directory.CreateDirectory(Root & "rss")
-        Dim oList As New FeedManager
-        oList.LoadFeeds(strData)
+    ''' <summary>
+    ''' The stored list with every feed taken out, not yet saved.
+    ''' </summary>
+    Private Shared Function EmptyList() As FeedManager
+        Dim oList As FeedManager = Stored()
         Do While oList.Count() > 0
             oList.RemoveFeed(oList.GetFeed(1).Url)
         Loop
+        Return oList
+    End Function
+
+    <Fact>
+    Public Sub DueFeedsAreReadIntoTheStoredListAndAFeedThatFailsKeepsItsArticles()
+        IO.Directory.CreateDirectory(Root & "rss")
+        Dim oList As FeedManager = EmptyList()
         oList.AddFeed(Feed("News", Root & "rss/news.xml", "<rss version=""2.0""><channel><title>News</title>" & _
             "<item><title>One</title><guid>n1</guid><pubDate>Mon, 14 Dec 2026 10:00:00 GMT</pubDate></item>" & _
             "<item><title>Two</title><link>http://news.example/2</link><pubDate>Tue, 15 Dec 2026 10:00:00 GMT</pubDate></item></channel></rss>"))
@@ -68,11 +75,7 @@ Public Class Tray : Inherits InstalledTest
     <Fact>
     Public Sub TheSettingsWindowAddsAFeedAndSavesIt()
         IO.Directory.CreateDirectory(Root & "rss")
-        Dim oList As New FeedManager
-        oList.LoadFeeds(strData)
-        Do While oList.Count() > 0
-            oList.RemoveFeed(oList.GetFeed(1).Url)
-        Loop
+        Dim oList As FeedManager = EmptyList()
         oList.SaveFeedList()
         IO.File.WriteAllText(Root & "rss/added.xml", "<rss><channel><item><title>Added</title></item></channel></rss>")
 
@@ -104,11 +107,7 @@ Public Class Tray : Inherits InstalledTest
     <Fact>
     Public Sub TheSettingsWindowEditsClearsAndRemovesFeedsAndSavesTheProxy()
         IO.Directory.CreateDirectory(Root & "rss")
-        Dim oList As New FeedManager
-        oList.LoadFeeds(strData)
-        Do While oList.Count() > 0
-            oList.RemoveFeed(oList.GetFeed(1).Url)
-        Loop
+        Dim oList As FeedManager = EmptyList()
         Dim oFeed As FeedEntry = Feed("Old", Root & "rss/old.xml", "<rss><channel><item><title>A</title></item></channel></rss>")
         oFeed.Statistics.Add(New ReportNode With {.Title = "A", .Key = "A"})
         oList.AddFeed(oFeed)

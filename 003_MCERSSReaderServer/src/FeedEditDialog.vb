@@ -18,21 +18,7 @@ Public Class FeedEditDialog
         Me.Text = "Feed"
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
         Me.ClientSize = New Size(360, 190)
-        Dim intTop As Integer = 8
-        For Each oField As Object() In New Object()() {New Object() {"Title", txtTitle}, New Object() {"Address", txtUrl}, New Object() {"Message type", numType}, New Object() {"Minutes between reads", numTTL}, New Object() {"Days kept", numLifeTime}}
-            Me.Controls.Add(New Label With {.Text = CStr(oField(0)), .Location = New Point(8, intTop + 3), .Size = New Size(140, 16)})
-            Dim ctlField As Control = CType(oField(1), Control)
-            ctlField.Location = New Point(150, intTop)
-            ctlField.Size = New Size(200, 20)
-            Me.Controls.Add(ctlField)
-            intTop += 28
-        Next
-        btnOK.Location = New Point(194, intTop + 8)
-        btnCancel.Location = New Point(276, intTop + 8)
-        Me.Controls.Add(btnOK)
-        Me.Controls.Add(btnCancel)
-        Me.AcceptButton = btnOK
-        Me.CancelButton = btnCancel
+        SystemHelper.LayoutDialog(Me, 8, btnOK, btnCancel, "Title", txtTitle, "Address", txtUrl, "Message type", numType, "Minutes between reads", numTTL, "Days kept", numLifeTime)
     End Sub
 
     Public Property Title() As String

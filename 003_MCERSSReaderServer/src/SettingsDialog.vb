@@ -21,21 +21,7 @@ Public Class SettingsDialog
         chkUseProxy.Location = New Point(8, 8)
         chkUseProxy.Size = New Size(300, 20)
         Me.Controls.Add(chkUseProxy)
-        Dim intTop As Integer = 36
-        For Each oField As Object() In New Object()() {New Object() {"Server", txtServer}, New Object() {"Port", numPort}, New Object() {"User", txtUser}, New Object() {"Password", txtPassword}, New Object() {"Domain", txtDomain}}
-            Me.Controls.Add(New Label With {.Text = CStr(oField(0)), .Location = New Point(8, intTop + 3), .Size = New Size(140, 16)})
-            Dim ctlField As Control = CType(oField(1), Control)
-            ctlField.Location = New Point(150, intTop)
-            ctlField.Size = New Size(200, 20)
-            Me.Controls.Add(ctlField)
-            intTop += 28
-        Next
-        btnOK.Location = New Point(194, intTop + 8)
-        btnCancel.Location = New Point(276, intTop + 8)
-        Me.Controls.Add(btnOK)
-        Me.Controls.Add(btnCancel)
-        Me.AcceptButton = btnOK
-        Me.CancelButton = btnCancel
+        SystemHelper.LayoutDialog(Me, 36, btnOK, btnCancel, "Server", txtServer, "Port", numPort, "User", txtUser, "Password", txtPassword, "Domain", txtDomain)
         With TrayApplication.Config
             chkUseProxy.Checked = .UseProxy
             txtServer.Text = .ProxyServer

@@ -42,6 +42,27 @@ Friend Module SystemHelper
         Return mstrDataDirectory & ""
     End Function
 
+    ''' <summary>
+    ''' Lays out a dialog from intTop down: each field under its label text (the fields come as
+    ''' text, control, text, control...), then OK and Cancel, which Enter and Esc press.
+    ''' </summary>
+    Friend Sub LayoutDialog(ByVal frmDialog As Form, ByVal intTop As Integer, ByVal btnOK As Button, ByVal btnCancel As Button, ByVal ParamArray aoFields() As Object)
+        For intField As Integer = 0 To aoFields.Length - 1 Step 2
+            frmDialog.Controls.Add(New Label With {.Text = CStr(aoFields(intField)), .Location = New Point(8, intTop + 3), .Size = New Size(140, 16)})
+            Dim ctlField As Control = CType(aoFields(intField + 1), Control)
+            ctlField.Location = New Point(150, intTop)
+            ctlField.Size = New Size(200, 20)
+            frmDialog.Controls.Add(ctlField)
+            intTop += 28
+        Next
+        btnOK.Location = New Point(194, intTop + 8)
+        btnCancel.Location = New Point(276, intTop + 8)
+        frmDialog.Controls.Add(btnOK)
+        frmDialog.Controls.Add(btnCancel)
+        frmDialog.AcceptButton = btnOK
+        frmDialog.CancelButton = btnCancel
+    End Sub
+
     Friend Function FormatTimestamp(ByRef dtValue As Date) As String
         Return Format(dtValue, "")
     End Function
