@@ -1,14 +1,41 @@
 ''' <summary>
-''' mymovies.exe's Support menu: Check For Updates against the stand-in site.
+''' mymovies.exe's Support menu: Check For Updates against the stand-in site, and the pages handed
+''' to the desktop's opener.
 ''' </summary>
 Public Class Support : Inherits InstalledTest
 
-    Private Shared Function CheckForUpdates(ByVal objProxy As Net.IWebProxy) As String
+    ''' <summary>Runs the action with a browser that writes the address it gets to a file, and
+    ''' returns that address.</summary>
+    Private Shared Function Opened(ByVal action As Action) As String
+        Dim strOpened As String = Root & "opened.txt"
+        IO.File.Delete(strOpened)
+        IO.File.WriteAllText(Root & "browser.sh", "echo ""$1"" > " & strOpened & ".part && mv " & strOpened & ".part " & strOpened & vbLf)
+        Environment.SetEnvironmentVariable("BROWSER", "sh " & Root & "browser.sh")
+        action()
+        Dim datEnd As Date = Now.AddSeconds(30)
+        Do Until IO.File.Exists(strOpened) OrElse Now > datEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        Return IO.File.ReadAllText(strOpened).TrimEnd()
+    End Function
+
+    <Fact>
+    Public Sub ForumAndDonateOpenTheirPages()
+        FreshDatabase()
+        Using frm As Form = MainWindow()
+            Assert.Equal("http://www.filmshelf.example/forum.aspx", Opened(Sub() CallPrivate(frm, "mitForum_Click", Nothing, EventArgs.Empty)))
+        End Using
+        Using frm As New mymovies.About
+            Assert.StartsWith("https://www.paypal.com/xclick/business=donate%40owner.example&item_name=My+Movies&", Opened(Sub() CallPrivate(frm, "picDonate_Click", Nothing, EventArgs.Empty)))
+        End Using
+    End Sub
+
+    Private Shared Function CheckForUpdates(ByVal objProxy As Net.IWebProxy, Optional ByVal objAnswer As DialogResult = DialogResult.No) As String
         Dim objDefault As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
         Net.WebRequest.DefaultWebProxy = objProxy
         Try
             Using frm As Form = MainWindow()
-                Return Answering(Sub() CallPrivate(frm, "mitUpdates_Click", Nothing, EventArgs.Empty), DialogResult.No)
+                Return Answering(Sub() CallPrivate(frm, "mitUpdates_Click", Nothing, EventArgs.Empty), objAnswer)
             End Using
         Finally
             Net.WebRequest.DefaultWebProxy = objDefault
@@ -29,7 +56,9 @@ Public Class Support : Inherits InstalledTest
         Next
         IO.File.WriteAllText(strSite & "site.xml", IO.File.ReadAllText(strSite & "site.xml").Replace("version=""3.5.0.0""", "version=""3.6.0.0"""))
         Dim intPort As Integer = StartWebSite(strSite & "WebSite.exe")
-        Assert.Equal("A newer version is available. Do you want to open the download page?" & vbLf, CheckForUpdates(New Net.WebProxy("http://127.0.0.1:" & intPort)))
+        Dim strMessage As String = ""
+        Assert.Equal("http://www.filmshelf.example/", Opened(Sub() strMessage = CheckForUpdates(New Net.WebProxy("http://127.0.0.1:" & intPort), DialogResult.Yes)))
+        Assert.Equal("A newer version is available. Do you want to open the download page?" & vbLf, strMessage)
 
         Dim objNoSite As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         objNoSite.Start()

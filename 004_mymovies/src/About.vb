@@ -22,6 +22,6 @@ Public Class About
    End Sub
 
    Private Sub picDonate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picDonate.Click
-      System.Diagnostics.Process.Start("https://www.paypal.com/xclick/business=donate%40owner.example&item_name=My+Movies&item_number=1&no_note=1&tax=0")
+      AddMovie.OpenWebPage("https://www.paypal.com/xclick/business=donate%40owner.example&item_name=My+Movies&item_number=1&no_note=1&tax=0")
    End Sub
 End Class

@@ -91,7 +91,16 @@ Partial Public Class AddMovie
     '#############################################################
 
     Private Sub mitForum_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mitForum.Click
-        Process.Start("http://www.filmshelf.example/forum.aspx")
+        OpenWebPage("http://www.filmshelf.example/forum.aspx")
+    End Sub
+
+    ' Mono's shell execute opens no URL, so on Unix the desktop's opener (xdg-open) gets it.
+    Friend Shared Sub OpenWebPage(ByVal strUrl As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", strUrl)
+        Else
+            Process.Start(strUrl)
+        End If
     End Sub
 
     Private Sub mitAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mitAbout.Click
@@ -125,7 +134,7 @@ Partial Public Class AddMovie
             If intDifference > CDbl(strUpdatedVersion) Then
                 If MsgBox(LocalizationString(10491), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     'Launch website
-                    Process.Start("http://www.filmshelf.example/")
+                    OpenWebPage("http://www.filmshelf.example/")
                 End If
             Else
                 MsgBox(LocalizationString(10492), MsgBoxStyle.OkOnly)
