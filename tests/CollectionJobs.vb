@@ -3,17 +3,6 @@
 ''' </summary>
 Public Class CollectionJobs : Inherits InstalledTest
 
-    ''' <summary>
-    ''' Polls a worker of the collection to its end, as the pages do.
-    ''' </summary>
-    Private Shared Function Poll(ByVal Finished As Func(Of Boolean)) As Boolean
-        Dim datTimeout As Date = Now.AddSeconds(60)
-        Do Until Finished() OrElse Now > datTimeout
-            Threading.Thread.Sleep(100)
-        Loop
-        Return Finished()
-    End Function
-
     <Fact>
     Public Sub AddingAndUpdatingATitleRunOnTheWorkers()
         FreshDatabase()

@@ -95,6 +95,18 @@ Public Module Install
     End Function
 
     ''' <summary>
+    ''' Polls until Finished is True or intSeconds have passed (a worker of the collection, as
+    ''' the pages poll it, or a program started), and returns Finished.
+    ''' </summary>
+    Public Function Poll(ByVal Finished As Func(Of Boolean), Optional ByVal intSeconds As Integer = 60) As Boolean
+        Dim datTimeout As Date = Now.AddSeconds(intSeconds)
+        Do Until Finished() OrElse Now > datTimeout
+            Threading.Thread.Sleep(100)
+        Loop
+        Return Finished()
+    End Function
+
+    ''' <summary>
     ''' Lets the windows handle what is waiting for them.
     ''' </summary>
     Public Sub Pump()

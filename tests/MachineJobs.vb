@@ -50,10 +50,7 @@ Public Class MachineJobs : Inherits InstalledTest
         Environment.SetEnvironmentVariable("STUB_LOG", strLog)
         objCollection.SetConfiguration("D-Tools", Repository & "stubs/Players/daemon.sh")
         Assert.Equal("", objCollection.MountISOFile(Root & "films/Alien.iso"))
-        Dim datWait As Date = Now.AddSeconds(10)
-        Do While Now < datWait AndAlso (Not IO.File.Exists(strLog) OrElse IO.File.ReadAllLines(strLog).Length < 2)
-            Threading.Thread.Sleep(100)
-        Loop
+        Poll(Function() IO.File.Exists(strLog) AndAlso IO.File.ReadAllLines(strLog).Length >= 2, 10)
         Assert.Equal(New String() {"daemon -unmount 0", "daemon -mount 0," & Root & "films/Alien.iso"}, IO.File.ReadAllLines(strLog))
 
         objCollection.SetConfiguration("D-Tools", Root & "no-such-program")
@@ -79,10 +76,7 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.True(objCollection.CreateTargetFolder(strTarget))
 
         objCollection.Copy(strDisc, strTarget)
-        Dim datWait As Date = Now.AddSeconds(20)
-        Do Until objCollection.IsFinished() OrElse Now > datWait
-            Threading.Thread.Sleep(100)
-        Loop
+        Poll(AddressOf objCollection.IsFinished, 20)
         Assert.False(objCollection.IsFailed())
         Assert.Equal(100, objCollection.ProgressPercentage())
         Assert.Equal("107 KB / 107 KB", objCollection.ProgressKiloBytes())

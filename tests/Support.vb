@@ -12,10 +12,7 @@ Public Class Support : Inherits InstalledTest
         IO.File.WriteAllText(Root & "browser.sh", "echo ""$1"" > " & strOpened & ".part && mv " & strOpened & ".part " & strOpened & vbLf)
         Environment.SetEnvironmentVariable("BROWSER", "sh " & Root & "browser.sh")
         action()
-        Dim datEnd As Date = Now.AddSeconds(30)
-        Do Until IO.File.Exists(strOpened) OrElse Now > datEnd
-            Threading.Thread.Sleep(100)
-        Loop
+        Poll(Function() IO.File.Exists(strOpened), 30)
         Return IO.File.ReadAllText(strOpened).TrimEnd()
     End Function
 
