@@ -1,8 +1,10 @@
 #!/usr/bin/env bash
 # Starts mymovies.exe as its installer leaves it: lays out the install folder (the build output,
-# renvivan.dll in Modules, the localization and images) and the database folder (mymovies.mdb made
-# from src/mymovies.sql, kept when it exists, Covers and Photos), names both in Mono's registry
-# (InstallPath and DatabasePath under HKLM\Software\My Movies) and runs the program under Mono.
+# its config kept when it exists, renvivan.dll in Modules, the localization and images) and the
+# database folder (mymovies.mdb made from src/mymovies.sql, kept when it exists, Covers and
+# Photos), names both in Mono's registry
+# (InstallPath and DatabasePath under HKLM\Software\My Movies, keeping a DatabasePath that is
+# already there) and runs the program under Mono.
 #   MYMOVIES_HOME   the folder that holds install/ and database/ (default ~/mymovies)
 #   --install-only  lays everything out and stops there
 #   WEBSITE_PORT    the port of the stand-in web site (stubs/WebSite), started when nothing
@@ -17,7 +19,8 @@ build=$here/src/bin/Debug/net48
 
 mkdir -p "$install/Modules" "$install/Temp" "$install/Localization" "$install/Images" \
          "$database/Covers" "$database/Photos"
-cp "$build"/*.exe "$build"/*.dll "$build"/mymovies.exe.config "$install"
+cp "$build"/*.exe "$build"/*.dll "$install"
+[ -f "$install/mymovies.exe.config" ] || cp "$build"/mymovies.exe.config "$install"
 cp "$here/../002_renvivan/src/bin/Debug/net48/renvivan.dll" "$install/Modules/"
 cp "$here"/src/Localization/*.xml "$install/Localization/"
 cp "$here"/src/Images/*.png "$install/Images/"
@@ -27,6 +30,9 @@ cp "$here"/src/ListViews/*.xml "$install/ListViews/"
 
 registry="${MONO_REGISTRY_PATH:-/etc/mono/registry}/LocalMachine/software/my movies"
 mkdir -p "$registry"
+# A DatabasePath already named there (Database > Open) is kept while its mymovies.mdb exists.
+kept=$(tr '\n' ' ' 2>/dev/null < "$registry/values.xml" | sed -n 's|.*name="DatabasePath"[^>]*>\([^<]*\)<.*|\1|p' || true)
+if [ -n "$kept" ] && [ -f "${kept}mymovies.mdb" ]; then database=$kept; fi
 cat > "$registry/values.xml" <<VALUES
 <values>
 <value name="InstallPath" type="string">$install</value>
@@ -45,5 +51,8 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null; then
 fi
 export http_proxy=http://127.0.0.1:$port
 export MONO_IOMAP=all
+# Mono's System.Web reads appSettings for its own settings map before it reads httpRuntime, and
+# fails on the <restrictions> that collection.SetRestriction keeps there, so HtmlDecode would throw.
+export MONO_ASPNET_INHIBIT_SETTINGSMAP=1
 cd "$install"
 exec mono mymovies.exe

@@ -24,20 +24,22 @@ Public Class Importing : Inherits InstalledTest
         Touch(strFilms & "/Blade Runner/film.avi")
         Touch(strFilms & "/Casablanca/film.iso")
         Touch(strFilms & "/Notes/readme.txt")
+        Touch(strFilms & "/Sci-Fi/Aliens/aliens.mp4")
         Using frm As Form = MainWindow()
             mymovies.AddMovie.strImportStatus = ""
             CallPrivate(frm, "IndexDirectory", strFilms, False)
-            Assert.Equal("Alien|-1|" & strFilms & "/Alien,Blade Runner|-1|" & strFilms & "/Blade Runner", _
+            Assert.Equal("Alien|-1|" & strFilms & "/Alien,Aliens - Rumvæsnerne vender tilbage|-1|" & strFilms & "/Sci-Fi/Aliens,Blade Runner|-1|" & strFilms & "/Blade Runner", _
                 Sql("SELECT group_concat(nvcLocalTitle || '|' || bitOnline || '|' || nvcFolder) FROM (SELECT * FROM tblTitles ORDER BY nvcLocalTitle)"))
             Dim strLog As String = mymovies.AddMovie.strImportStatus
             Assert.Contains("Added ""Alien"" found by ""Alien"" from folder """ & strFilms & "/Alien""", strLog)
             Assert.Contains("No match for ""Casablanca"" in folder", strLog)
             Assert.Contains("No videos in folder """ & strFilms & "/Notes""", strLog)
 
-            ' New Folders passes over the folders already in the collection.
+            ' New Folders passes over the folders already in the collection, nested ones too.
             mymovies.AddMovie.strImportStatus = ""
             CallPrivate(frm, "IndexDirectory", strFilms, False)
-            Assert.Equal(2L, CLng(Sql("SELECT COUNT(*) FROM tblTitles")))
+            CallPrivate(frm, "IndexDirectory", strFilms & "/Sci-Fi", False)
+            Assert.Equal(3L, CLng(Sql("SELECT COUNT(*) FROM tblTitles")))
             Assert.Contains("Already in the collection: """ & strFilms & "/Alien""", mymovies.AddMovie.strImportStatus)
         End Using
     End Sub
@@ -143,8 +145,13 @@ Public Class Importing : Inherits InstalledTest
                 Assert.Equal(strOther, CallPrivate(frm, "GetDatabasePath"))
                 Assert.Equal(New Object() {"Alien"}, CType(frm.Controls("cmbMovies"), ComboBox).Items.Cast(Of Object).ToArray())
                 Assert.Equal(6, CType(frm.Controls("cmbMPAARating"), ComboBox).Items.Count)
+                ' The next start keeps it.
+                Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\My Movies").Flush()
+                RunStart()
+                Assert.Contains(">" & strOther & "<", IO.File.ReadAllText(Root & "registry/LocalMachine/software/my movies/values.xml"))
             Finally
                 CallPrivate(frm, "SetDatabasePath", DatabasePath)
+                Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\My Movies").Flush()
             End Try
         End Using
     End Sub

@@ -59,7 +59,7 @@ Public Module Install
         Return intPort
     End Function
 
-    Private Sub RunStart()
+    Public Sub RunStart()
         Dim objStart As New ProcessStartInfo("bash", """" & Repository & "004_mymovies/start.sh"" --install-only")
         objStart.UseShellExecute = False
         Using objProcess As Process = Process.Start(objStart)

@@ -1,6 +1,6 @@
 ''' <summary>
-''' mymovies.exe as the start command lays it out: its main window, the database upgrade on first
-''' activation, File > Exit and Support > About.
+''' mymovies.exe as the start command lays it out: its main window, the database upgrade at its
+''' start, File > Exit and Support > About.
 ''' </summary>
 Public Class Start : Inherits InstalledTest
 
@@ -26,13 +26,12 @@ Public Class Start : Inherits InstalledTest
     End Sub
 
     <Fact>
-    Public Sub UpgradeOnFirstActivationLeavesACurrentDatabaseAsItIs()
+    Public Sub UpgradeAtStartLeavesACurrentDatabaseAsItIs()
         FreshDatabase()
         Dim strBefore As String = Sql("SELECT group_concat(nvcName || intSort) FROM tblCertifications")
         Using frm As New mymovies.AddMovie
             frm.Show()
-            ' Xvfb has no window manager to activate the window, so its handler is called.
-            CallPrivate(frm, "AddMovie_Activated", frm, EventArgs.Empty)
+            Pump()
             Assert.False(CBool(GetPrivate(frm, "bolFirstLoad")))
             frm.Close()
         End Using
@@ -40,6 +39,42 @@ Public Class Start : Inherits InstalledTest
         Assert.Equal(strBefore, Sql("SELECT group_concat(nvcName || intSort) FROM tblCertifications"))
         Assert.Equal(30L, Sql("SELECT COUNT(*) FROM tblGenres"))
     End Sub
+
+    <Fact>
+    Public Sub ATitleLoadsUnderTheStartCommandAfterARestrictionIsSet()
+        Dim objCollection As New MyMovies.collection
+        objCollection.SetRestriction("*", "PG-13")
+        ' The start command runs the program; a search with a single hit is typed into its search
+        ' box (xdotool), and the title it loads has its texts decoded with HtmlDecode, which ends
+        ' the program when it fails.
+        Dim objStart As New ProcessStartInfo("bash", """" & Repository & "004_mymovies/start.sh""")
+        objStart.UseShellExecute = False
+        objStart.RedirectStandardOutput = True
+        objStart.EnvironmentVariables("WEBSITE_PORT") = New Uri(Environment.GetEnvironmentVariable("http_proxy")).Port.ToString()
+        Using objProgram As Process = Process.Start(objStart)
+            Try
+                Assert.True(Poll(Function() Xdotool("search --name ^Search$") <> "", 30))
+                Threading.Thread.Sleep(2000)
+                Xdotool("type blade")
+                Xdotool("key Return")
+                Assert.True(Poll(Function() objCollection.GetConfiguration("LastDataProvider") <> "", 10))
+                Assert.False(objProgram.WaitForExit(5000))
+            Finally
+                If Not objProgram.HasExited Then objProgram.Kill()
+                objCollection.SetRestriction("*", "")
+                objCollection.SetConfiguration("LastDataProvider", "")
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Function Xdotool(ByVal strArguments As String) As String
+        Dim objStart As New ProcessStartInfo("xdotool", strArguments)
+        objStart.UseShellExecute = False
+        objStart.RedirectStandardOutput = True
+        Using objProcess As Process = Process.Start(objStart)
+            Return objProcess.StandardOutput.ReadToEnd()
+        End Using
+    End Function
 
     <Fact>
     Public Sub ExitClosesTheMainWindow()

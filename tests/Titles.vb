@@ -127,7 +127,7 @@ Public Class Titles : Inherits InstalledTest
     End Sub
 
     <Fact>
-    Public Sub ATitleWithoutDirectorOrCoverKeepsNoneOfThePreviousTitles()
+    Public Sub ATitleKeepsNoneOfThePreviousTitles()
         FreshDatabase()
         Using frm As Form = MainWindow()
             Pick(frm, "alien", 0)
@@ -135,6 +135,12 @@ Public Class Titles : Inherits InstalledTest
             Search(frm, "blade")
             CallPrivate(frm, "AddTitle", "/films/Blade Runner", 0)
             Assert.Equal("|", Sql("SELECT tblDirectors.nvcName || '|' || nvcCover FROM tblTitles, tblDirectors WHERE tblDirectors.intId = intDirector AND nvcLocalTitle = 'Blade Runner'"))
+
+            ' A title typed by hand has the director typed and no provider's id.
+            Field(frm, "txtLocalTitle").Text = "Holiday Film"
+            Field(frm, "txtDirector").Text = "Jane Doe"
+            CallPrivate(frm, "AddTitle", "", 0)
+            Assert.Equal("Jane Doe|Jane Doe|", Sql("SELECT nvcDirector || '|' || tblDirectors.nvcName || '|' || tblTitles.nvcDataProviderId FROM tblTitles, tblDirectors WHERE tblDirectors.intId = intDirector AND nvcLocalTitle = 'Holiday Film'"))
         End Using
     End Sub
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' UpgradeDatabase on first activation of mymovies.exe, from a database of the first version,
+''' UpgradeDatabase when mymovies.exe starts, from a database of the first version,
 ''' through every step to the current one.
 ''' </summary>
 Public Class Upgrade : Inherits InstalledTest
@@ -34,11 +34,12 @@ Public Class Upgrade : Inherits InstalledTest
             End Using
         Next
 
-        Using frm As Form = MainWindow()
-            ' Each step announces itself in a message box; no photo is missing, so nothing asks.
-            Dim strShown As String = Answering(Sub() CallPrivate(frm, "AddMovie_Activated", frm, EventArgs.Empty))
-            Assert.DoesNotContain("photos could not be found", strShown)
-        End Using
+        ' The window's start upgrades it; each step announces itself in a message box, and no
+        ' photo is missing, so nothing asks.
+        Dim frm As Form = Nothing
+        Dim strShown As String = Answering(Sub() frm = MainWindow())
+        frm.Close()
+        Assert.DoesNotContain("photos could not be found", strShown)
 
         Assert.Equal(18L, CLng(Sql("SELECT intVersion FROM tblDatabase")))
         Assert.Equal("http://www.videodetective.net/stream/10001.wmv|R|1900|0|0|IMDB.com|tt0078748 ", _

@@ -255,7 +255,7 @@ Partial Public Class AddMovie
                 ' This recurses into every subfolder whether or not the folder itself was
                 ' imported. Each level opens its own connection, so the number of open connections
                 ' grows with folder depth.
-                Me.IndexDirectory(strSourceDirectory & "\" & strDirectoryName, bolAll)
+                Me.IndexDirectory(strDirectory, bolAll)
             Next strDirectory
         End If
 

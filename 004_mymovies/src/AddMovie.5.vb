@@ -376,7 +376,7 @@ Partial Public Class AddMovie
 
     Private Sub AddMovie_Activated(ByVal eventSender As System.Object, _
                                    ByVal eventArgs As System.EventArgs) _
-        Handles Me.Activated
+        Handles Me.Activated, Me.Shown
 
         ' Activated fires every time the form gains focus, so this flag makes UpgradeDatabase run
         ' only on the first activation.

@@ -455,6 +455,8 @@ Partial Public Class AddMovie
         txtDescription.Text = ""
         txtTagLine.Text = ""
         txtDirector.Text = ""
+        strDirectorIdentifier = ""
+        strDataProviderId = ""
         cmbMPAARating.SelectedIndex = -1
         txtMPAARatingCause.Text = ""
         chkWatched.Checked = False

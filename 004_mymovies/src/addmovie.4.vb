@@ -142,9 +142,9 @@ Partial Public Class AddMovie
         Dim intDirectorID As Integer = 0
         Dim strCover As String
 
-        ' Directors are matched by name alone. strDirectorName and strDirectorIdentifier are set
-        ' elsewhere on the form.
-        strSQL = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(strDirectorName) & "'"
+        ' Directors are matched by name alone: the name in the director box. strDirectorIdentifier
+        ' is set when a provider's title is loaded.
+        strSQL = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(txtDirector.Text) & "'"
         objRecordSet.Open(strSQL, objConnection)
 
         If objRecordSet.EOF Then
@@ -192,12 +192,12 @@ Partial Public Class AddMovie
             ' Called whether or not a document came back.
             objDataProvider.ReleasePerson(strDirectorIdentifier)
 
-            strSQL = "INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography, nvcDataProvider, nvcDataProviderId) VALUES ('" & SecureSQL(strDirectorName) & "', '" & SecureSQL(strDirectorImage) & "', " & intImageWidth & ", " & intImageHeight & ",'" & SecureSQL(strBiography) & "', '" & SecureSQL(strDataProviderName) & "', '" & SecureSQL(strDirectorIdentifier) & "')"
+            strSQL = "INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography, nvcDataProvider, nvcDataProviderId) VALUES ('" & SecureSQL(txtDirector.Text) & "', '" & SecureSQL(strDirectorImage) & "', " & intImageWidth & ", " & intImageHeight & ",'" & SecureSQL(strBiography) & "', '" & SecureSQL(strDataProviderName) & "', '" & SecureSQL(strDirectorIdentifier) & "')"
             objConnection.Execute(strSQL)
 
             ' The new ID is read back by name. If several rows share the name, the first one
             ' returned is used; if none is found, the ID is 0.
-            strSQL = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(strDirectorName) & "'"
+            strSQL = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(txtDirector.Text) & "'"
             objRecordSet.Close()
             objRecordSet.Open(strSQL, objConnection)
             If objRecordSet.EOF Then
@@ -437,6 +437,8 @@ Partial Public Class AddMovie
         txtDescription.Text = ""
         txtTagLine.Text = ""
         txtDirector.Text = ""
+        strDirectorIdentifier = ""
+        strDataProviderId = ""
         cmbMPAARating.ResetText()
         txtMPAARatingCause.Text = ""
         chkWatched.Checked = False
