@@ -26,6 +26,11 @@ Public Class CollectionJobs : Inherits InstalledTest
         Assert.True(Poll(AddressOf objCollection.UpdateTitleFinished))
         Assert.False(objCollection.UpdateTitleFailed())
         Assert.Equal("Aliens|137", Sql("SELECT nvcOriginalTitle || '|' || intRuntime FROM tblTitles WHERE nvcLocalTitle LIKE 'Aliens%'"))
+        Assert.Equal("Title updated.", objCollection.UpdateTitleProcessDescription())
+        objCollection.UpdateTitle("DVD-venner.dk", "9999", 1)
+        Assert.True(Poll(AddressOf objCollection.UpdateTitleFinished))
+        Assert.True(objCollection.UpdateTitleFailed())
+        Assert.Equal("The title could not be updated.", objCollection.UpdateTitleProcessDescription())
 
         objCollection.AddTitle("No such provider", "1002", True, "", 0)
         Assert.True(objCollection.AddTitleFinished() And objCollection.AddTitleFailed())
@@ -64,7 +69,10 @@ Public Class CollectionJobs : Inherits InstalledTest
                                          New String() {"Years", "", "", "intID", "1979"}, _
                                          New String() {"Filters", "", "", "nvcName", "Old"}}
             Dim strItems As String = objCollection.GetFocusTable(astrView(0), astrView(0), astrView(3), "ASC", astrView(1), astrView(2), 4, 0, bolRestricted:=False)
-            Assert.True(strItems.StartsWith("new Array("), String.Join(" ", astrView))
+            ' Each item is a JavaScript array that the pages evaluate.
+            For Each strItem As String In strItems.Split("|"c)
+                Call New Esprima.JavaScriptParser(New Esprima.ParserOptions With {.Tolerant = False}).ParseScript(strItem)
+            Next
             Assert.Contains(astrView(4), objCollection.GetFocusTableHTML())
         Next
     End Sub
@@ -77,6 +85,17 @@ Public Class CollectionJobs : Inherits InstalledTest
         Assert.Contains("'Blade Runner'", objCollection.GetFocusSearchTable("Titles", "blade", False))
         Assert.Contains("Blade&nbsp;Runner", objCollection.GetFocusSearchTableHTML())
         Assert.Equal("", objCollection.GetFocusSearchTable("Titles", "casablanca", False))
+
+        ' Jet compares text without regard to case: the title that starts with "b" comes first.
+        Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, intCertification) VALUES ('Aliens - tilbage', 'Aliens', 5)")
+        Assert.Contains("'Blade Runner'", objCollection.GetFocusSearchTable("Titles", "b", False).Split("|"c)(0))
+        ' An unrestricted search lists the titles above the restriction too.
+        objCollection.SetRestriction("*", "Unrated")
+        Try
+            Assert.Equal(3, objCollection.GetFocusSearchTable("Titles", "", False).Split("|"c).Length)
+        Finally
+            objCollection.SetRestriction("*", "")
+        End Try
     End Sub
 
     <Fact>
@@ -84,7 +103,7 @@ Public Class CollectionJobs : Inherits InstalledTest
         TwoTitles()
         Dim objCollection As New MyMovies.collection
         Assert.Equal("Add title", objCollection.LocalizationString(10022))
-        Assert.Equal("Title added.", MyMovies.collection.LocalizationStringShared(10464))
+        Assert.Equal("Title added.", MyMovies.collection.LocalizationStringShared(10466))
         Assert.Equal("Science-Fiction", objCollection.LocalizationGenreString("Science-Fiction"))
         Assert.Equal("'English'", objCollection.GetLanguageNames())
         Assert.Equal("'en'", objCollection.GetLanguageIds())
@@ -109,6 +128,10 @@ Public Class CollectionJobs : Inherits InstalledTest
         TwoTitles()
         Dim objCollection As New MyMovies.collection
         objCollection.SetTitleWatchedStatus(1, 1)
+        ' Jet keeps True as -1, so a filter of watched titles lists it.
+        objCollection.CreateFilter("Seen", 0, 0, 0, 1900, 2000, 0, 200, 0, 10, 0, 10, "22|")
+        objCollection.GetFocusTable("Titles", "Titles", "nvcLocalTitle", "ASC", "Filter", "2", 4, 0, bolRestricted:=False)
+        Assert.Contains("Alien", objCollection.GetFocusTableHTML())
         objCollection.LoadTitle(1)
         Assert.Equal("Alien|In space.|Ridley Scott|1979|8|117|R|/films/Alien", String.Join("|", objCollection.ItemTitle(), objCollection.ItemDescription(), objCollection.ItemDirector(), objCollection.ItemYear(), objCollection.ItemRating(), objCollection.ItemRuntime(), objCollection.ItemMPAARating(), objCollection.ItemFolder()))
         Assert.True(objCollection.ItemOnline())
@@ -124,6 +147,11 @@ Public Class CollectionJobs : Inherits InstalledTest
         Dim xmlTitle As New XmlDocument
         xmlTitle.LoadXml(objCollection.GetDataProviderTitle("DVD-venner.dk", "1003"))
         Assert.Equal("Blade Runner", xmlTitle.SelectSingleNode("/Title/Title").InnerText)
+        ' Shown again, then added, in the same process.
+        xmlTitle.LoadXml(objCollection.GetDataProviderTitle("DVD-venner.dk", "1003"))
+        objCollection.AddTitle("DVD-venner.dk", "1003", True, "", 0)
+        Assert.True(Poll(AddressOf objCollection.AddTitleFinished))
+        Assert.False(objCollection.AddTitleFailed())
         Assert.Null(objCollection.GetDataProviderTitle("No such provider", "1003"))
     End Sub
 

@@ -30,7 +30,7 @@ Partial Public Class collection
             intMaxRestriction = 10
         End If
 
-        lngCollectionCount = GetSearchCollectionItems(strSearchMode, strSearchString, True)
+        lngCollectionCount = GetSearchCollectionItems(strSearchMode, strSearchString, bolRestricted)
 
 
         ' GetDatabasePath() is joined directly to the file name, so it must end with a path

@@ -1063,7 +1063,7 @@ Public Class IMDB
     xmlResultDocument.AppendChild(nodTitle)
 
     ' Add return document as temporary file.
-    hshReleaseFileTitles.Add(strIdentifier, aryReleaseFiles)
+    hshReleaseFileTitles(strIdentifier) = aryReleaseFiles
 
     ' Date process completed.
     strCurrentProcessDescription = "Download færdig."

@@ -27,7 +27,15 @@ Namespace Global.System.Data.OleDb
             strSql = Regex.Replace(strSql, "\bFalse\b", "0", RegexOptions.IgnoreCase)
             strSql = strSql.Replace("&", "||")
             strSql = Regex.Replace(strSql, "\bLEN\s*\(", "length(", RegexOptions.IgnoreCase)
-            strSql = Regex.Replace(strSql, "\bLEFT\s*\(\s*([^,()]+?)\s*,", "substr($1, 1,", RegexOptions.IgnoreCase)
+            ' LEFT(a, n) becomes substr(a, 1, n), compared without regard to case as Jet compares text.
+            Dim objLeft As New Regex("\bLEFT\s*\(\s*([^,()]+?)\s*,", RegexOptions.IgnoreCase)
+            Dim objMatch As Match = objLeft.Match(strSql)
+            While objMatch.Success
+                Dim intEnd As Integer = ClosingParenthesis(strSql, objMatch.Index + objMatch.Length)
+                strSql = strSql.Substring(0, objMatch.Index) & "substr(" & objMatch.Groups(1).Value & ", 1," & _
+                    strSql.Substring(objMatch.Index + objMatch.Length, intEnd - objMatch.Index - objMatch.Length) & ") COLLATE NOCASE" & strSql.Substring(intEnd + 1)
+                objMatch = objLeft.Match(strSql)
+            End While
             If Regex.IsMatch(strSql, "^(CREATE|ALTER)\b", RegexOptions.IgnoreCase) Then
                 strSql = Regex.Replace(strSql, "\bCOUNTER(\s+CONSTRAINT\s+\w+\s+PRIMARY\s+KEY)?", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
                 strSql = Regex.Replace(strSql, "\bTEXT\s*\(\s*\d+\s*\)|\bMEMO\b", "TEXT COLLATE NOCASE", RegexOptions.IgnoreCase)

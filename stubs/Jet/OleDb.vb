@@ -28,6 +28,35 @@ Namespace Global.System.Data.OleDb
 
         Public Sub Open()
             objSqlite.Open()
+            KeepYesNo()
+        End Sub
+
+        ''' <summary>
+        ''' Jet keeps True as -1 in a yes/no column whatever non-zero value is written: each BIT
+        ''' column without them yet gets triggers that keep that rule.
+        ''' </summary>
+        Private Sub KeepYesNo()
+            Dim lstTriggers As New List(Of String)
+            Using cmd As SqliteCommand = objSqlite.CreateCommand()
+                cmd.CommandText = "SELECT m.name, p.name FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table' AND upper(p.type) IN ('BIT', 'YESNO') " & _
+                    "AND NOT EXISTS (SELECT * FROM sqlite_master WHERE type = 'trigger' AND name = 'yesno_' || m.name || '_' || p.name)"
+                Using rdr As SqliteDataReader = cmd.ExecuteReader()
+                    While rdr.Read()
+                        Dim strTable As String = rdr.GetString(0)
+                        Dim strColumn As String = rdr.GetString(1)
+                        For Each strEvent As String In New String() {"INSERT", "UPDATE OF " & strColumn}
+                            lstTriggers.Add("CREATE TRIGGER yesno_" & strTable & "_" & strColumn & If(strEvent = "INSERT", "", "_update") & " AFTER " & strEvent & " ON " & strTable & _
+                                " WHEN NEW." & strColumn & " NOT IN (0, -1) BEGIN UPDATE " & strTable & " SET " & strColumn & " = -1 WHERE rowid = NEW.rowid; END")
+                        Next
+                    End While
+                End Using
+            End Using
+            For Each strTrigger As String In lstTriggers
+                Using cmd As SqliteCommand = objSqlite.CreateCommand()
+                    cmd.CommandText = strTrigger
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
         End Sub
 
         Public Sub Close()
