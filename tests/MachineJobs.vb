@@ -61,6 +61,34 @@ Public Class MachineJobs : Inherits InstalledTest
     End Sub
 
     <Fact>
+    Public Sub APlayRunsToItsEndAndBringsMediaCenterBack()
+        Dim objCollection As New MyMovies.collection
+        Dim strLog As String = Root & "stub.log"
+        IO.File.Delete(strLog)
+        Environment.SetEnvironmentVariable("STUB_LOG", strLog)
+        ' Media Center's shell stand-in, where MONO_IOMAP finds C:\WINDOWS\eHome\ehshell.exe.
+        IO.Directory.CreateDirectory("/WINDOWS/eHome")
+        IO.File.Copy(Repository & "stubs/Players/ehshell.sh", "/WINDOWS/eHome/ehshell.exe", True)
+        objCollection.SetConfiguration("ExternalPlayerPath", Repository & "stubs/Players/player.sh")
+        objCollection.SetConfiguration("ExternalPlayerParms", "{0}")
+        Try
+            Assert.Equal("", objCollection.StartExternalPlayer(Root & "films/Alien.avi"))
+            Assert.True(Poll(AddressOf objCollection.IsExternalPlayerExited, 10))
+            Assert.Equal(New String() {"player " & Root & "films/Alien.avi", "ehshell "}, IO.File.ReadAllLines(strLog))
+
+            ' A second play, with a player that plays for a second, is not over when it starts.
+            objCollection.SetConfiguration("ExternalPlayerPath", "/bin/sh")
+            objCollection.SetConfiguration("ExternalPlayerParms", "-c ""sleep 1"" {0}")
+            Assert.Equal("", objCollection.StartExternalPlayer(Root & "films/Blade Runner.avi"))
+            Assert.False(objCollection.IsExternalPlayerExited())
+            Assert.True(Poll(AddressOf objCollection.IsExternalPlayerExited, 10))
+        Finally
+            objCollection.SetConfiguration("ExternalPlayerPath", "")
+            objCollection.SetConfiguration("ExternalPlayerParms", "")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ADiscIsCopiedWithItsProgress()
         Dim strDisc As String = Root & "disc"
         Dim strTarget As String = Root & "copies/Alien"

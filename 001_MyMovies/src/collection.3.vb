@@ -429,6 +429,7 @@ Partial Public Class collection
 			'Start new thread for the external player process
 			Dim threadExternalPlayer As New Thread(AddressOf ExternalPlayerThread)
 			threadExternalPlayer.Name = "ExecuteExternalPlayer " & strExternalPlayerParms
+			bolExternalPlayerExited = False
 			threadExternalPlayer.Start()
 
 			'Start Thread Status
