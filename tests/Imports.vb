@@ -3,11 +3,6 @@
 ''' </summary>
 Public Class Importing : Inherits InstalledTest
 
-    Private Shared Sub Touch(ByVal strFile As String)
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
-        IO.File.WriteAllText(strFile, "")
-    End Sub
-
     Private Shared Sub Jpeg(ByVal strFile As String, ByVal intWidth As Integer, ByVal intHeight As Integer)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
         Using bmp As New Bitmap(intWidth, intHeight)

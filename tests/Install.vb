@@ -1,5 +1,7 @@
 Imports Mono.Data.Sqlite
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Lays out the install and database folders with the start command (004_mymovies/start.sh
 ''' --install-only), in a temporary folder and a registry of the tests' own.
@@ -45,10 +47,7 @@ Public Module Install
     ''' input closes.
     ''' </summary>
     Public Function StartWebSite(ByVal strProgram As String) As Integer
-        Dim objPort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objPort.Start()
-        Dim intPort As Integer = CType(objPort.LocalEndpoint, Net.IPEndPoint).Port
-        objPort.Stop()
+        Dim intPort As Integer = FreePort()
         Dim objStart As New ProcessStartInfo("mono", """" & strProgram & """ " & intPort & " stdin")
         objStart.UseShellExecute = False
         objStart.RedirectStandardOutput = True
@@ -58,6 +57,25 @@ Public Module Install
         lstServers.Add(objServer)
         Return intPort
     End Function
+
+    ''' <summary>
+    ''' A port of the loopback address that nothing listens on.
+    ''' </summary>
+    Public Function FreePort() As Integer
+        Dim objPort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objPort.Start()
+        Dim intPort As Integer = CType(objPort.LocalEndpoint, Net.IPEndPoint).Port
+        objPort.Stop()
+        Return intPort
+    End Function
+
+    ''' <summary>
+    ''' An empty file, and its folders.
+    ''' </summary>
+    Public Sub Touch(ByVal strFile As String)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
+        IO.File.WriteAllText(strFile, "")
+    End Sub
 
     Public Sub RunStart()
         Dim objStart As New ProcessStartInfo("bash", """" & Repository & "004_mymovies/start.sh"" --install-only")

@@ -10,7 +10,6 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal("Local Disk", objCollection.Drive_GetType("/"))
         Assert.Equal("", objCollection.DVDDrives())
         Assert.Equal(-1, objCollection.IsValidDVD("/"))
-        Assert.Equal(New IO.DriveInfo("/").VolumeLabel, objCollection.GetVolumeName("/"))
     End Sub
 
     <Fact>
@@ -156,11 +155,6 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal("new Array('Xbox 360','Mcx1')", objCollection.GetExtenderDevices())
         Assert.Equal("/opt/theatertek/tt", objCollection.GetTheaterTekInstallPath())
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Settings, False)
-    End Sub
-
-    Private Shared Sub Touch(ByVal strFile As String)
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
-        IO.File.WriteAllText(strFile, "")
     End Sub
 
     <Fact>

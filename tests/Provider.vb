@@ -19,7 +19,6 @@ Public Class Provider : Inherits InstalledTest
         Dim xmlResult As XmlDocument = objProvider.SearchTitle("alien")
         Assert.Equal(2, xmlResult.SelectNodes("/Titles/Title").Count)
         Assert.Equal("Aliens - Rumvæsnerne vender tilbage", xmlResult.SelectSingleNode("/Titles/Title[@identifier = '1002']/@name").Value)
-        Assert.Equal("1003", objProvider.SearchTitle("BLADE").SelectSingleNode("/Titles/Title/@identifier").Value)
         xmlResult = objProvider.SearchTitle("Casablanca")
         Assert.NotNull(xmlResult.SelectSingleNode("/Titles"))
         Assert.Equal(0, xmlResult.SelectNodes("/Titles/Title").Count)

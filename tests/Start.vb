@@ -44,17 +44,23 @@ Public Class Start : Inherits InstalledTest
     Public Sub ATitleLoadsUnderTheStartCommandAfterARestrictionIsSet()
         Dim objCollection As New MyMovies.collection
         objCollection.SetRestriction("*", "PG-13")
+        objCollection.SetConfiguration("LastDataProvider", "")
         ' The start command runs the program; a search with a single hit is typed into its search
         ' box (xdotool), and the title it loads has its texts decoded with HtmlDecode, which ends
         ' the program when it fails.
         Dim objStart As New ProcessStartInfo("bash", """" & Repository & "004_mymovies/start.sh""")
         objStart.UseShellExecute = False
-        objStart.RedirectStandardOutput = True
         objStart.EnvironmentVariables("WEBSITE_PORT") = New Uri(Environment.GetEnvironmentVariable("http_proxy")).Port.ToString()
         Using objProgram As Process = Process.Start(objStart)
             Try
-                Assert.True(Poll(Function() Xdotool("search --name ^Search$") <> "", 30))
+                ' Its window, once shown: a click in its search box, then the search.
+                Dim strWindow As String = ""
+                Assert.True(Poll(Function()
+                                     strWindow = Xdotool("search --name ""^Edit collection$""").Trim()
+                                     Return strWindow <> ""
+                                 End Function, 30))
                 Threading.Thread.Sleep(2000)
+                Xdotool("mousemove --window " & strWindow.Split(CChar(vbLf)).Last() & " 158 53 click 1")
                 Xdotool("type blade")
                 Xdotool("key Return")
                 Assert.True(Poll(Function() objCollection.GetConfiguration("LastDataProvider") <> "", 10))

@@ -57,11 +57,7 @@ Public Class Support : Inherits InstalledTest
         Assert.Equal("http://www.filmshelf.example/", Opened(Sub() strMessage = CheckForUpdates(New Net.WebProxy("http://127.0.0.1:" & intPort), DialogResult.Yes)))
         Assert.Equal("A newer version is available. Do you want to open the download page?" & vbLf, strMessage)
 
-        Dim objNoSite As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objNoSite.Start()
-        Dim intNoPort As Integer = CType(objNoSite.LocalEndpoint, Net.IPEndPoint).Port
-        objNoSite.Stop()
-        Assert.Equal("The update information could not be read." & vbLf, CheckForUpdates(New Net.WebProxy("http://127.0.0.1:" & intNoPort)))
+        Assert.Equal("The update information could not be read." & vbLf, CheckForUpdates(New Net.WebProxy("http://127.0.0.1:" & FreePort())))
     End Sub
 
 End Class

@@ -131,8 +131,7 @@ Friend Module TrayApplication
                 End If
                 oEntry.Statistics.Sort()
                 dtCutoff = dtNow.AddDays(-oEntry.MsgLifeTime)
-                ' A lifetime of 0 keeps the articles.
-                If oEntry.MsgLifeTime > 0 Then oEntry.Statistics.RemoveBefore(dtCutoff)
+                oEntry.Statistics.RemoveBefore(dtCutoff)
                 oEntry.Statistics.TrimTo(CInt(oEntry.MaxItems))
             End If
         Next

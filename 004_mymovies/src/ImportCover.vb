@@ -11,18 +11,8 @@ Public Class ImportCover
 
     Private Sub btnSelectFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectFile.Click
         If dlgOpenFile.ShowDialog(Me) = DialogResult.OK Then
-            LoadCover(dlgOpenFile.FileName)
+            picCover.Image = Image.FromFile(dlgOpenFile.FileName)
         End If
-    End Sub
-
-    ''' <summary>
-    ''' Shows the image file as the cover.
-    ''' </summary>
-    Public Sub LoadCover(ByVal strFile As String)
-        ' Read through a copy, so the file is not held locked while the image is shown.
-        Using imgFile As Image = Image.FromFile(strFile)
-            picCover.Image = New Bitmap(imgFile)
-        End Using
     End Sub
 
 End Class
