@@ -41,12 +41,20 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.False(objCollection.CheckStartMenuLink())
     End Sub
 
-    <Fact>
-    Public Sub DiscImagesAreMountedWithTheVirtualDriveProgram()
-        Dim objCollection As New MyMovies.collection
+    ''' <summary>
+    ''' The empty log that the stand-ins in stubs/Players write to.
+    ''' </summary>
+    Private Shared Function StubLog() As String
         Dim strLog As String = Root & "stub.log"
         IO.File.Delete(strLog)
         Environment.SetEnvironmentVariable("STUB_LOG", strLog)
+        Return strLog
+    End Function
+
+    <Fact>
+    Public Sub DiscImagesAreMountedWithTheVirtualDriveProgram()
+        Dim objCollection As New MyMovies.collection
+        Dim strLog As String = StubLog()
         objCollection.SetConfiguration("D-Tools", Repository & "stubs/Players/daemon.sh")
         Assert.Equal("", objCollection.MountISOFile(Root & "films/Alien.iso"))
         Poll(Function() IO.File.Exists(strLog) AndAlso IO.File.ReadAllLines(strLog).Length >= 2, 10)
@@ -62,9 +70,7 @@ Public Class MachineJobs : Inherits InstalledTest
     <Fact>
     Public Sub APlayRunsToItsEndAndBringsMediaCenterBack()
         Dim objCollection As New MyMovies.collection
-        Dim strLog As String = Root & "stub.log"
-        IO.File.Delete(strLog)
-        Environment.SetEnvironmentVariable("STUB_LOG", strLog)
+        Dim strLog As String = StubLog()
         ' Media Center's shell stand-in, where MONO_IOMAP finds C:\WINDOWS\eHome\ehshell.exe.
         IO.Directory.CreateDirectory("/WINDOWS/eHome")
         IO.File.Copy(Repository & "stubs/Players/ehshell.sh", "/WINDOWS/eHome/ehshell.exe", True)
