@@ -2,9 +2,9 @@
 # Starts mymovies.exe as its installer leaves it: lays out the install folder (the build output,
 # its config kept when it exists, renvivan.dll in Modules, the localization and images) and the
 # database folder (mymovies.mdb made from src/mymovies.sql, kept when it exists, Covers and
-# Photos), names both in Mono's registry
-# (InstallPath and DatabasePath under HKLM\Software\My Movies, keeping a DatabasePath that is
-# already there) and runs the program under Mono.
+# Photos), names both in Mono's registry (InstallPath and DatabasePath under
+# HKLM\Software\My Movies, keeping a DatabasePath that is already there) and runs the program
+# under Mono.
 #   MYMOVIES_HOME   the folder that holds install/ and database/ (default ~/mymovies)
 #   --install-only  lays everything out and stops there
 #   WEBSITE_PORT    the port of the stand-in web site (stubs/WebSite), started when nothing

@@ -378,8 +378,8 @@ Partial Public Class AddMovie
                                    ByVal eventArgs As System.EventArgs) _
         Handles Me.Activated, Me.Shown
 
-        ' Activated fires every time the form gains focus, so this flag makes UpgradeDatabase run
-        ' only on the first activation.
+        ' Shown fires once and Activated every time the form gains focus (and not at all without a
+        ' window manager), so this flag makes UpgradeDatabase run only the first time either fires.
         If bolFirstLoad Then
 
             bolFirstLoad = False
