@@ -34,6 +34,16 @@ Public Class CollectionJobs : Inherits InstalledTest
 
         objCollection.AddTitle("No such provider", "1002", True, "", 0)
         Assert.True(objCollection.AddTitleFinished() And objCollection.AddTitleFailed())
+
+        ' A row that the database refuses ends the job, finished and failed.
+        Sql("CREATE TRIGGER tgrRefuse BEFORE UPDATE ON tblTitles BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        objCollection.UpdateTitle("DVD-venner.dk", "1002", CInt(Sql("SELECT intId FROM tblTitles WHERE nvcLocalTitle LIKE 'Aliens%'")))
+        Assert.True(Poll(AddressOf objCollection.UpdateTitleFinished, 20))
+        Assert.True(objCollection.UpdateTitleFailed())
+        Sql("CREATE TRIGGER tgrRefuseNew BEFORE INSERT ON tblTitles BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        objCollection.AddTitle("DVD-venner.dk", "1003", True, "", 0)
+        Assert.True(Poll(AddressOf objCollection.AddTitleFinished, 20))
+        Assert.True(objCollection.AddTitleFailed())
     End Sub
 
     ''' <summary>
@@ -54,6 +64,8 @@ Public Class CollectionJobs : Inherits InstalledTest
     <Fact>
     Public Sub EveryViewModeBuildsItsFocusTable()
         TwoTitles()
+        ' An apostrophe and markup in a title keep every item a script array.
+        Sql("UPDATE tblTitles SET nvcLocalTitle = 'Alien''s <Director>' WHERE intId = 1")
         Dim objCollection As New MyMovies.collection
         For Each astrView() As String In {New String() {"Titles", "", "", "nvcLocalTitle", "Alien"}, _
                                          New String() {"Titles", "Actor", "1", "nvcLocalTitle", "Alien"}, _
@@ -85,6 +97,11 @@ Public Class CollectionJobs : Inherits InstalledTest
         Assert.Contains("'Blade Runner'", objCollection.GetFocusSearchTable("Titles", "blade", False))
         Assert.Contains("Blade&nbsp;Runner", objCollection.GetFocusSearchTableHTML())
         Assert.Equal("", objCollection.GetFocusSearchTable("Titles", "casablanca", False))
+        ' A title's markup characters are shown as text.
+        Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, intCertification) VALUES ('Tom & Jerry <b>', '', 5)")
+        objCollection.GetFocusSearchTable("Titles", "jerry", False)
+        Assert.Contains("Tom&nbsp;&amp;&nbsp;Jerry&nbsp;&lt;b&gt;", objCollection.GetFocusSearchTableHTML())
+        Sql("DELETE FROM tblTitles WHERE nvcLocalTitle LIKE 'Tom%'")
 
         ' Jet compares text without regard to case: the title that starts with "b" comes first.
         Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, intCertification) VALUES ('Aliens - tilbage', 'Aliens', 5)")
@@ -121,6 +138,14 @@ Public Class CollectionJobs : Inherits InstalledTest
         Assert.True(objCollection.ParentalTitleAllowed(2, False, 4))
         Assert.False(objCollection.ParentalTitleAllowed(1, False, 4))
         objCollection.SetRestriction("*", "")
+
+        ' A name with an apostrophe is found again, and kept once.
+        objCollection.SetRestriction("O'Brien", "R")
+        objCollection.SetRestriction("O'Brien", "PG-13")
+        Assert.Equal("PG-13", objCollection.GetRestriction("O'Brien"))
+        Dim xmlConfig As New XmlDocument
+        xmlConfig.Load(InstallPath & "mymovies.exe.config")
+        Assert.Equal(1, xmlConfig.SelectNodes("//restriction[@name = ""O'Brien""]").Count)
     End Sub
 
     <Fact>

@@ -60,6 +60,11 @@ Public Class MachineJobs : Inherits InstalledTest
         Poll(Function() IO.File.Exists(strLog) AndAlso IO.File.ReadAllLines(strLog).Length >= 2, 10)
         Assert.Equal(New String() {"daemon -unmount 0", "daemon -mount 0," & Root & "films/Alien.iso"}, IO.File.ReadAllLines(strLog))
 
+        ' A program that can't be started is written to the log, and the program goes on.
+        objCollection.SetConfiguration("D-Tools", Repository & "README.md")
+        Assert.Equal("", objCollection.MountISOFile(Root & "films/Alien.iso"))
+        Assert.True(Poll(Function() IO.File.ReadAllText(InstallPath & "mymovies.log.txt").Contains("Could not start Daemon Tools"), 10))
+
         objCollection.SetConfiguration("D-Tools", Root & "no-such-program")
         Assert.Equal("The disc image program is not configured.", objCollection.MountISOFile(Root & "films/Alien.iso"))
         objCollection.SetConfiguration("D-Tools", "")
@@ -86,6 +91,11 @@ Public Class MachineJobs : Inherits InstalledTest
             objCollection.SetConfiguration("ExternalPlayerParms", "-c ""sleep 1"" {0}")
             Assert.Equal("", objCollection.StartExternalPlayer(Root & "films/Blade Runner.avi"))
             Assert.False(objCollection.IsExternalPlayerExited())
+            Assert.True(Poll(AddressOf objCollection.IsExternalPlayerExited, 10))
+
+            ' A player that can't be started ends the play.
+            objCollection.SetConfiguration("ExternalPlayerPath", Repository & "README.md")
+            Assert.Equal("", objCollection.StartExternalPlayer(Root & "films/Alien.avi"))
             Assert.True(Poll(AddressOf objCollection.IsExternalPlayerExited, 10))
         Finally
             objCollection.SetConfiguration("ExternalPlayerPath", "")
@@ -117,6 +127,18 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal("0:00", objCollection.TimeRemaining())
         Assert.Equal(100000, New IO.FileInfo(strTarget & "/VIDEO_TS/VTS_01_1.VOB").Length)
         Assert.Equal(10000, New IO.FileInfo(strTarget & "/VIDEO_TS/VIDEO_TS.IFO").Length)
+
+        ' A disc taken out before the copy starts fails the copy.
+        objCollection.Copy(Root & "no-disc", strTarget)
+        Assert.True(Poll(AddressOf objCollection.IsFailed, 10))
+        ' A file that can't be written fails the copy; only the VIDEO_TS folder goes.
+        IO.File.WriteAllText(strTarget & "/notes.txt", "")
+        IO.File.Delete(strTarget & "/VIDEO_TS/VTS_01_1.VOB")
+        IO.Directory.CreateDirectory(strTarget & "/VIDEO_TS/VTS_01_1.VOB")
+        objCollection.Copy(strDisc, strTarget)
+        Assert.True(Poll(Function() Not IO.Directory.Exists(strTarget & "/VIDEO_TS"), 10))
+        Assert.True(objCollection.IsFailed())
+        Assert.True(IO.File.Exists(strTarget & "/notes.txt"))
     End Sub
 
     <Fact>
@@ -150,7 +172,7 @@ Public Class MachineJobs : Inherits InstalledTest
             regSettings.SetValue("enableAlwaysOnTop", "1")
         End Using
         Using regDevice As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\MediaCenterPeripheral\DeviceTable\Xbox")
-            regDevice.SetValue("DvcFN", "Xbox 360")
+            regDevice.SetValue("DvcFN", "Anna's Xbox 360")
             regDevice.SetValue("DvcUserAcct", "Mcx1")
         End Using
         Using regCommand As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("TheaterTek.playback\shell\open\command")
@@ -158,7 +180,7 @@ Public Class MachineJobs : Inherits InstalledTest
         End Using
         Assert.Equal("False", objCollection.ButtonSoundsEnabled())
         Assert.Equal("True", objCollection.AlwaysOnTopEnabled())
-        Assert.Equal("new Array('Xbox 360','Mcx1')", objCollection.GetExtenderDevices())
+        Assert.Equal("new Array('Anna\'s Xbox 360','Mcx1')", objCollection.GetExtenderDevices())
         Assert.Equal("/opt/theatertek/tt", objCollection.GetTheaterTekInstallPath())
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Settings, False)
     End Sub
@@ -176,8 +198,10 @@ Public Class MachineJobs : Inherits InstalledTest
         Touch(strFilms & "Blade Runner/part2.avi")
         Touch(strFilms & "Casablanca/film.iso")
         Touch(strFilms & "Notes/readme.txt")
+        Touch(strFilms & "Tom & Jerry/part1.avi")
+        Touch(strFilms & "Tom & Jerry/part2.avi")
         FreshDatabase()
-        For Each strFolder As String In New String() {"Alien", "Blade Runner", "Casablanca", "Notes", "Gone"}
+        For Each strFolder As String In New String() {"Alien", "Blade Runner", "Casablanca", "Notes", "Gone", "Tom & Jerry"}
             Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcFolder) VALUES ('" & strFolder & "', '" & strFilms & strFolder & "')")
         Next
         Dim objCollection As New MyMovies.collection
@@ -191,6 +215,9 @@ Public Class MachineJobs : Inherits InstalledTest
         Assert.Equal(strFilms & "Casablanca/film.iso", objCollection.GetFirstCompatibleVideo(3, False, True, False))
         Assert.Equal("", objCollection.GetFirstCompatibleVideo(4, False, True, False))
         Assert.StartsWith("-2|", objCollection.GetFirstCompatibleVideo(5, False, True, False))
+        ' A playlist of files whose names hold an ampersand is still XML.
+        objCollection.GetFirstCompatibleVideo(6, False, True, False)
+        Call New XmlDocument().Load(strFilms & "Tom & Jerry/mymovies.wpl")
         Assert.Equal("-5", objCollection.GetFirstCompatibleVideo(99, False, True, False))
 
         ' An Xbox 360 extender gets the playlist written anew; another extender the first video.

@@ -121,6 +121,7 @@ Partial Class collection
         Dim g As Graphics = Graphics.FromImage(thumb)
         g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g.DrawImage(imgImage, 0, 0, origWidth, origHeight)
+        g.Dispose()
 
         thumb.Save(GetDatabasePath() & "Covers/" & pmgCleanImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumb.Dispose()
@@ -133,7 +134,10 @@ Partial Class collection
         g1.DrawImage(imgImage, 0, 0, origWidth, origHeight)
         ' The 56x56 badge sits in the top-right corner, which assumes the thumbnail is at least 56
         ' wide.
-        g1.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), origWidth - 56, 0, 56, 56)
+        Dim imgOnline As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+        g1.DrawImage(imgOnline, origWidth - 56, 0, 56, 56)
+        imgOnline.Dispose()
+        g1.Dispose()
 
         thumbOnline.Save(GetDatabasePath() & "Covers/" & strOnlineImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumbOnline.Dispose()
@@ -144,7 +148,10 @@ Partial Class collection
 
         g2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g2.DrawImage(imgImage, 0, 0, origWidth, origHeight)
-        g2.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), origWidth - 56, 0, 56, 56)
+        Dim imgOut As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+        g2.DrawImage(imgOut, origWidth - 56, 0, 56, 56)
+        imgOut.Dispose()
+        g2.Dispose()
 
         thumbOut.Save(GetDatabasePath() & "Covers/" & strOutImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumbOut.Dispose()

@@ -434,6 +434,7 @@ Public Class MyAddIn
                                 If CInt(objRegistryKey.GetValue("EnableRefreshRateChange", 0)) = 1 Then
                                     blnRefreshRateWMCEnabled = True
                                 End If
+                                objRegistryKey.Close()
                             End If
                         End If
 
@@ -628,6 +629,9 @@ Public Class MyAddIn
                                         If Not Common.IsDriveMounted(strDriveItem) Then
                                             Common.WriteLog("MCML.Launch.Launch." + Thread.CurrentThread.Name + " - Drive '" + strDriveItem + "' is not mounted", LogLevel.Debug, "log.txt", True)
 
+                                            ' Each drive is typed on its own, so an empty drive
+                                            ' does not keep the type of the drive before it.
+                                            strType = Nothing
                                             If Common.IsValidDVD(strDriveItem) = 0 Then
                                                 strType = "DVD"
                                             ElseIf Common.IsValidHDDVD(strDriveItem) = 0 Then
@@ -671,7 +675,9 @@ Public Class MyAddIn
 
                                                             Dim objAutoPlayRegistryKey As Microsoft.Win32.RegistryKey = objRegistryKey.OpenSubKey(strRegKey, False)
 
-                                                            If Not objAutoPlayRegistryKey Is Nothing Then
+                                                            ' A handler without an AppId can't be launched, so it is
+                                                            ' passed over like a missing key.
+                                                            If Not objAutoPlayRegistryKey Is Nothing AndAlso Not objAutoPlayRegistryKey.GetValue("AppId") Is Nothing Then
                                                                 Common.WriteLog("MCML.Launch.Launch." + Thread.CurrentThread.Name + " - AutoPlayKey found", LogLevel.Debug, "log.txt", True)
 
                                                                 ' Entries whose AppId contains this GUID are never

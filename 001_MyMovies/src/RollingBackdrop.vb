@@ -97,9 +97,9 @@ Public Class RollingBackdrop
                             CInt(itmMediaDatabaseItem.objId) & ") AND bitHideSideB = 0 AND (intLocationSideB = 1 OR intLocationSideB = 6) AND bitDoubleSided = 1)"
                         rdrItems = MyMovies.Database.ExecuteReader(cmdTitle, True, True)
                         While rdrItems.Read
-                            ' A NULL row keeps the previous value, so after the loop strLocation
-                            ' holds the last non-NULL location read. The single-title branch of
-                            ' LoadNext builds its paths from it.
+                            ' A NULL row keeps the previous value. For a single title the loop
+                            ' ends at the first folder with images, and the single-title branch
+                            ' of LoadNext builds its paths from it.
                             If rdrItems.IsDBNull(0) = False Then strLocation = rdrItems.GetString(0)
 
                             If strLocation <> "" Then
@@ -130,6 +130,9 @@ Public Class RollingBackdrop
                                         If File.Exists(strLocation & "\" & "fanart.jpg") = True And File.Exists(strLocation & "\" & "fanart1.jpg") = True Then
                                             bolLocationFanArtFiles = True
                                         End If
+                                        ' LoadNext builds its paths from strLocation, so it stays at the
+                                        ' first folder that has the images.
+                                        If bolLocationBackdropFiles Or bolLocationFanArtFiles Then Exit While
                                     End If
 
                                 End If
@@ -175,6 +178,7 @@ Public Class RollingBackdrop
                             End If
                         End If
                     End If
+                    rdrItems.Close()
                     MyMovies.Database.CloseConn(conTitle, True)
                 End If
             End If

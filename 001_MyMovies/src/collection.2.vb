@@ -70,8 +70,9 @@ Partial Public Class collection
                 strCertification = ""
             End If
 
-            ' The reader is closed here, before any of the returns below.
+            ' The reader and the connection are closed here, before any of the returns below.
             drProperty.Close()
+            cnnTitles.Close()
 
             If LCase(strCertification) <> "unrated" Then
                 If arrCertificationsOrder.IndexOf(LCase(strCertification)) > -1 Then
@@ -96,6 +97,7 @@ Partial Public Class collection
 
         Else
             drProperty.Close()
+            cnnTitles.Close()
             ' When no title row matches, Nothing converts to False for a Boolean result, so the
             ' caller sees the title as not allowed.
             Return Nothing
@@ -376,7 +378,7 @@ Partial Public Class collection
                                         intItems = intItems + 1
                                         ' Entries follow the order GetFiles returns, which the
                                         ' framework does not guarantee to be sorted.
-                                        strWPLFiles = strWPLFiles + String.Format(strWPLFileTemplate, strFile)
+                                        strWPLFiles = strWPLFiles + String.Format(strWPLFileTemplate, System.Security.SecurityElement.Escape(strFile))
                                     End If
 
                                 Next
@@ -511,7 +513,7 @@ Partial Public Class collection
 
                                 If fileExtension = ".dvr-ms" Or fileExtension = ".dvr" Or GetPerceivedType(fileExtension) = "Video" Then
                                     intItems = intItems + 1
-                                    strWPLFiles = strWPLFiles + String.Format(strWPLFileTemplate, strFile)
+                                    strWPLFiles = strWPLFiles + String.Format(strWPLFileTemplate, System.Security.SecurityElement.Escape(strFile))
                                 End If
 
                             Next
@@ -637,7 +639,7 @@ Partial Public Class collection
                 End If
 
                 If Not rkPlaybackTestActivation Is Nothing Then
-                    Dim rkPlaybackTestAction As RegistryKey = rkMovieAppData.OpenSubKey("MyMovies", True)
+                    Dim rkPlaybackTestAction As RegistryKey = rkPlaybackTestActivation.OpenSubKey("MyMovies", True)
                     If rkPlaybackTestAction Is Nothing Then
                         rkPlaybackTestAction = rkPlaybackTestActivation.CreateSubKey("MyMovies")
                     End If
@@ -781,7 +783,7 @@ Partial Public Class collection
                 End If
 
                 If Not rkPlaybackTestActivation Is Nothing Then
-                    Dim rkPlaybackTestAction As RegistryKey = rkMovieAppData.OpenSubKey("MyMoviesCopy", True)
+                    Dim rkPlaybackTestAction As RegistryKey = rkPlaybackTestActivation.OpenSubKey("MyMoviesCopy", True)
                     If rkPlaybackTestAction Is Nothing Then
                         rkPlaybackTestAction = rkPlaybackTestActivation.CreateSubKey("MyMoviesCopy")
                     End If

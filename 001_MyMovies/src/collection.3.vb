@@ -521,6 +521,7 @@ Partial Public Class collection
 				End If
 
 				dbReader.Close()
+				dbConnection.Close()
 
 				Return intVersion
 
@@ -716,7 +717,10 @@ Partial Public Class collection
 			Dim DaemonProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(psiDaemon)
 			DaemonProcess.WaitForExit()
 		Catch ex As Exception
-			Throw New Exception("Could not start Daemon Tools", ex)
+			' This runs on the worker thread, where a throw would end the program; the failure
+			' goes to the log.
+			WriteLog("Could not start Daemon Tools - exception: " & ex.Message)
+			Exit Sub
 		End Try
 
 		'Mount the daemon drive with file
@@ -728,7 +732,7 @@ Partial Public Class collection
 		Try
 			System.Diagnostics.Process.Start(psiDaemon)
 		Catch ex As Exception
-			Throw New Exception("Could not start Daemon Tools", ex)
+			WriteLog("Could not start Daemon Tools - exception: " & ex.Message)
 		End Try
 
 	End Sub
@@ -784,9 +788,9 @@ Partial Public Class collection
 
 			WriteLog("Could not start external player - exception: " & ex.Message)
 
-			' This is thrown on the worker thread, so StartExternalPlayer's caller never receives
-			' it.
-			Throw New Exception("Could not start external player.", ex)
+			' This runs on the worker thread, where a throw would end the program. The play is
+			' over, so a caller polling IsExternalPlayerExited goes on.
+			bolExternalPlayerExited = True
 
 		End Try
 

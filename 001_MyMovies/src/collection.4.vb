@@ -120,10 +120,11 @@ Partial Public Class collection
                     strFocusList = strFocusList & tempScript & "|"
 
 
-                    ' Non-breaking spaces and non-breaking hyphens keep each name on one line.
+                    ' The name is encoded first, so markup in it stays text; non-breaking spaces and
+                    ' non-breaking hyphens keep each name on one line.
                     strFocusTableHtml = strFocusTableHtml & _
                     "<tr><td class=""listButtonText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'listButton_pressed')"" onmouseup=""btnHiLite(this.children(0),'listButton_focus')"" onclick=""DoNavigation()"">" & _
-                    Replace(Replace(strTitle, " ", "&nbsp;"), "-", "&#8209;") & _
+                    Replace(Replace(Net.WebUtility.HtmlEncode(strTitle), " ", "&nbsp;"), "-", "&#8209;") & _
                     "<span class=""listButton_dormant"" id=""item" & CStr(i + intCollectionOffset) & """></span></td></tr>"
 
                 Next
@@ -188,7 +189,7 @@ Partial Public Class collection
 
                     strFocusTableHtml = strFocusTableHtml & _
                     "<tr><td class=""listButtonText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'listButton_pressed')"" onmouseup=""btnHiLite(this.children(0),'listButton_focus')"" onclick=""DoNavigation()"">" & _
-                    Replace(Replace(strTitle, " ", "&nbsp;"), "-", "&#8209;") & _
+                    Replace(Replace(Net.WebUtility.HtmlEncode(strTitle), " ", "&nbsp;"), "-", "&#8209;") & _
                     "<span class=""listButton_dormant"" id=""item" & CStr(i + intCollectionOffset) & """></span></td></tr>"
 
                 Next
@@ -254,7 +255,7 @@ Partial Public Class collection
 
                     strFocusTableHtml = strFocusTableHtml & _
                     "<tr><td class=""listButtonText_nofocus"" onmouseover=""useMouse(this)"" onmousedown=""btnHiLite(this.children(0),'listButton_pressed')"" onmouseup=""btnHiLite(this.children(0),'listButton_focus')"" onclick=""DoNavigation()"">" & _
-                    Replace(Replace(strTitle, " ", "&nbsp;"), "-", "&#8209;") & _
+                    Replace(Replace(Net.WebUtility.HtmlEncode(strTitle), " ", "&nbsp;"), "-", "&#8209;") & _
                     "<span class=""listButton_dormant"" id=""item" & CStr(i + intCollectionOffset) & """></span></td></tr>"
 
 

@@ -287,9 +287,10 @@ Partial Public Class collection
                         If strViewMode = "Genres" Then
                             strShortTitle = LocalizationGenreString(strShortTitle)
                         End If
-                        ' Spaces and hyphens become non-breaking so captions do not wrap. Double
-                        ' quotes are encoded so the caption can sit inside an HTML attribute.
-                        strShortTitleEx = Replace(Replace(Replace(strShortTitle, " ", "&nbsp;"), "-", "&#8209;"), """", "&#34;")
+                        ' Spaces and hyphens become non-breaking so captions do not wrap. Markup
+                        ' characters and double quotes are encoded so the caption stays text and
+                        ' can sit inside an HTML attribute.
+                        strShortTitleEx = Replace(Replace(Replace(Net.WebUtility.HtmlEncode(strShortTitle), " ", "&nbsp;"), "-", "&#8209;"), """", "&#34;")
                     Else
                         strShortTitle = ""
                         strShortTitleEx = ""
@@ -432,9 +433,8 @@ Partial Public Class collection
                     strItemHtml = String.Format(xmlNodeOpenItemLink.InnerText, intElement + intOrdinaryItems, intElement, strShortTitleEx, strCover, intCoverBoxWidth, intCoverBoxHeight, strViewMode, strId)
                     Dim strItem As String
                     ' Each item is a JavaScript array literal, and its field order is positional.
-                    ' The item HTML is put between single quotes unescaped, so the link template
-                    ' and its values must not produce a single quote.
-                    strItem = "new Array(" & intNavigationUpId & "," & intNavigationDownId & "," & intNavigationLeftId & "," & intNavigationRightId & ",'" & xmlNodeItemStyle.InnerText & "','" & xmlNodeNoItemStyle.InnerText & "','" & xmlNodeNoItemFocusStyle.InnerText & "','" & xmlNodeStyleDormant.InnerText & "','" & xmlNodeStyleNoFocus.InnerText & "','','" & strItemHtml & "','" & EscapeJavaScript(strShortTitle) & "','" & EscapeJavaScript(strCharacter) & "'," & intCertification & "," & intYear & ",'" & strCertificationName & "','" & strTagline & "'," & intOrdinaryOnline & "," & strId & "," & intOfflineNumber & ")"
+                    ' The item HTML is escaped like the other strings between single quotes.
+                    strItem = "new Array(" & intNavigationUpId & "," & intNavigationDownId & "," & intNavigationLeftId & "," & intNavigationRightId & ",'" & xmlNodeItemStyle.InnerText & "','" & xmlNodeNoItemStyle.InnerText & "','" & xmlNodeNoItemFocusStyle.InnerText & "','" & xmlNodeStyleDormant.InnerText & "','" & xmlNodeStyleNoFocus.InnerText & "','','" & EscapeJavaScript(strItemHtml) & "','" & EscapeJavaScript(strShortTitle) & "','" & EscapeJavaScript(strCharacter) & "'," & intCertification & "," & intYear & ",'" & strCertificationName & "','" & strTagline & "'," & intOrdinaryOnline & "," & strId & "," & intOfflineNumber & ")"
                     ' Items are separated by "|". The trailing separator is removed on return.
                     strMovieIds = strMovieIds & strItem & "|"
                     Dim intEmptyImageWidth As Object

@@ -175,7 +175,7 @@ Partial Public Class collection
                     strLink = String.Format(xmlOpenItemLink.InnerText, intOrdinaryItems + (intCount + 1), intOrdinaryItems + (intCount + 1), strReplacedTitle, "", 0, 0, "", strHtmlIdentifier)
 
                     ' --- Create the javascript <td>
-                    strButtonCode = "new Array(" & intButtonUp & "," & intButtonDown & "," & intButtonLeft & "," & intButtonRight & ",'" & xmlFocusClass.InnerText & "','" & xmlNoFocusClass.InnerText & "','" & xmlDormantClass.InnerText & "','" & xmlTableDormantClass.InnerText & "','" & xmlTableNoFocusClass.InnerText & "','','" & EscapeJavaScript(strLink) & "','" & EscapeJavaScript(strCannonicalTitle) & "','" & EscapeJavaScript(strItemTagLine) & "',null,null,null,null,null,'" & EscapeJavaScript(strTitleIdentifier) & "',null)"
+                    strButtonCode = "new Array(" & intButtonUp & "," & intButtonDown & "," & intButtonLeft & "," & intButtonRight & ",'" & xmlFocusClass.InnerText & "','" & xmlNoFocusClass.InnerText & "','" & xmlDormantClass.InnerText & "','" & xmlTableDormantClass.InnerText & "','" & xmlTableNoFocusClass.InnerText & "','','" & EscapeJavaScript(strLink) & "','" & EscapeJavaScript(strCannonicalTitle) & "','',null,null,null,null,null,'" & EscapeJavaScript(strTitleIdentifier) & "',null)"
                     strAllButtons = strAllButtons & strButtonCode & "|"
 
                     ' --- Create the focus <td>
@@ -525,32 +525,35 @@ Partial Public Class collection
 
         ' --- Open the connection
         objConnection.Open()
+        Try
+            objCommand = objConnection.CreateCommand()
+            ' Only the name is text. The other values are Integers, so they go in unquoted.
+            objCommand.CommandText = "INSERT INTO tblFilters (nvcName, intOnline, intWatched, intLentOut, intMinProductionYear, intMaxProductionYear, intMinRuntime, intMaxRuntime, intMinRating, intMaxRating, intMinCertification, intMaxCertification) VALUES ('" & SecureSQL(strName) & "'," & intOnline & "," & intWatched & "," & intLentOut & "," & intMinProductionYear & ", " & intMaxProductionYear & ", " & intMinRuntime & ", " & intMaxRuntime & ", " & intMinRating & ", " & intMaxRating & ", " & intMinCertification & ", " & intMaxCertification & ")"
+            objCommand.ExecuteNonQuery()
 
-        objCommand = objConnection.CreateCommand()
-        ' Only the name is text. The other values are Integers, so they go in unquoted.
-        objCommand.CommandText = "INSERT INTO tblFilters (nvcName, intOnline, intWatched, intLentOut, intMinProductionYear, intMaxProductionYear, intMinRuntime, intMaxRuntime, intMinRating, intMaxRating, intMinCertification, intMaxCertification) VALUES ('" & SecureSQL(strName) & "'," & intOnline & "," & intWatched & "," & intLentOut & "," & intMinProductionYear & ", " & intMaxProductionYear & ", " & intMinRuntime & ", " & intMaxRuntime & ", " & intMinRating & ", " & intMaxRating & ", " & intMinCertification & ", " & intMaxCertification & ")"
-        objCommand.ExecuteNonQuery()
+            objCommand = objConnection.CreateCommand()
+            ' The new filter's id is taken as the largest intId. This assumes ids are ascending and
+            ' that no other filter is inserted between these two commands.
+            objCommand.CommandText = "SELECT intId FROM tblFilters ORDER BY intId DESC;"
+            intFilterId = CInt(objCommand.ExecuteScalar)
 
-        objCommand = objConnection.CreateCommand()
-        ' The new filter's id is taken as the largest intId. This assumes ids are ascending and
-        ' that no other filter is inserted between these two commands.
-        objCommand.CommandText = "SELECT intId FROM tblFilters ORDER BY intId DESC;"
-        intFilterId = CInt(objCommand.ExecuteScalar)
+            ' strGenres holds genre ids separated by "|". For example "3|7|" adds genres 3 and 7.
+            ' Empty entries are skipped, and a non-numeric entry makes CInt throw.
+            strItems = strGenres.Split("|"c)
 
-        ' strGenres holds genre ids separated by "|". For example "3|7|" adds genres 3 and 7.
-        ' Empty entries are skipped, and a non-numeric entry makes CInt throw.
-        strItems = strGenres.Split("|"c)
+            For Each strItem In strItems
+                If Not strItem = "" Then
+                    objCommand = objConnection.CreateCommand()
+                    objCommand.CommandText = "INSERT INTO tblFilterGenre (intFilter, intGenre) VALUES (" & intFilterId & ", " & CInt(strItem) & ")"
+                    objCommand.ExecuteNonQuery()
+                End If
+            Next strItem
 
-        For Each strItem In strItems
-            If Not strItem = "" Then
-                objCommand = objConnection.CreateCommand()
-                objCommand.CommandText = "INSERT INTO tblFilterGenre (intFilter, intGenre) VALUES (" & intFilterId & ", " & CInt(strItem) & ")"
-                objCommand.ExecuteNonQuery()
-            End If
-        Next strItem
-
-        ' Returns True whenever no exception was raised.
-        Return True
+            ' Returns True whenever no exception was raised.
+            Return True
+        Finally
+            objConnection.Close()
+        End Try
     End Function
 
     Public Function RemoveFilter(ByVal intItemId As Integer) As Boolean

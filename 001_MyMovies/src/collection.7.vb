@@ -624,62 +624,68 @@ Partial Public Class collection
 
         ' create target folder - only the parent folder, not the VIDEO_TS folder
         WriteLog("CopyThread - CreateDirectory '" & strTargetFolder & "\VIDEO_TS" & "'")
-        ' CreateDirectory also creates the missing parent folders, and it does nothing if the
-        ' folder already exists.
-        System.IO.Directory.CreateDirectory(strTargetFolder & "\VIDEO_TS")
+        Try
+            ' CreateDirectory also creates the missing parent folders, and it does nothing if the
+            ' folder already exists.
+            System.IO.Directory.CreateDirectory(strTargetFolder & "\VIDEO_TS")
 
-        ' update target folder to reflect the VIDEO_TS folder
-        strTargetFolder = strTargetFolder & "\VIDEO_TS"
+            ' update target folder to reflect the VIDEO_TS folder
+            strTargetFolder = strTargetFolder & "\VIDEO_TS"
 
-        ' The totals are reset here, on the copy thread, so progress read before this point still
-        ' reflects the previous copy.
-        intTotalSourceBytes = 0
+            ' The totals are reset here, on the copy thread, so progress read before this point still
+            ' reflects the previous copy.
+            intTotalSourceBytes = 0
 
-        ' get all the files
-        strFiles = Directory.GetFiles(strSourceFolder)
+            ' get all the files
+            strFiles = Directory.GetFiles(strSourceFolder)
 
-        ' get total file size
-        For Each strSourceFile In strFiles
-            strSourceFileInfo = New FileInfo(strSourceFile)
-            intTotalSourceBytes = intTotalSourceBytes + strSourceFileInfo.Length
-        Next
-        WriteLog("CopyThread - Total File Size '" & intTotalSourceBytes.ToString & "'")
+            ' get total file size
+            For Each strSourceFile In strFiles
+                strSourceFileInfo = New FileInfo(strSourceFile)
+                intTotalSourceBytes = intTotalSourceBytes + strSourceFileInfo.Length
+            Next
+            WriteLog("CopyThread - Total File Size '" & intTotalSourceBytes.ToString & "'")
 
-        ' reset progress
-        intTotalFinishedBytes = 0
-        datCopyStarted = Now
+            ' reset progress
+            intTotalFinishedBytes = 0
+            datCopyStarted = Now
 
-        ' copy files
-        bolFinished = False
-        bolFailed = False
+            ' copy files
+            bolFinished = False
+            bolFailed = False
 
-        ' copy all files
-        For Each strSourceFile In strFiles
+            ' copy all files
+            For Each strSourceFile In strFiles
 
-            ' get only the filename
-            strFile = Right$(strSourceFile, Len(strSourceFile) - InStrRev(strSourceFile, IO.Path.DirectorySeparatorChar))
+                ' get only the filename
+                strFile = Right$(strSourceFile, Len(strSourceFile) - InStrRev(strSourceFile, IO.Path.DirectorySeparatorChar))
 
-            ' This takes the text after the last backslash. For example,
-            ' "D:\VIDEO_TS\VTS_01_1.VOB" (24 chars, last "\" at 12) gives "VTS_01_1.VOB".
-            WriteLog("CopyThread - CopyFile '" & strSourceFile & "' - TargetFolder '" & strTargetFolder & "\" & strFile & "'")
-            If CopyFile(strSourceFile, strTargetFolder & "\" & strFile) = False Then
-                ' if copy fails, we stop the thread and delete the folder
-                WriteLog("CopyThread - Copy Failed")
-                bolFinished = True
-                bolFailed = True
+                ' This takes the text after the last backslash. For example,
+                ' "D:\VIDEO_TS\VTS_01_1.VOB" (24 chars, last "\" at 12) gives "VTS_01_1.VOB".
+                WriteLog("CopyThread - CopyFile '" & strSourceFile & "' - TargetFolder '" & strTargetFolder & "\" & strFile & "'")
+                If CopyFile(strSourceFile, strTargetFolder & "\" & strFile) = False Then
+                    ' if copy fails, we stop the thread and delete the folder
+                    WriteLog("CopyThread - Copy Failed")
+                    bolFinished = True
+                    bolFailed = True
 
-                ' delete folder
-                WriteLog("CopyThread - Deleting Folder")
-                ' This deletes the whole folder that was passed to Copy, together with anything
-                ' already in it, not only the VIDEO_TS subfolder created below it. Files copied
-                ' before the failure are removed with it.
-                System.IO.Directory.Delete(strTargetFolderShared, True)
-                Exit For
-            Else
-                ' success
-            End If
+                    ' delete folder
+                    WriteLog("CopyThread - Deleting Folder")
+                    ' Only the VIDEO_TS folder that the copy writes to is deleted, with the files
+                    ' copied before the failure; the rest of the folder passed to Copy stays.
+                    System.IO.Directory.Delete(strTargetFolder, True)
+                    Exit For
+                Else
+                    ' success
+                End If
 
-        Next
+            Next
+        Catch ex As Exception
+            ' The disc is gone or the target can't be written. A throw here, on the copy thread,
+            ' would end the program, so the copy ends failed.
+            WriteLog("CopyThread - Failed: " & ex.Message)
+            bolFailed = True
+        End Try
 
         WriteLog("CopyThread - Ending")
         ' This is reached on the failure path as well, so IsFinished alone does not mean success.
@@ -899,7 +905,7 @@ Partial Public Class collection
             If strPath = "" Then Return objReturn
 
             ' get key
-            Dim objKey As RegistryKey = objMachineRoot.OpenSubKey(strPath, True)
+            Dim objKey As RegistryKey = objMachineRoot.OpenSubKey(strPath, False)
             Dim intCount As Integer
 
             If Not objKey Is Nothing Then

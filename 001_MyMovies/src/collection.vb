@@ -280,7 +280,8 @@ Public Partial Class collection
         xmlConfiguration.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' get configuration item
-        xmlItem = xmlConfiguration.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = '" & Replace(strName, "'", "&apos;") & "']")
+        ' A Windows user name holds no double quote, so it can be the XPath literal's quote.
+        xmlItem = xmlConfiguration.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = """ & strName & """]")
         If Not xmlItem Is Nothing Then
             ' fine
             SetNodeAttribute(xmlItem, "name", strName)
@@ -459,10 +460,9 @@ Public Partial Class collection
         cmdData.CommandText = "SELECT nvcName FROM tblFilters ORDER BY nvcName;"
         drData = cmdData.ExecuteReader()
         Do While drData.Read()
-            ' The names are wrapped in single quotes as they are. A name containing a quote is not
-            ' escaped.
+            ' The names are escaped and wrapped in single quotes.
             strName = drData.GetValue(0)
-            strOutput &= "'" & strName & "'" & "|"
+            strOutput &= "'" & EscapeJavaScript(strName) & "'" & "|"
         Loop
         cnnData.Close()
 
@@ -573,7 +573,8 @@ Public Partial Class collection
         xmlConfiguration.Load(GetInstallPath() & "mymovies.exe.config")
 
         ' get configuration item
-        xmlItem = xmlConfiguration.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = '" & Replace(strName, "'", "&apos;") & "']")
+        ' A Windows user name holds no double quote, so it can be the XPath literal's quote.
+        xmlItem = xmlConfiguration.SelectSingleNode("configuration/appSettings/restrictions/restriction[@name = """ & strName & """]")
         If Not xmlItem Is Nothing Then
             Return GetNodeAttribute(xmlItem, "value", Nothing)
         Else
@@ -662,7 +663,7 @@ Public Partial Class collection
                 strUser = regDevice.GetValue("DvcUserAcct")
                 ' Each device becomes a script-style array literal of friendly name and user
                 ' account. A missing DeviceTable key yields "".
-                strResult = "new Array('" & strFriendlyName & "','" & strUser & "')"
+                strResult = "new Array('" & EscapeJavaScript(strFriendlyName) & "','" & EscapeJavaScript(strUser) & "')"
 
                 strOutput = strOutput & strResult & "|"
             Next

@@ -29,12 +29,14 @@ Partial Public Class collection
             Dim DBConnection, DBRecords As Object
             Dim XmlDoc As XmlDocument
 
+            ' Without a connection or a recordset the job ends here, finished and failed.
             Try
                 DBConnection = CreateObject("ADODB.Connection")
             Catch Ex As Exception
                 strProcessDescription = LocalizationStringShared(10505, "")
                 bolFinished = True
                 bolFailed = True
+                Exit Sub
             End Try
 
             Try
@@ -43,6 +45,7 @@ Partial Public Class collection
                 strProcessDescription = LocalizationStringShared(10505, "")
                 bolFinished = True
                 bolFailed = True
+                Exit Sub
             End Try
 
             Try
@@ -51,6 +54,8 @@ Partial Public Class collection
                 strProcessDescription = LocalizationStringShared(10465, "")
                 bolFinished = True
                 bolFailed = True
+                DBConnection.Close()
+                Exit Sub
             End Try
 
             'Laden der Daten
@@ -361,10 +366,17 @@ Partial Public Class collection
                                 & "', nvcDataProvider = '" & SecureSQL(objDataProvider.ProviderName) & "', nvcDataProviderId = '" & SecureSQL(strIdentifier) & "' WHERE intId = " & intTitleId
                         DBConnection.Execute(strUpdateSql)
                     Catch excError As Exception
-                        ' On a failed UPDATE the exception message is shown and the method ends;
-                        ' bolFinished is not set on this path.
+                        ' On a failed UPDATE the exception message is shown, the database is
+                        ' closed, the title released, and the job ends finished and failed.
                         bolFailed = True
                         strProcessDescription = "Fail: " & excError.Message
+                        DBRecords.Close()
+                        DBConnection.Close()
+                        Try
+                            objDataProvider.ReleaseTitle(strIdentifier)
+                        Catch excRelease As Exception
+                        End Try
+                        bolFinished = True
                         Exit Sub
                     End Try
 
