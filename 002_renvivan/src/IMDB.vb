@@ -152,7 +152,8 @@ Public Class IMDB
       ' Extract all found movies.
       intTitleCounter = InStr(strHtmlCode, "Tabeloverskrift1")
 
-      Do While InStr(intTitleCounter, strHtmlCode, "film_fakta.asp?dvd_id=") > 0
+      ' A page without the results table has no hits.
+      Do While intTitleCounter > 0 AndAlso InStr(intTitleCounter, strHtmlCode, "film_fakta.asp?dvd_id=") > 0
 
         ' Get the unique identifier
         intStartPosition = InStr(intTitleCounter, strHtmlCode, "film_fakta.asp?dvd_id=") + 22
@@ -319,8 +320,10 @@ Public Class IMDB
 
         '1.	Title **
         strContents = ""
-        ' Adding 3 skips "<b>"; the title is the bold text after "Dansk titel:".
-        intStartPosition = InStr(InStr(strHtmlCode, "Dansk titel:"), strHtmlCode, "<b>") + 3
+        ' Adding 3 skips "<b>"; the title is the bold text after "Dansk titel:". A page without
+        ' the label leaves the position at 0, as with the other labels below.
+        intStartPosition = InStr(strHtmlCode, "Dansk titel:")
+        If intStartPosition > 0 Then intStartPosition = InStr(intStartPosition, strHtmlCode, "<b>") + 3
         If intStartPosition > 0 Then intEndPosition = InStr(intStartPosition, strHtmlCode, "</b>") Else intEndPosition = 0
         If intStartPosition > 0 Then strContents = Trim(Mid(strHtmlCode, intStartPosition, intEndPosition - intStartPosition))
 
@@ -336,7 +339,8 @@ Public Class IMDB
         '3.	OriginalTitle
         Dim strOriginalTitle As String = strContents
         ' Adding 14 skips "<p class=" (9 characters) and the five characters after it.
-        intStartPosition = InStr(InStr(strHtmlCode, "Engelsk titel:"), strHtmlCode, "<p class=") + 14
+        intStartPosition = InStr(strHtmlCode, "Engelsk titel:")
+        If intStartPosition > 0 Then intStartPosition = InStr(intStartPosition, strHtmlCode, "<p class=") + 14
         If intStartPosition > 0 Then intEndPosition = InStr(intStartPosition, strHtmlCode, "</td>") Else intEndPosition = 0
         If intStartPosition > 0 Then strOriginalTitle = Trim(Mid(strHtmlCode, intStartPosition, intEndPosition - intStartPosition))
 
@@ -354,8 +358,9 @@ Public Class IMDB
         '5.	Description **
         Dim strDescription As String = ""
         ' This search starts from the position left by the original-title lookup, so it must stay
-        ' after that step. Adding 7 moves past the six-character "</div>" and one more character.
-        intStartPosition = InStr(InStr(intStartPosition, strHtmlCode, "<div align=""right"">"), strHtmlCode, "</div>") + 7
+        ' after that step, or from the start without it. Adding 7 moves past the six-character
+        ' "</div>" and one more character.
+        intStartPosition = InStr(InStr(Math.Max(intStartPosition, 1), strHtmlCode, "<div align=""right"">"), strHtmlCode, "</div>") + 7
         If intStartPosition > 0 Then intEndPosition = InStr(intStartPosition, strHtmlCode, "</td>") Else intEndPosition = 0
         If intStartPosition > 0 Then
           strDescription = Mid(strHtmlCode, intStartPosition, intEndPosition - intStartPosition)
@@ -373,7 +378,8 @@ Public Class IMDB
         nodTitle.AppendChild(nodDescription)
 
         '6.	ProductionYear **
-        intStartPosition = InStr(InStr(strHtmlCode, "Dansk titel:"), strHtmlCode, "(") + 1
+        intStartPosition = InStr(strHtmlCode, "Dansk titel:")
+        If intStartPosition > 0 Then intStartPosition = InStr(intStartPosition, strHtmlCode, "(") + 1
         If intStartPosition > 0 Then intEndPosition = InStr(intStartPosition, strHtmlCode, ")") Else intEndPosition = 0
 
         Dim intProductionYear As Integer = 1900
@@ -395,7 +401,8 @@ Public Class IMDB
         '8.	ReleaseDate
         Dim dtmReleaseTemp As DateTime
         Dim strReleaseDate As String = ""
-        intStartPosition = InStr(InStr(strHtmlCode, "DVD release:"), strHtmlCode, "<td")
+        intStartPosition = InStr(strHtmlCode, "DVD release:")
+        If intStartPosition > 0 Then intStartPosition = InStr(intStartPosition, strHtmlCode, "<td")
         If intStartPosition > 0 Then
           Try
             intStartPosition = InStr(intStartPosition, strHtmlCode, ">") + 1
@@ -420,7 +427,8 @@ Public Class IMDB
 
         '9.	Genres **
         nodGenres = xmlResultDocument.CreateElement("Genres")
-        intStartPosition = InStr(InStr(strHtmlCode, "Genre:"), strHtmlCode, "<p class=""8p"">") + 16
+        intStartPosition = InStr(strHtmlCode, "Genre:")
+        If intStartPosition > 0 Then intStartPosition = InStr(intStartPosition, strHtmlCode, "<p class=""8p"">") + 16
         If intStartPosition > 0 Then intEndPosition = InStr(intStartPosition, strHtmlCode, "<font") Else intEndPosition = 0
 
         Dim strGenre As String = "Other"
@@ -522,7 +530,8 @@ Public Class IMDB
         nodTitle.AppendChild(nodRatingBase)
 
         '15.	MPAARating
-        intStartPosition = InStr(InStr(strHtmlCode, "Mere info:"), strHtmlCode, "<td")
+        intStartPosition = InStr(strHtmlCode, "Mere info:")
+        If intStartPosition > 0 Then intStartPosition = InStr(intStartPosition, strHtmlCode, "<td")
         If intStartPosition > 0 Then intEndPosition = InStr(intStartPosition, strHtmlCode, "</td>") Else intEndPosition = 0
         Dim strMoreInfoLink As String = ""
         If intStartPosition > 0 Then
@@ -889,7 +898,8 @@ Public Class IMDB
 
               intCurrentProcessNumber = 5
 
-              If strCoverHtmlCode <> "" Then
+              ' A cover page with neither marker names no item, and the title gets no cover.
+              If strCoverHtmlCode <> "" And (InStr(strCoverHtmlCode, "You clicked on this item...") <> 0 Or InStr(strCoverHtmlCode, "DVD Search Results:") <> 0) Then
                 ' Get Amazon item id
                 If InStr(strCoverHtmlCode, "You clicked on this item...") <> 0 Then
                   intStartPosition = InStr(strCoverHtmlCode, "/exec/obidos/tg/detail/-/") + 25

@@ -157,22 +157,27 @@ Public Module Server
     End Function
 
     ''' <summary>
-    ''' The films whose local or original title holds the text, as the film site lists them.
+    ''' The films whose local or original title holds the text, as the film site lists them; a
+    ''' search without hits gets a page without the results table.
     ''' </summary>
     Private Function Search(ByVal strText As String) As Response
         Dim objHtml As New StringBuilder("<html><body><table><tr><td class=""Tabeloverskrift1"">Titel</td></tr>")
+        Dim bolHits As Boolean = False
         For Each xmlFilm As XmlElement In xmlSite.SelectNodes("/site/film")
             If InStr(xmlFilm.GetAttribute("title") & "|" & xmlFilm.GetAttribute("original"), strText, CompareMethod.Text) > 0 Then
                 objHtml.Append("<tr><td><a href=""film_fakta.asp?dvd_id=" & xmlFilm.GetAttribute("id") & """>" & H(xmlFilm.GetAttribute("title")) & "</a></td></tr>")
+                bolHits = True
             End If
         Next
+        If Not bolHits Then Return Page("<html><body>0 film</body></html>")
         Return Page(objHtml.Append("</table></body></html>").ToString())
     End Function
 
     Private Function FilmPage(ByVal xmlFilm As XmlElement) As Response
         If xmlFilm Is Nothing Then Return NotFound()
-        Dim strMoreInfo As String = "-"
-        If xmlFilm.HasAttribute("imdb") Then strMoreInfo = "<a href=""http://www.imdb.com/title/" & xmlFilm.GetAttribute("imdb") & "/"">IMDb</a>"
+        ' A film without a page at the other site has no more-info row.
+        Dim strMoreInfo As String = ""
+        If xmlFilm.HasAttribute("imdb") Then strMoreInfo = "<tr><td>Mere info:</td><td><a href=""http://www.imdb.com/title/" & xmlFilm.GetAttribute("imdb") & "/"">IMDb</a></td></tr>" & vbCrLf
         Return Page("<html><body><table>" & vbCrLf & _
             "<tr><td>Dansk titel:</td><td><b>" & H(xmlFilm.GetAttribute("title")) & "</b> (" & xmlFilm.GetAttribute("year") & ")</td></tr>" & vbCrLf & _
             "<tr><td>Engelsk titel:</td><td><p class=""8p"">" & H(xmlFilm.GetAttribute("original")) & "</td></tr>" & vbCrLf & _
@@ -180,7 +185,7 @@ Public Module Server
             "<tr><td>DVD release:</td><td>" & xmlFilm.GetAttribute("release") & "</td></tr>" & vbCrLf & _
             "<tr><td>Genre:</td><td><p class=""8p"">  " & H(xmlFilm.GetAttribute("genre")) & "<font size=""1""></font></td></tr>" & vbCrLf & _
             "<tr><td>Anmeldelser:</td><td><img src=""/images/stars/" & xmlFilm.GetAttribute("stars") & ".gif""> (12 medlemmers karakter)</td></tr>" & vbCrLf & _
-            "<tr><td>Mere info:</td><td>" & strMoreInfo & "</td></tr>" & vbCrLf & _
+            strMoreInfo & _
             "</table></body></html>")
     End Function
 
