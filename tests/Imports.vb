@@ -83,7 +83,8 @@ Public Class Importing : Inherits InstalledTest
         "<Actors><Actor><FirstName>Sigourney</FirstName><LastName>Weaver</LastName><Role>Ripley</Role></Actor></Actors>" & _
         "<Credits><Credit><FirstName>Ridley</FirstName><LastName>Scott</LastName><CreditType>Direction</CreditType></Credit></Credits></DVD>"
     Private Const Ordered As String = "<DVD><ID>DVD2</ID><Title>Aliens</Title><CollectionType>Ordered</CollectionType></DVD>"
-    Private Const Blade As String = "<DVD><ID>DVD3</ID><Title>Blade Runner</Title><CollectionType>Owned</CollectionType></DVD>"
+    ' Its notes name an online folder without the closing bracket.
+    Private Const Blade As String = "<DVD><ID>DVD3</ID><Title>Blade Runner</Title><CollectionType>Owned</CollectionType><Notes>[ONLINELOCATION=""/films</Notes></DVD>"
 
     <Fact>
     Public Sub DVDProfilerImportAddsOwnedTitlesAndRemovesThoseNoLongerExported()

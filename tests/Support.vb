@@ -44,14 +44,15 @@ Public Class Support : Inherits InstalledTest
         FreshDatabase()
         Assert.Equal("You have the newest version." & vbLf, CheckForUpdates(Net.WebRequest.DefaultWebProxy))
 
-        ' A site that offers a newer version: a copy of the stand-in with another version.
+        ' A site that offers a newer version, one revision up: a copy of the stand-in with that
+        ' version.
         Dim strSite As String = Root & "newsite/"
         If IO.Directory.Exists(strSite) Then IO.Directory.Delete(strSite, True)
         IO.Directory.CreateDirectory(strSite)
         For Each strFile As String In IO.Directory.GetFiles(Repository & "stubs/WebSite/bin/Debug/net48")
             IO.File.Copy(strFile, strSite & IO.Path.GetFileName(strFile))
         Next
-        IO.File.WriteAllText(strSite & "site.xml", IO.File.ReadAllText(strSite & "site.xml").Replace("version=""3.5.0.0""", "version=""3.6.0.0"""))
+        IO.File.WriteAllText(strSite & "site.xml", IO.File.ReadAllText(strSite & "site.xml").Replace("version=""3.5.0.0""", "version=""3.5.0.1"""))
         Dim intPort As Integer = StartWebSite(strSite & "WebSite.exe")
         Dim strMessage As String = ""
         Assert.Equal("http://www.filmshelf.example/", Opened(Sub() strMessage = CheckForUpdates(New Net.WebProxy("http://127.0.0.1:" & intPort), DialogResult.Yes)))

@@ -216,6 +216,14 @@ Public Class Titles : Inherits InstalledTest
             Assert.Equal(0L, Count("SELECT COUNT(*) FROM tblTitleActor"))
             Assert.Empty(IO.Directory.GetFiles(DatabasePath & "Covers", "*" & strCover & ".jpg"))
             Assert.Equal(0, cmbMovies.Items.Count)
+
+            ' A title whose cover is NULL is deleted too.
+            Search(frm, "blade")
+            CallPrivate(frm, "AddTitle", "", 0)
+            Sql("UPDATE tblTitles SET nvcCover = NULL")
+            cmbMovies.SelectedIndex = 0
+            Answering(Sub() CallPrivate(frm, "btnDeleteTitle_Click", Nothing, EventArgs.Empty), DialogResult.Yes)
+            Assert.Equal(0L, Count("SELECT COUNT(*) FROM tblTitles"))
         End Using
     End Sub
 

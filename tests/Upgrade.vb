@@ -5,6 +5,7 @@
 Public Class Upgrade : Inherits InstalledTest
 
     Private Const Guid As String = "0b5e4b9e-6a53-4a63-9f4e-2f1c3c2b7a10"
+    Private Const CoverGuid As String = "7c1d2e3f-4a5b-4c6d-8e7f-9a0b1c2d3e4f"
 
     <Fact>
     Public Sub AFirstVersionDatabaseIsBroughtStepByStepToTheCurrentVersion()
@@ -27,8 +28,11 @@ Public Class Upgrade : Inherits InstalledTest
         Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, intRating, intRuntime, nvcFolder, nvcCover, intCoverWidth, intCoverHeight, bitOnline, intOfflineNumber, bitWatched, nvcUrl, intGenre) " & _
             "VALUES ('Alien', 'Alien', 'In space.', 'Ridley Scott', 1, 0, -1, -1, '', '" & DatabasePath & "Covers/alien.jpg', 300, 420, 0, 1, 0, 'http://www.imdb.com/title/tt0078748', 1)")
         Sql("INSERT INTO tblTitleActor (intTitle, intActor) VALUES (1, 1)")
+        ' A cover that a run of the cover step, stopped partway, already converted into NewCovers.
+        Sql("INSERT INTO tblTitles (nvcLocalTitle, nvcCover, intCoverWidth, intCoverHeight, bitOnline, intOfflineNumber, bitWatched, nvcUrl, intGenre) VALUES ('Aliens', '" & CoverGuid & "', 30, 42, 0, 2, 0, '', 1)")
+        IO.Directory.CreateDirectory(DatabasePath & "NewCovers")
         ' The photos as the first versions stored them: a file name and a bare GUID.
-        For Each strFile As String In New String() {"Photos/ridley.jpg", "Photos/" & Guid, "Covers/alien.jpg"}
+        For Each strFile As String In New String() {"Photos/ridley.jpg", "Photos/" & Guid, "Covers/alien.jpg", "NewCovers/" & CoverGuid & ".jpg"}
             Using bmp As New Bitmap(30, 42)
                 bmp.Save(DatabasePath & strFile, Imaging.ImageFormat.Jpeg)
             End Using
@@ -48,6 +52,8 @@ Public Class Upgrade : Inherits InstalledTest
         Assert.Equal("Science-Fiction", Sql("SELECT nvcName FROM tblGenres, tblTitleGenre WHERE tblGenres.intId = intGenre"))
         Assert.Contains("Ridley Scott was born", CStr(Sql("SELECT ntxBiography FROM tblDirectors")))
         Assert.Equal(4, IO.Directory.GetFiles(DatabasePath & "Covers", "*" & Sql("SELECT nvcCover FROM tblTitles") & ".jpg").Length)
+        Assert.Equal(CoverGuid, Sql("SELECT nvcCover FROM tblTitles WHERE nvcLocalTitle = 'Aliens'"))
+        Assert.True(IO.File.Exists(DatabasePath & "Covers/" & CoverGuid & ".jpg"))
         For Each strTable As String In New String() {"tblActors", "tblDirectors"}
             Assert.True(IO.File.Exists(DatabasePath & "Photos/" & Sql("SELECT nvcImage FROM " & strTable) & ".jpg"), strTable)
         Next

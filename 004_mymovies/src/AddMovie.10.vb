@@ -110,7 +110,9 @@ Partial Public Class AddMovie
 
     Private Sub mitUpdates_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mitUpdates.Click
 
-        Dim intDifference As Integer
+        ' A Double, so that a version differing only in its last digit (a tenth here) compares
+        ' as newer.
+        Dim intDifference As Double
         Dim strUpdatedVersion As String
         Dim strCurrentVersion As String = ""
 
@@ -344,6 +346,8 @@ Partial Public Class AddMovie
         Catch ex As Exception
             MsgBox("There was a problem checking for the folder usage.")
             Return False
+        Finally
+            oleConnection.Close()
         End Try
     End Function
     Private Sub WriteImportStatusLog(ByVal strMessage As String)
@@ -418,6 +422,7 @@ Partial Public Class AddMovie
                     End If
                 End If
             Loop Until strLine Is Nothing
+            objReader.Close()
 
             WriteImportStatusLog(LocalizationString(10276))
 

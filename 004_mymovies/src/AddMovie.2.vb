@@ -450,7 +450,7 @@ Partial Public Class AddMovie
             Do
 
                 RetVal = RetVal & Strings.Left(HtmlDoc, BegTag - 1)
-                EndTag = InStr(HtmlDoc, ">")
+                EndTag = InStr(BegTag, HtmlDoc, ">")
                 If EndTag Then
                     HtmlDoc = Mid(HtmlDoc, EndTag + 1)
                     BegTag = InStr(HtmlDoc, "<")

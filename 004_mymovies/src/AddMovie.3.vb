@@ -88,6 +88,7 @@ Partial Public Class AddMovie
                             gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
                             myNewBitmap1.Save(GetDatabasePath() & "Covers/" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr.Dispose()
                             myNewBitmap1.Dispose()
 
 
@@ -100,8 +101,11 @@ Partial Public Class AddMovie
                             ' The 56x56 badge is placed in the top-right corner of the thumbnail.
                             ' On a thumbnail narrower than 56 pixels the badge runs past the left
                             ' edge and is clipped.
-                            gr3.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), imgWidth - 56, 0, 56, 56)
+                            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+                                gr3.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
+                            End Using
                             p.Save(GetDatabasePath() & "Covers/" & filename_onl, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr3.Dispose()
                             p.Dispose()
 
                             Dim p1 As System.Drawing.Bitmap
@@ -110,8 +114,11 @@ Partial Public Class AddMovie
                             gr4 = System.Drawing.Graphics.FromImage(p1)
                             gr4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr4.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            gr4.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), imgWidth - 56, 0, 56, 56)
+                            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+                                gr4.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
+                            End Using
                             p1.Save(GetDatabasePath() & "Covers/" & filename_out, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr4.Dispose()
                             p1.Dispose()
                             ' From here on, the dialog's file name refers to the copy in the
                             ' Covers folder rather than the file the user picked.
@@ -158,6 +165,7 @@ Partial Public Class AddMovie
                             gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
                             myNewBitmap1.Save(GetDatabasePath() & "Covers/" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr.Dispose()
                             myNewBitmap1.Dispose()
 
 
@@ -167,8 +175,11 @@ Partial Public Class AddMovie
                             gr3 = System.Drawing.Graphics.FromImage(p)
                             gr3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr3.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            gr3.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), imgWidth - 56, 0, 56, 56)
+                            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+                                gr3.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
+                            End Using
                             p.Save(GetDatabasePath() & "Covers/" & filename_onl, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr3.Dispose()
                             p.Dispose()
 
                             Dim p1 As System.Drawing.Bitmap
@@ -177,8 +188,11 @@ Partial Public Class AddMovie
                             gr4 = System.Drawing.Graphics.FromImage(p1)
                             gr4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             gr4.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
-                            gr4.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), imgWidth - 56, 0, 56, 56)
+                            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+                                gr4.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
+                            End Using
                             p1.Save(GetDatabasePath() & "Covers/" & filename_out, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            gr4.Dispose()
                             p1.Dispose()
                             OpenCoverFile.FileName = GetDatabasePath() & "Covers\" & filename
                         End If

@@ -294,12 +294,17 @@ Partial Public Class AddMovie
 
     Private Sub lstActors_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lstActors.SelectedIndexChanged
 
-        ' Selecting an actor loads the name for editing and switches the button caption.
+        ' Selecting an actor loads the name for editing and switches the button caption; with
+        ' nothing selected, a click adds a new actor.
         btnAddEditActor.Text = LocalizationString(10076)
 
         If lstActors.SelectedIndex > -1 Then
 
             txtActor.Text = CStr(lstActors.Items(lstActors.SelectedIndex))
+
+        Else
+
+            btnAddEditActor.Text = LocalizationString(10028)
 
         End If
 

@@ -311,6 +311,8 @@ Partial Public Class AddMovie
             Me.txtRating.Text = dbrMovies.GetInt32(6)
             Me.txtRuntime.Text = dbrMovies.GetInt32(7)
 
+            ' The previous title's cover is released before it is replaced.
+            If (Not picCover.Image Is Nothing) Then picCover.Image.Dispose()
             If (Not dbrMovies.IsDBNull(8)) Then
                 If (dbrMovies.GetString(8) <> "") Then
                     ' Covers live beside the database as Covers\<nvcCover>.jpg; a missing file
@@ -467,6 +469,7 @@ Partial Public Class AddMovie
         lstActors.Items.Clear()
 
         If (bolClearCover = True) Then
+            If (Not picCover.Image Is Nothing) Then picCover.Image.Dispose()
             picCover.Image = Nothing
             OpenCoverFile.FileName = ""
         End If
@@ -503,8 +506,8 @@ Partial Public Class AddMovie
             ' The cover id is read before the row is deleted, because it cannot be looked up
             ' afterwards.
             dbCmd.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & aryEditMovieIds.Item(cmbMovies.SelectedIndex)
-            Dim strCoverID As String = dbCmd.ExecuteScalar
-            ' Nothing and "" both mean the title has no cover, so no files are touched.
+            ' A NULL cover reads as "", so the title has no cover and no files are touched.
+            Dim strCoverID As String = Convert.ToString(dbCmd.ExecuteScalar)
             If (Not (strCoverID Is Nothing Or strCoverID = "")) Then
                 ' The cover shown in picCover may be this same file, so it is disposed first;
                 ' otherwise File.Delete would fail on the open file.
@@ -542,14 +545,17 @@ Partial Public Class AddMovie
             dbCmd.CommandText = "DELETE FROM tblTitleActor WHERE intTitle = " & aryEditMovieIds.Item(cmbMovies.SelectedIndex)
             dbCmd.ExecuteNonQuery()
 
+            dbCmd.CommandText = "DELETE FROM tblTitleGenre WHERE intTitle = " & aryEditMovieIds.Item(cmbMovies.SelectedIndex)
+            dbCmd.ExecuteNonQuery()
+
             dbCon.Close()
 
-            sbpStatus.Text = LocalizationString(10080)
-
             ' Reloading first and then cancelling resets the form to an empty, non-editing state
-            ' against the new list.
+            ' against the new list; the message is shown after that, which clears the status.
             PopulateCmbMovies()
             btnCancelEdit_Click(Nothing, Nothing)
+
+            sbpStatus.Text = LocalizationString(10080)
         End If
     End Sub
 

@@ -621,8 +621,9 @@ Partial Public Class AddMovie
                     strCoverUrl = objDataReader.GetString(2)
                 End If
                 ' A cover path that no longer exists on disk is cleared in the database instead of
-                ' being kept.
-                If strCoverUrl <> "" Then
+                ' being kept. A cover already converted by an earlier run that stopped partway is a
+                ' bare GUID with its files in NewCovers, and stays.
+                If strCoverUrl <> "" And Not File.Exists(GetDatabasePath() & "NewCovers\" & strCoverUrl & ".jpg") Then
                     If File.Exists(strCoverUrl) = True Then
                         Dim pic As Image
                         pic = Image.FromFile(strCoverUrl)
@@ -668,6 +669,7 @@ Partial Public Class AddMovie
                         thumbnail.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         thumbnail.DrawImage(picCover.Image, 0, 0, intThumbWidth, intThumbHeight)
                         newImage.Save(GetDatabasePath() & "NewCovers/" & sThumbList, Drawing.Imaging.ImageFormat.Jpeg)
+                        thumbnail.Dispose()
                         newImage.Dispose()
                         ' Online thumbnail
                         thumbnailLoanOnline = New Bitmap(picCover.Image, intThumbWidth, intThumbHeight)
@@ -676,16 +678,22 @@ Partial Public Class AddMovie
                         thumbnailLoanOnlineGraphics.DrawImage(picCover.Image, 0, 0, intThumbWidth, intThumbHeight)
                         ' The online and out variants overlay a 56 x 56 badge from the install
                         ' Images folder in the top-right corner, at x = width - 56.
-                        thumbnailLoanOnlineGraphics.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intThumbWidth - 56, 0, 56, 56)
+                        Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+                            thumbnailLoanOnlineGraphics.DrawImage(imgBadge, intThumbWidth - 56, 0, 56, 56)
+                        End Using
                         thumbnailLoanOnline.Save(GetDatabasePath() & "NewCovers/" & sOnLoan, Drawing.Imaging.ImageFormat.Jpeg)
+                        thumbnailLoanOnlineGraphics.Dispose()
                         thumbnailLoanOnline.Dispose()
                         ' Out thumbnail
                         thumbnailLoanOut = New Bitmap(picCover.Image, intThumbWidth, intThumbHeight)
                         thumbnailLoanOutGraphics = Graphics.FromImage(thumbnailLoanOut)
                         thumbnailLoanOutGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                         thumbnailLoanOutGraphics.DrawImage(picCover.Image, 0, 0, intThumbWidth, intThumbHeight)
-                        thumbnailLoanOutGraphics.DrawImage(Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intThumbWidth - 56, 0, 56, 56)
+                        Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+                            thumbnailLoanOutGraphics.DrawImage(imgBadge, intThumbWidth - 56, 0, 56, 56)
+                        End Using
                         thumbnailLoanOut.Save(GetDatabasePath() & "NewCovers/" & sOut, Drawing.Imaging.ImageFormat.Jpeg)
+                        thumbnailLoanOutGraphics.Dispose()
                         thumbnailLoanOut.Dispose()
                         objCmd2 = objConn2.CreateCommand
                         objCmd2.CommandText = "UPDATE tblTitles SET nvcCover = '" & SecureSQL(sGuid) & "' WHERE intId = " & intTitleId

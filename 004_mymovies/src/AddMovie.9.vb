@@ -190,11 +190,11 @@ Partial Public Class AddMovie
                                                 ' [ONLINELOCATION="D:\M"], the tag starts at 1, so
                                                 ' Start is 18 (the D), the "]" is at 23, Pointer is
                                                 ' 22, and Mid takes 22 - 18 = 4 characters: D:\M.
-                                                ' Without a closing "]", Pointer is -1, the length
-                                                ' is negative, and Mid throws.
+                                                ' Without a closing "]", Pointer is -1, and the
+                                                ' folder is empty, so the title is not online.
                                                 Start = InStr(Text, "[ONLINELOCATION=", CompareMethod.Binary) + 17
                                                 Pointer = InStr(Start, Text, "]", CompareMethod.Binary) - 1
-                                                Dim Folder As String = Mid(Text, Start, Pointer - Start)
+                                                Dim Folder As String = Mid(Text, Start, Math.Max(Pointer - Start, 0))
                                                 ' A title is marked online only when the folder
                                                 ' exists on this machine at import time.
                                                 If Directory.Exists(Folder) Then
@@ -315,6 +315,7 @@ Partial Public Class AddMovie
                                             intDirector = movieDBReader.GetInt32(0)
                                             movieDBReader.Close()
 
+                                            If Not picActor.Image Is Nothing Then picActor.Image.Dispose()
                                             picActor.Image = Nothing
                                             ' Headshots are found by the full name as built above,
                                             ' for example HEADSHOTS\First Middle Last.gif. A GIF
@@ -356,6 +357,7 @@ Partial Public Class AddMovie
                                                 ' In VB a Nothing string compares equal to "", so a
                                                 ' NULL nvcImage also counts as having no photo.
                                                 If nvcImage = "" Then
+                                                    If Not picActor.Image Is Nothing Then picActor.Image.Dispose()
                                                     picActor.Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtCrew & ".gif") Then
                                                         picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtCrew & ".gif")
@@ -454,6 +456,7 @@ Partial Public Class AddMovie
 
                                             MyBitmap.Save(GetDatabasePath() & "Covers/" & nCoverThumbnail, Imaging.ImageFormat.Jpeg)
 
+                                            myGraphic.Dispose()
                                             MyBitmap.Dispose()
 
                                             ' ---------------------------------
@@ -468,9 +471,12 @@ Partial Public Class AddMovie
                                             ' A 56 x 56 badge is drawn in the top-right corner of
                                             ' the online variant. The out variant below uses the
                                             ' same placement.
-                                            myGraphic.DrawImage(Image.FromFile(GetInstallPath() & "Images/Online.png"), x - 56, 0, 56, 56)
+                                            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+                                                myGraphic.DrawImage(imgBadge, x - 56, 0, 56, 56)
+                                            End Using
 
                                             MyBitmap.Save(GetDatabasePath() & "Covers/" & nCoverOnline, Imaging.ImageFormat.Jpeg)
+                                            myGraphic.Dispose()
                                             MyBitmap.Dispose()
 
                                             ' ---------------------------------
@@ -482,15 +488,19 @@ Partial Public Class AddMovie
 
                                             myGraphic.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                                             myGraphic.DrawImage(picCover.Image, 0, 0, x, y)
-                                            myGraphic.DrawImage(Image.FromFile(GetInstallPath() & "Images/Out.png"), x - 56, 0, 56, 56)
+                                            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+                                                myGraphic.DrawImage(imgBadge, x - 56, 0, 56, 56)
+                                            End Using
 
                                             MyBitmap.Save(GetDatabasePath() & "Covers/" & nCoverOut, Imaging.ImageFormat.Jpeg)
+                                            myGraphic.Dispose()
                                             MyBitmap.Dispose()
 
 
                                             ' Only the GUID is stored. Readers rebuild each file
                                             ' name from the prefix, the GUID and ".jpg".
                                             nvcCover = NewFile
+                                            If Not picCover.Image Is Nothing Then picCover.Image.Dispose()
                                             picCover.Image = Nothing
                                         End If
                                         ' -------------------------------------
@@ -637,6 +647,7 @@ Partial Public Class AddMovie
                                                 ' headshot is only taken when no photo is stored
                                                 ' yet.
                                                 If nvcImage = "" Then
+                                                    If Not picActor.Image Is Nothing Then picActor.Image.Dispose()
                                                     picActor.Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".gif") Then
                                                         picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtActor & ".gif")
@@ -666,6 +677,7 @@ Partial Public Class AddMovie
                                                 If movieDBReader.Read Then
                                                     intActor = movieDBReader.GetInt32(0)
                                                     movieDBReader.Close()
+                                                    If Not picActor.Image Is Nothing Then picActor.Image.Dispose()
                                                     picActor.Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & txtActor & ".gif") Then
                                                         picActor.Image = Image.FromFile(SelectImportFolder.SelectedPath & "/HEADSHOTS/" & txtActor & ".gif")

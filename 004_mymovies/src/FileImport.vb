@@ -60,6 +60,7 @@ Public Class FileImport
                     End If
                 End If
             Loop Until sValue Is Nothing
+            sr.Close()
         End If
     End Sub
 
@@ -85,8 +86,10 @@ Public Class FileImport
     End Function
 
     Private Sub InitializeLocalization()
-        Dim strLanguage As String = LocalizationLanguage()
+        Dim strLanguage As String
+        ' A missing config or install key falls back like a missing file.
         Try
+            strLanguage = LocalizationLanguage()
             xmlLocalization = New xml.XmlDocument
             ' Joined without a separator, so InstallPath must end with a backslash.
             xmlLocalization.Load(GetInstallPath() & "Localization\localization_" & strLanguage & ".xml")
@@ -128,7 +131,9 @@ Public Class FileImport
         Dim MyMovies As Microsoft.Win32.RegistryKey
         RegistrySoftware = RegistryLM.OpenSubKey("Software")
         MyMovies = RegistrySoftware.OpenSubKey("My Movies")
-        Return MyMovies.GetValue("InstallPath", "")
+        GetInstallPath = MyMovies.GetValue("InstallPath", "")
+        MyMovies.Close()
+        RegistrySoftware.Close()
     End Function
 
 #End Region

@@ -86,5 +86,7 @@ Public Class ImportStatus
         Dim rkSoftware As RegistryKey = Registry.LocalMachine.OpenSubKey("Software")
         Dim rkApp As RegistryKey = rkSoftware.OpenSubKey("My Movies")
         GetInstallPath = rkApp.GetValue("InstallPath", "")
+        rkApp.Close()
+        rkSoftware.Close()
     End Function
 End Class

@@ -56,6 +56,7 @@ Partial Public Class AddMovie
 
             grxThumbnailCover.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
             bmpThumbnailCover.Save(GetDatabasePath() & "Covers/" & strThumbnail, System.Drawing.Imaging.ImageFormat.Jpeg)
+            grxThumbnailCover.Dispose()
             bmpThumbnailCover.Dispose()
 
             Dim bmpOnlineCover As New Bitmap(picCover.Image, intNewWidth, intNewHeight)
@@ -64,9 +65,12 @@ Partial Public Class AddMovie
 
             grxOnlineCover.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
             ' The 56x56 badge goes in the top-right corner; at width 100 it starts at x = 44.
-            grxOnlineCover.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png"), intNewWidth - 56, 0, 56, 56)
+            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+                grxOnlineCover.DrawImage(imgBadge, intNewWidth - 56, 0, 56, 56)
+            End Using
 
             bmpOnlineCover.Save(GetDatabasePath() & "Covers/" & strOnline, System.Drawing.Imaging.ImageFormat.Jpeg)
+            grxOnlineCover.Dispose()
             bmpOnlineCover.Dispose()
 
             Dim bmpOutCover As New Bitmap(picCover.Image, intNewWidth, intNewHeight)
@@ -74,9 +78,12 @@ Partial Public Class AddMovie
             grxOutCover.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
 
             grxOutCover.DrawImage(picCover.Image, 0, 0, intNewWidth, intNewHeight)
-            grxOutCover.DrawImage(System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png"), intNewWidth - 56, 0, 56, 56)
+            Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+                grxOutCover.DrawImage(imgBadge, intNewWidth - 56, 0, 56, 56)
+            End Using
 
             bmpOutCover.Save(GetDatabasePath() & "Covers/" & strOut, System.Drawing.Imaging.ImageFormat.Jpeg)
+            grxOutCover.Dispose()
             bmpOutCover.Dispose()
 
             ' Later code reads this path as the sign that a cover exists: it sets the cover size
@@ -116,6 +123,7 @@ Partial Public Class AddMovie
             objRecordSet = CreateObject("ADODB.Recordset")
         Catch ex As Exception
             MsgBox(LocalizationString(10443))
+            objConnection.Close()
             Exit Sub
         End Try
 
@@ -421,6 +429,8 @@ Partial Public Class AddMovie
                 End If
             Next
         End If
+
+        objConnection.Close()
 
         SetAmountReached()
 
