@@ -70,6 +70,17 @@ Public Class Tray : Inherits InstalledTest
         Refresh()
         Assert.Equal(2, Stored().FindFeed(Root & "rss/news.xml").Statistics.ItemCount())
         Assert.Equal(1, Stored().FindFeed(Root & "rss/journal.xml").Statistics.ItemCount())
+
+        ' A list that can't be read fails that update alone; the next one reads the feeds.
+        oList = Stored()
+        oList.FindFeed(Root & "rss/journal.xml").StartDate = Now.AddDays(-1)
+        IO.File.WriteAllText(Root & "rss/journal.xml", "<rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"" xmlns=""http://purl.org/rss/1.0/"">" & _
+            "<item><title>Paper</title><link>http://journal.example/1</link></item><item><title>Review</title><link>http://journal.example/2</link></item></rdf:RDF>")
+        IO.File.WriteAllText(IO.Path.Combine(strData, "feeds.xml"), "<feeds><feed")
+        Assert.ThrowsAny(Of Exception)(Sub() Refresh())
+        oList.SaveFeedList()
+        Refresh()
+        Assert.Equal(2, Stored().FindFeed(Root & "rss/journal.xml").Statistics.ItemCount())
     End Sub
 
     <Fact>

@@ -67,30 +67,34 @@ Friend Module TrayApplication
         Dim oList As FeedManager = New FeedManager
         If Not mbRunning Then
             mbRunning = True
-            SetThreadExecutionState(ContinuousFlag Or DisplayRequiredFlag Or SystemRequiredFlag)
-            Dim oRect As Rectangle
-            moFormUpdate = New ReaderForm
-            oRect = Screen.GetWorkingArea(moFormUpdate)
-            oRect.X = oRect.Width - moFormUpdate.Width
-            oRect.Y = oRect.Height - moFormUpdate.Height
-            moFormUpdate.SetBounds(oRect.X, oRect.Y, moFormUpdate.Width, moFormUpdate.Height)
-            moFormUpdate.Show()
-            Dim strFile As String = GetDataDirectory()
-            For iLoop As Integer = 1 To 3
-                If oList.LoadFeeds(strFile) Then
-                    ProcessItems(oList, bShow)
-                    For iSave As Integer = 1 To 3
-                        If oList.SaveFeedList() Then Exit For
-                    Next
-                    Exit For
-                End If
-            Next
-            'Hide and dispose the current RSS form!
-            moFormUpdate.Hide()
-            moFormUpdate.Dispose()
-            moFormUpdate = Nothing
-            SetThreadExecutionState(ContinuousFlag)
-            mbRunning = False
+            ' Whatever fails below, the state is cleared, so the next update runs.
+            Try
+                SetThreadExecutionState(ContinuousFlag Or DisplayRequiredFlag Or SystemRequiredFlag)
+                Dim oRect As Rectangle
+                moFormUpdate = New ReaderForm
+                oRect = Screen.GetWorkingArea(moFormUpdate)
+                oRect.X = oRect.Width - moFormUpdate.Width
+                oRect.Y = oRect.Height - moFormUpdate.Height
+                moFormUpdate.SetBounds(oRect.X, oRect.Y, moFormUpdate.Width, moFormUpdate.Height)
+                moFormUpdate.Show()
+                Dim strFile As String = GetDataDirectory()
+                For iLoop As Integer = 1 To 3
+                    If oList.LoadFeeds(strFile) Then
+                        ProcessItems(oList, bShow)
+                        For iSave As Integer = 1 To 3
+                            If oList.SaveFeedList() Then Exit For
+                        Next
+                        Exit For
+                    End If
+                Next
+            Finally
+                'Hide and dispose the current RSS form!
+                moFormUpdate.Hide()
+                moFormUpdate.Dispose()
+                moFormUpdate = Nothing
+                SetThreadExecutionState(ContinuousFlag)
+                mbRunning = False
+            End Try
         Else
             mbShowing = bShow
             moTimerRetry.Enabled = True

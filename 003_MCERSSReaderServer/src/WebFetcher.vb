@@ -32,6 +32,8 @@ Friend Class WebFetcher
         hInternet = InternetOpen(USER_AGENT, lngAccessType, strProxyName, Nothing, lngFlags)
 
         If Not hInternet.Equals(IntPtr.Zero) Then
+            ' The bytes are gathered and decoded once, so a character of several bytes stays whole.
+            Dim stmData As New IO.MemoryStream
             Dim hURL As Integer
             hURL = InternetOpenUrl(hInternet, strMonURL, strHeader, strHeader.Length, INTERNET_FLAG_RELOAD, lngUrlHandle)
             If hURL <> 0 Then
@@ -39,14 +41,11 @@ Friend Class WebFetcher
                     Dim hFile As Integer = hURL
                     TryDownload = InternetReadFile(hFile, bufRead, 262144, lngBytesRead) <> 0
                     If TryDownload And lngBytesRead > 0 Then
-                        Dim sb As New StringBuilder
-                        For i As Integer = 0 To lngBytesRead - 1
-                            sb.Append(Chr(bufRead(i)))
-                        Next
-                        strResult = strResult & sb.ToString
+                        stmData.Write(bufRead, 0, lngBytesRead)
                         System.Windows.Forms.Application.DoEvents()
                     End If
                 Loop While TryDownload And lngBytesRead > 0
+                strResult = Encoding.UTF8.GetString(stmData.ToArray())
                 InternetCloseHandle(hURL)
             End If
             InternetCloseHandle(hInternet.ToInt32)
