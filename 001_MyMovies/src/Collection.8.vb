@@ -134,9 +134,9 @@ Partial Class collection
         g1.DrawImage(imgImage, 0, 0, origWidth, origHeight)
         ' The 56x56 badge sits in the top-right corner, which assumes the thumbnail is at least 56
         ' wide.
-        Dim imgOnline As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
-        g1.DrawImage(imgOnline, origWidth - 56, 0, 56, 56)
-        imgOnline.Dispose()
+        Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
+            g1.DrawImage(imgBadge, origWidth - 56, 0, 56, 56)
+        End Using
         g1.Dispose()
 
         thumbOnline.Save(GetDatabasePath() & "Covers/" & strOnlineImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
@@ -148,9 +148,9 @@ Partial Class collection
 
         g2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g2.DrawImage(imgImage, 0, 0, origWidth, origHeight)
-        Dim imgOut As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
-        g2.DrawImage(imgOut, origWidth - 56, 0, 56, 56)
-        imgOut.Dispose()
+        Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
+            g2.DrawImage(imgBadge, origWidth - 56, 0, 56, 56)
+        End Using
         g2.Dispose()
 
         thumbOut.Save(GetDatabasePath() & "Covers/" & strOutImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
