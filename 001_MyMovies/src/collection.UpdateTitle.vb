@@ -7,12 +7,12 @@ Imports System.Drawing
 Imports System.Drawing.Image
 
 ''' <summary>
-''' The methods of the Variables part of the collection object.
+''' The worker that updates a title of the collection from its data provider.
 ''' </summary>
 
 Partial Public Class collection
 
-#Region "Variables"
+#Region "Update Title"
 
     ''' <summary>
     ''' Contains the arguments of the thread that updates a title.
