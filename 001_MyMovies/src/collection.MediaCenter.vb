@@ -27,28 +27,28 @@ Partial Public Class collection
 	''' </summary>
 	Public Sub UnregisterCopy()
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg1SubKey As RegistryKey
-		Dim reg2Key As RegistryKey
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regMediaCenter As RegistryKey
+		Dim regAutoPlay As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
+		regMediaCenter = regLocal.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regMediaCenter Is Nothing Then
 
-			reg2Key = reg1SubKey.OpenSubKey("AutoPlayHandlers", True)
+			regAutoPlay = regMediaCenter.OpenSubKey("AutoPlayHandlers", True)
 
-			If Not reg2Key Is Nothing Then
+			If Not regAutoPlay Is Nothing Then
 
-				dim reg3Key As RegistryKey = reg2Key.OpenSubKey("EventHandlers", True)
+				dim regEventHandlers As RegistryKey = regAutoPlay.OpenSubKey("EventHandlers", True)
 
-				If Not reg3Key is nothing then
+				If Not regEventHandlers is nothing then
 
-					dim reg4Key as RegistryKey = reg3Key.OpenSubKey("PlayDVDMovieOnArrival", True)
+					dim regDVDArrival as RegistryKey = regEventHandlers.OpenSubKey("PlayDVDMovieOnArrival", True)
 					
-					if Not reg4Key Is nothing Then
+					if Not regDVDArrival Is nothing Then
 
 						Try
-							reg4Key.DeleteValue("MyMoviesCopy")
+							regDVDArrival.DeleteValue("MyMoviesCopy")
 						Catch ex As Exception
 				
 						End Try
@@ -57,18 +57,18 @@ Partial Public Class collection
 
 				End If
 
-				Dim reg5Key As RegistryKey = reg2Key.OpenSubKey("Handlers", True)
+				Dim regHandlers As RegistryKey = regAutoPlay.OpenSubKey("Handlers", True)
 
-				If Not reg5Key Is Nothing Then
-					Dim reg6Key As RegistryKey = reg5Key.OpenSubKey("MyMoviesCopy", True)
-					If Not reg6Key Is Nothing Then
+				If Not regHandlers Is Nothing Then
+					Dim regCopyHandler As RegistryKey = regHandlers.OpenSubKey("MyMoviesCopy", True)
+					If Not regCopyHandler Is Nothing Then
 						' All steps share one Try, so if either value is already missing, the
 						' close and the subkey delete are skipped.
 						Try
-							reg6Key.DeleteValue("Action")
-							reg6Key.DeleteValue("InvokeMCL")
-							reg6Key.Close()
-							reg5Key.DeleteSubKey("MyMoviesCopy")
+							regCopyHandler.DeleteValue("Action")
+							regCopyHandler.DeleteValue("InvokeMCL")
+							regCopyHandler.Close()
+							regHandlers.DeleteSubKey("MyMoviesCopy")
 						Catch ex As Exception
 						End Try
 					End If
@@ -88,25 +88,25 @@ Partial Public Class collection
 
 		WriteLog("CheckCopy")
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg1SubKey As RegistryKey
-		Dim reg2Key As RegistryKey
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regMediaCenter As RegistryKey
+		Dim regAutoPlay As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
+		regMediaCenter = regLocal.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regMediaCenter Is Nothing Then
 
-			reg2Key = reg1SubKey.OpenSubKey("AutoPlayHandlers", True)
+			regAutoPlay = regMediaCenter.OpenSubKey("AutoPlayHandlers", True)
 
-			If Not reg2Key Is Nothing Then
+			If Not regAutoPlay Is Nothing Then
 
-				dim reg4Key As RegistryKey = reg2Key.OpenSubKey("Handlers", True)
+				dim regHandlers As RegistryKey = regAutoPlay.OpenSubKey("Handlers", True)
 
-				If Not reg4Key Is nothing Then
+				If Not regHandlers Is nothing Then
 
-					Dim reg3Key As RegistryKey = reg4Key.OpenSubKey("MyMoviesCopy", True)
+					Dim regCopyHandler As RegistryKey = regHandlers.OpenSubKey("MyMoviesCopy", True)
 
-					If Not reg3Key Is Nothing Then
+					If Not regCopyHandler Is Nothing Then
 							
 						WriteLog("CheckCopy - Return True")
 
@@ -146,65 +146,65 @@ Partial Public Class collection
 
 		Dim strMyMovies As String = LocalizationString(99998)
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg1SubKey As RegistryKey
-		Dim reg2Key As RegistryKey
-		Dim reg3Key As RegistryKey
-		Dim reg4Key As RegistryKey
-		Dim reg5Key As RegistryKey
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regMediaCenter As RegistryKey
+		Dim regExtensibility As RegistryKey
+		Dim regApplications As RegistryKey
+		Dim regCategories As RegistryKey
+		Dim regStartMenu As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
+		regMediaCenter = regLocal.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regMediaCenter Is Nothing Then
 
-			reg2Key = reg1SubKey.OpenSubKey("Extensibility", True)
-			If reg2Key Is Nothing Then
-				reg2Key = reg1SubKey.CreateSubKey("Extensibility")
+			regExtensibility = regMediaCenter.OpenSubKey("Extensibility", True)
+			If regExtensibility Is Nothing Then
+				regExtensibility = regMediaCenter.CreateSubKey("Extensibility")
 			End If
 
-			If Not reg2Key Is Nothing Then
+			If Not regExtensibility Is Nothing Then
 
-				reg3Key = reg2Key.OpenSubKey("Applications", True)
-				If reg3Key Is Nothing Then
-					reg3Key = reg2Key.CreateSubKey("Applications")
+				regApplications = regExtensibility.OpenSubKey("Applications", True)
+				If regApplications Is Nothing Then
+					regApplications = regExtensibility.CreateSubKey("Applications")
 				End If
 
-				reg4Key = reg2Key.OpenSubKey("Categories", True)
-				If reg4Key Is Nothing Then
-					reg4Key = reg2Key.CreateSubKey("Categories")
+				regCategories = regExtensibility.OpenSubKey("Categories", True)
+				If regCategories Is Nothing Then
+					regCategories = regExtensibility.CreateSubKey("Categories")
 				End If
 
-				If Not reg4Key Is Nothing Then
-					reg5Key = reg4Key.OpenSubKey("Start Menu", True)
-					If reg5Key Is Nothing Then
-						reg5Key = reg4Key.CreateSubKey("Start Menu")
+				If Not regCategories Is Nothing Then
+					regStartMenu = regCategories.OpenSubKey("Start Menu", True)
+					If regStartMenu Is Nothing Then
+						regStartMenu = regCategories.CreateSubKey("Start Menu")
 					End If
 				End If
 
-				' If Categories could not be opened or created, reg5Key stays Nothing and nothing
+				' If Categories could not be opened or created, regStartMenu stays Nothing and nothing
 				' is written.
-				If Not reg3Key Is Nothing And Not reg5Key Is Nothing Then
+				If Not regApplications Is Nothing And Not regStartMenu Is Nothing Then
 
-					Dim reg6Key As RegistryKey = reg3Key.CreateSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}")
-					reg6Key.SetValue("Title", strMyMovies)
-					reg6Key.SetValue("Description", strMyMovies)
-					reg6Key.SetValue("CompanyName", "Example Vendor")
+					Dim regApplication As RegistryKey = regApplications.CreateSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}")
+					regApplication.SetValue("Title", strMyMovies)
+					regApplication.SetValue("Description", strMyMovies)
+					regApplication.SetValue("CompanyName", "Example Vendor")
 
-					dim reg7Key As RegistryKey = reg5Key.CreateSubKey("{b0905d9b-6e1e-4052-b4c8-a37e6d04ba9d}")
+					dim regStartMenuEntry As RegistryKey = regStartMenu.CreateSubKey("{b0905d9b-6e1e-4052-b4c8-a37e6d04ba9d}")
 					' AppId must equal the Applications key name created above, because
 					' CheckStartMenuLink and UnregisterStartMenuLink look up these same GUID
 					' strings.
-					reg7Key.SetValue("AppId", "{efaec6d1-c426-4be7-8882-c6d807304cdb}")
-					reg7Key.SetValue("Title", strMyMovies)
-					reg7Key.SetValue("Subtitle", strMyMovies)
-					reg7Key.SetValue("Description", strMyMovies)
+					regStartMenuEntry.SetValue("AppId", "{efaec6d1-c426-4be7-8882-c6d807304cdb}")
+					regStartMenuEntry.SetValue("Title", strMyMovies)
+					regStartMenuEntry.SetValue("Subtitle", strMyMovies)
+					regStartMenuEntry.SetValue("Description", strMyMovies)
 					' The install path is joined directly to the file name, so the stored
 					' InstallPath must end with a path separator.
-					reg7Key.SetValue("Url", GetInstallPath() & "movies.htm")
-					reg7Key.SetValue("ThumbnailUrl", GetInstallPath() & "mymovies.png")
-					reg7Key.SetValue("ImageUrl", GetInstallPath() & "mymovies.png")
-					reg7Key.SetValue("BackgroundColor", "RGB(15,74,150)")
-					reg7Key.SetValue("TimeStamp", "DWORD:086f4354")
+					regStartMenuEntry.SetValue("Url", GetInstallPath() & "movies.htm")
+					regStartMenuEntry.SetValue("ThumbnailUrl", GetInstallPath() & "mymovies.png")
+					regStartMenuEntry.SetValue("ImageUrl", GetInstallPath() & "mymovies.png")
+					regStartMenuEntry.SetValue("BackgroundColor", "RGB(15,74,150)")
+					regStartMenuEntry.SetValue("TimeStamp", "DWORD:086f4354")
 
 				End If
 	
@@ -220,50 +220,50 @@ Partial Public Class collection
 	''' </summary>
 	Public Sub UnregisterStartMenuLink()
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg1SubKey As RegistryKey
-		Dim reg2Key As RegistryKey
-		Dim reg3Key As RegistryKey
-		Dim reg4Key As RegistryKey
-		Dim reg5Key As RegistryKey
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regMediaCenter As RegistryKey
+		Dim regExtensibility As RegistryKey
+		Dim regApplications As RegistryKey
+		Dim regCategories As RegistryKey
+		Dim regStartMenu As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
+		regMediaCenter = regLocal.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regMediaCenter Is Nothing Then
 
-			reg2Key = reg1SubKey.OpenSubKey("Extensibility", True)
-			If reg2Key Is Nothing Then
-				reg2Key = reg1SubKey.CreateSubKey("Extensibility")
+			regExtensibility = regMediaCenter.OpenSubKey("Extensibility", True)
+			If regExtensibility Is Nothing Then
+				regExtensibility = regMediaCenter.CreateSubKey("Extensibility")
 			End If
 
-			If Not reg2Key Is Nothing Then
+			If Not regExtensibility Is Nothing Then
 
-				reg3Key = reg2Key.OpenSubKey("Applications", True)
-				If reg3Key Is Nothing Then
-					reg3Key = reg2Key.CreateSubKey("Applications")
+				regApplications = regExtensibility.OpenSubKey("Applications", True)
+				If regApplications Is Nothing Then
+					regApplications = regExtensibility.CreateSubKey("Applications")
 				End If
 
-				reg4Key = reg2Key.OpenSubKey("Categories", True)
-				If reg4Key Is Nothing Then
-					reg4Key = reg2Key.CreateSubKey("Categories")
+				regCategories = regExtensibility.OpenSubKey("Categories", True)
+				If regCategories Is Nothing Then
+					regCategories = regExtensibility.CreateSubKey("Categories")
 				End If
 
-				If Not reg4Key Is Nothing Then
-					reg5Key = reg4Key.OpenSubKey("Start Menu", True)
-					If reg5Key Is Nothing Then
-						reg5Key = reg4Key.CreateSubKey("Start Menu")
+				If Not regCategories Is Nothing Then
+					regStartMenu = regCategories.OpenSubKey("Start Menu", True)
+					If regStartMenu Is Nothing Then
+						regStartMenu = regCategories.CreateSubKey("Start Menu")
 					End If
 				End If
 
-				If Not reg3Key Is Nothing And Not reg5Key Is Nothing Then
+				If Not regApplications Is Nothing And Not regStartMenu Is Nothing Then
 					
 					Try
-						reg3Key.DeleteSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}")
+						regApplications.DeleteSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}")
 					Catch ex As Exception
 					End Try
 
 					Try
-						reg5Key.DeleteSubKey("{b0905d9b-6e1e-4052-b4c8-a37e6d04ba9d}")
+						regStartMenu.DeleteSubKey("{b0905d9b-6e1e-4052-b4c8-a37e6d04ba9d}")
 					Catch ex As Exception
 					End Try
 
@@ -283,35 +283,35 @@ Partial Public Class collection
 
 		WriteLog("CheckStartMenuLink")
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg1SubKey As RegistryKey
-		Dim reg2Key As RegistryKey
-		Dim reg3Key As RegistryKey
-		Dim reg4Key As RegistryKey
-		Dim reg5Key As RegistryKey
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regMediaCenter As RegistryKey
+		Dim regExtensibility As RegistryKey
+		Dim regApplications As RegistryKey
+		Dim regCategories As RegistryKey
+		Dim regStartMenu As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
+		regMediaCenter = regLocal.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regMediaCenter Is Nothing Then
 
-			reg2Key = reg1SubKey.OpenSubKey("Extensibility", True)
-			If reg2Key Is Nothing Then
-				reg2Key = reg1SubKey.CreateSubKey("Extensibility")
+			regExtensibility = regMediaCenter.OpenSubKey("Extensibility", True)
+			If regExtensibility Is Nothing Then
+				regExtensibility = regMediaCenter.CreateSubKey("Extensibility")
 			End If
 
-			If Not reg2Key Is Nothing Then
+			If Not regExtensibility Is Nothing Then
 
-				reg3Key = reg2Key.OpenSubKey("Applications", True)
+				regApplications = regExtensibility.OpenSubKey("Applications", True)
 
-				If Not reg3Key Is Nothing Then
-					reg4Key = reg2Key.OpenSubKey("Categories", True)
-					If Not reg4Key Is Nothing Then
-						reg5Key = reg4Key.OpenSubKey("Start Menu", True)
-						If Not reg5Key Is Nothing Then
+				If Not regApplications Is Nothing Then
+					regCategories = regExtensibility.OpenSubKey("Categories", True)
+					If Not regCategories Is Nothing Then
+						regStartMenu = regCategories.OpenSubKey("Start Menu", True)
+						If Not regStartMenu Is Nothing Then
 
-							Dim reg6Key As RegistryKey = reg3Key.OpenSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}", True)
+							Dim regApplication As RegistryKey = regApplications.OpenSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}", True)
 
-							If Not reg6Key Is Nothing Then
+							If Not regApplication Is Nothing Then
 
 								WriteLog("CheckStartMenuLink - Return True")
 
@@ -366,14 +366,14 @@ Partial Public Class collection
 	''' </summary>
 	Public Function ButtonSoundsEnabled() As String
 
-		Dim reg1Key As RegistryKey = Registry.CurrentUser
-		Dim reg1SubKey As RegistryKey
+		Dim regCurrentUser As RegistryKey = Registry.CurrentUser
+		Dim regSettings As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center\Settings\MCE.PerUserSettings")
+		regSettings = regCurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center\Settings\MCE.PerUserSettings")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regSettings Is Nothing Then
 
-			Dim strValue As String = CType(reg1SubKey.GetValue("soundEffectsEnabled"),String)
+			Dim strValue As String = regSettings.GetValue("soundEffectsEnabled")
 
 			If strValue = "1" Then
 				Return True
@@ -392,14 +392,14 @@ Partial Public Class collection
 	''' </summary>
 	Public Function AlwaysOnTopEnabled() As String
 
-		Dim reg1Key As RegistryKey = Registry.CurrentUser
-		Dim reg1SubKey As RegistryKey
+		Dim regCurrentUser As RegistryKey = Registry.CurrentUser
+		Dim regSettings As RegistryKey
 
-		reg1SubKey = reg1Key.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center\Settings\MCE.PerUserSettings")
+		regSettings = regCurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center\Settings\MCE.PerUserSettings")
 
-		If Not reg1SubKey Is Nothing Then
+		If Not regSettings Is Nothing Then
 
-			Dim strValue As String = CType(reg1SubKey.GetValue("enableAlwaysOnTop"),String)
+			Dim strValue As String = regSettings.GetValue("enableAlwaysOnTop")
 
 			If strValue = "1" Then
 				Return True
@@ -450,7 +450,7 @@ Partial Public Class collection
 
 		keybd_event(VK_LWIN, 0, 0, 0)
 		keybd_event(&H4D, 0, 0, 0)
-		keybd_event(VK_LWIN, 0, &H2, 0)
+		keybd_event(VK_LWIN, 0, KEYEVENTF_KEYUP, 0)
 
 	End Sub
 
@@ -645,13 +645,13 @@ Partial Public Class collection
 	''' </summary>
 	Public Shared Function GetInstallPath() As Object
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg2Key As RegistryKey
-		Dim reg1SubKey As RegistryKey = reg1Key.OpenSubKey("Software")
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regData As RegistryKey
+		Dim regSoftware As RegistryKey = regLocal.OpenSubKey("Software")
 
-		reg2Key = reg1SubKey.OpenSubKey("My Movies")
+		regData = regSoftware.OpenSubKey("My Movies")
 
-		Return reg2Key.GetValue("InstallPath", "")
+		Return regData.GetValue("InstallPath", "")
 
 	End Function
 
@@ -661,14 +661,14 @@ Partial Public Class collection
 	''' </summary>
 	Public Shared Function GetDatabasePath() As Object
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg2Key As RegistryKey
-		Dim reg1SubKey As RegistryKey = reg1Key.OpenSubKey("Software")
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regData As RegistryKey
+		Dim regSoftware As RegistryKey = regLocal.OpenSubKey("Software")
 
-		reg2Key = reg1SubKey.OpenSubKey("My Movies")
+		regData = regSoftware.OpenSubKey("My Movies")
 
-		If Not reg2Key Is Nothing Then
-			Return reg2Key.GetValue("DatabasePath", "")
+		If Not regData Is Nothing Then
+			Return regData.GetValue("DatabasePath", "")
 		End If
 
 		Return Nothing
@@ -677,13 +677,13 @@ Partial Public Class collection
 
 	Public Shared Function GetInstallPathShared() As Object
 
-		Dim reg1Key As RegistryKey = Registry.LocalMachine
-		Dim reg2Key As RegistryKey
-		Dim reg1SubKey As RegistryKey = reg1Key.OpenSubKey("Software")
+		Dim regLocal As RegistryKey = Registry.LocalMachine
+		Dim regData As RegistryKey
+		Dim regSoftware As RegistryKey = regLocal.OpenSubKey("Software")
 
-		reg2Key = reg1SubKey.OpenSubKey("My Movies")
+		regData = regSoftware.OpenSubKey("My Movies")
 
-		Return reg2Key.GetValue("InstallPath", "")
+		Return regData.GetValue("InstallPath", "")
 
 	End Function
 

@@ -158,13 +158,13 @@ Partial Public Class collection
     End Function
 
     Public Function GetTheaterTekInstallPath() As String
-        Dim rkB As RegistryKey = Registry.ClassesRoot
-        Dim rkKey = rkB.OpenSubKey("TheaterTek.playback\shell\open\command")
+        Dim rkClassesRoot As RegistryKey = Registry.ClassesRoot
+        Dim rkKey = rkClassesRoot.OpenSubKey("TheaterTek.playback\shell\open\command")
         If rkKey Is Nothing = False Then
-            Dim obTemp As String = rkKey.GetValue("")
+            Dim strCommand As String = rkKey.GetValue("")
             ' Strips the " %1" argument placeholder from the open command, so "player.exe %1"
             ' becomes "player.exe". Quotes around the path are kept.
-            Return obTemp.Replace(" %1", "")
+            Return strCommand.Replace(" %1", "")
         Else
             Return Nothing
         End If
@@ -172,20 +172,20 @@ Partial Public Class collection
 
     Public Function GetTrailerQuality() As String
 
-        Dim daemonConfigDoc As New XmlDocument
-        daemonConfigDoc.XmlResolver = Nothing
-        daemonConfigDoc.Load(GetInstallPath() & "mymovies.exe.config")
+        Dim trailerConfigDoc As New XmlDocument
+        trailerConfigDoc.XmlResolver = Nothing
+        trailerConfigDoc.Load(GetInstallPath() & "mymovies.exe.config")
 
 
         'This sets the root for the checks
-        Dim daemonConfigNode As XmlNode
+        Dim trailerConfigNode As XmlNode
 
-        daemonConfigNode = daemonConfigDoc.SelectSingleNode("configuration/appSettings/add[@key = 'TrailerQuality']")
+        trailerConfigNode = trailerConfigDoc.SelectSingleNode("configuration/appSettings/add[@key = 'TrailerQuality']")
 
-        If daemonConfigNode Is Nothing = False Then
+        If trailerConfigNode Is Nothing = False Then
             'Use the settings as defined by the administrator
 
-            Return GetNodeAttribute(daemonConfigNode, "value", "")
+            Return GetNodeAttribute(trailerConfigNode, "value", "")
         Else
             ' Used only when the TrailerQuality key is absent. A key without a value attribute
             ' yields "".
@@ -349,11 +349,11 @@ Partial Public Class collection
                                     ' 10, so Mid(s, 10, 4) gives ".AVI" and then ".avi". A name
                                     ' with no dot gives a start of 0, which Mid rejects, so the
                                     ' outer Catch returns "-3|".
-                                    Dim playlistFile As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
+                                    Dim fileExtension As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
 
                                     ' Any existing .m3u or .wpl in the folder is returned before a
                                     ' new playlist is built.
-                                    If playlistFile = ".m3u" Or playlistFile = ".wpl" Then
+                                    If fileExtension = ".m3u" Or fileExtension = ".wpl" Then
                                         strPLS = strFile
                                         GetFirstCompatibleVideo = strPLS
                                         Exit Function
@@ -399,15 +399,15 @@ Partial Public Class collection
                                 End If
 
                                 For Each strFile In strFiles
-                                    Dim playlistFile As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
+                                    Dim fileExtension As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
 
-                                    If playlistFile = ".dvr-ms" Or playlistFile = ".dvr" Then
+                                    If fileExtension = ".dvr-ms" Or fileExtension = ".dvr" Then
                                         strPLS = strFile
                                         GetFirstCompatibleVideo = strPLS
                                         Exit Function
                                     End If
 
-                                    If GetPerceivedType(playlistFile) = "Video" Then
+                                    If GetPerceivedType(fileExtension) = "Video" Then
                                         GetFirstCompatibleVideo = strFile
                                         Exit Function
                                     End If
@@ -426,15 +426,15 @@ Partial Public Class collection
                                 Dim strFiles() As String = System.IO.Directory.GetFiles(strFolder)
 
                                 For Each strFile In strFiles
-                                    Dim playlistFile As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
+                                    Dim fileExtension As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
 
-                                    If playlistFile = ".dvr-ms" Or playlistFile = ".dvr" Then
+                                    If fileExtension = ".dvr-ms" Or fileExtension = ".dvr" Then
                                         WriteLog("Found a compatible file, returning: " & strFile)
                                         GetFirstCompatibleVideo = strFile
                                         Exit Function
                                     End If
 
-                                    If GetPerceivedType(playlistFile) = "Video" Then
+                                    If GetPerceivedType(fileExtension) = "Video" Then
                                         WriteLog("Found a compatible file, returning: " & strFile)
                                         GetFirstCompatibleVideo = strFile
                                         Exit Function
@@ -490,9 +490,9 @@ Partial Public Class collection
 
                             For Each strFile In strFiles
 
-                                Dim playlistFile As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
+                                Dim fileExtension As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
 
-                                If playlistFile = ".m3u" Or playlistFile = ".wpl" Then
+                                If fileExtension = ".m3u" Or fileExtension = ".wpl" Then
                                     strPLS = strFile
                                     GetFirstCompatibleVideo = strPLS
                                     Exit Function
@@ -531,12 +531,12 @@ Partial Public Class collection
 
                             For Each strFile In strFiles
 
-                                Dim playlistFile As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
+                                Dim fileExtension As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
 
                                 ' Disc images are checked only after playlist generation. A folder
                                 ' with two or more videos and an .iso therefore gets the playlist,
                                 ' not the image.
-                                If playlistFile = ".img" Or playlistFile = ".iso" Or playlistFile = ".nrg" Or playlistFile = ".cue" Or playlistFile = ".ccd" Or playlistFile = ".cdi" Or playlistFile = ".pdi" Then
+                                If fileExtension = ".img" Or fileExtension = ".iso" Or fileExtension = ".nrg" Or fileExtension = ".cue" Or fileExtension = ".ccd" Or fileExtension = ".cdi" Or fileExtension = ".pdi" Then
                                     GetFirstCompatibleVideo = strFile
                                     Exit Function
                                 End If
@@ -544,12 +544,12 @@ Partial Public Class collection
 
                             For Each strFile In strFiles
 
-                                Dim playlistFile As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
+                                Dim fileExtension As String = LCase(Mid(strFile, InStrRev(strFile, "."), (Len(strFile) - (InStrRev(strFile, ".") - 1))))
 
-                                If playlistFile = ".dvr-ms" Or playlistFile = ".dvr" Then
+                                If fileExtension = ".dvr-ms" Or fileExtension = ".dvr" Then
                                     GetFirstCompatibleVideo = strFile
                                     Exit Function
-                                ElseIf GetPerceivedType(playlistFile) = "Video" Then
+                                ElseIf GetPerceivedType(fileExtension) = "Video" Then
                                     GetFirstCompatibleVideo = strFile
                                     Exit Function
                                 End If
