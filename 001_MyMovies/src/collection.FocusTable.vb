@@ -15,12 +15,12 @@ Partial Public Class collection
         Dim intColumn As Integer
         Dim xmlNodeEmptyItemTemplate As XmlNode
         Dim xmlNodeFirstAndSecondSeperatorTemplate As XmlNode
-        Dim xmlNodeItemStyle As XmlNode
-        Dim xmlNodeNoItemFocusStyle As XmlNode
-        Dim xmlNodeNoItemStyle As XmlNode
+        Dim xmlNodeFocusClass As XmlNode
+        Dim xmlNodeDormantClass As XmlNode
+        Dim xmlNodeNoFocusClass As XmlNode
         Dim xmlNodeSeperatorTemplate As XmlNode
-        Dim xmlNodeStyleNoFocus As XmlNode
-        Dim xmlNodeStyleDormant As XmlNode
+        Dim xmlNodeTableNoFocusClass As XmlNode
+        Dim xmlNodeTableDormantClass As XmlNode
         Dim xmlNodeOpenItemLink As XmlNode
         Dim xmlNodeItemTemplate As XmlNode
         Dim xmlNodeTableBottom As XmlNode
@@ -33,7 +33,7 @@ Partial Public Class collection
         Dim dataAdapter As OleDbDataAdapter
         Dim dsData As DataSet
         Dim oleReader As OleDbDataReader
-        Dim strMovieIds As String = ""
+        Dim strFocusList As String = ""
         Dim intMaxRestriction As Integer
         ' The certification ceiling compared with tblCertifications.intSort is GetMaxRestriction()
         ' when restricted, and 10 otherwise.
@@ -53,34 +53,34 @@ Partial Public Class collection
         conOleDb = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & "mymovies.mdb;")
         conOleDb.Open()
         cmdOleDbCommand = conOleDb.CreateCommand()
-        Dim strOnlineOnly As String = ""
-        ' strOnlineOnly collects extra WHERE conditions that are appended to the queries below.
+        Dim strConditions As String = ""
+        ' strConditions collects extra WHERE conditions that are appended to the queries below.
         ' The watched flag keeps only titles whose bitWatched is False.
-        If bolOnlineOnly Then strOnlineOnly &= " AND tblTitles.bitOnline = True"
-        If bolWatchedOnly Then strOnlineOnly &= " AND tblTitles.bitWatched = False"
+        If bolOnlineOnly Then strConditions &= " AND tblTitles.bitOnline = True"
+        If bolWatchedOnly Then strConditions &= " AND tblTitles.bitWatched = False"
         ' These queries fill unused columns with constants (0, -1, '') to keep a common column
         ' order, because the loop below reads values by position.
         Select Case strViewMode
             Case "Titles"
                 Select Case strFilterType
                     Case "Actor"
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblActors, tblTitleActor, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblActors.intId = " & strFilterValue & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblActors, tblTitleActor, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblActors.intId = " & strFilterValue & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case "Director"
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intDirector = " & strFilterValue & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intDirector = " & strFilterValue & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case "Genre"
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT intTitle FROM tblTitleGenre WHERE intGenre = " & strFilterValue & ")" & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT intTitle FROM tblTitleGenre WHERE intGenre = " & strFilterValue & ")" & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case "Genres"
                         ' In this case the filter value is a title id. The result lists every
                         ' title that shares at least one genre with that title, including the
                         ' title itself.
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT intTitle FROM tblTitleGenre WHERE intGenre IN (SELECT intGenre FROM tblTitleGenre WHERE intTitle = " & strFilterValue & "))" & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT intTitle FROM tblTitleGenre WHERE intGenre IN (SELECT intGenre FROM tblTitleGenre WHERE intTitle = " & strFilterValue & "))" & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case "Year"
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intProductionYear = " & strFilterValue & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intProductionYear = " & strFilterValue & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case "LastAdded"
                         ' The inner TOP 50 applies the same ordering and conditions to choose the
                         ' titles. The outer query then applies the certification ceiling and
                         ' orders them again.
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT TOP 50 tblTitles.intID FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ")" & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId IN (SELECT TOP 50 tblTitles.intID FROM tblTitles WHERE tblTitles.intId <> 0" & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ")" & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case "Filter"
                         ' A saved filter's row replaces the extra conditions completely, so
                         ' bolOnlineOnly and bolWatchedOnly have no effect here. If no filter row
@@ -88,26 +88,26 @@ Partial Public Class collection
                         cmdOleDbCommand.CommandText = "SELECT tblFilters.intOnline, tblFilters.intWatched, tblFilters.intMinProductionYear, tblFilters.intMaxProductionYear, intMinRuntime, intMaxRuntime, intMinRating, intMaxRating, intMinCertification, intMaxCertification FROM tblFilters WHERE intId = " & strFilterValue
                         oleReader = cmdOleDbCommand.ExecuteReader()
                         If oleReader.Read Then
-                            strOnlineOnly = ""
+                            strConditions = ""
                             ' Codes 0, 1 and 2 mean online only, offline only and either. Any
                             ' other value adds no condition on bitOnline.
                             Select Case CInt(oleReader.GetValue(0))
                                 Case 0
-                                    strOnlineOnly &= " AND tblTitles.bitOnline = True"
+                                    strConditions &= " AND tblTitles.bitOnline = True"
                                 Case 1
-                                    strOnlineOnly &= " AND tblTitles.bitOnline = False"
+                                    strConditions &= " AND tblTitles.bitOnline = False"
                                 Case 2
-                                    strOnlineOnly &= " AND (tblTitles.bitOnline = True OR tblTitles.bitOnline = False)"
+                                    strConditions &= " AND (tblTitles.bitOnline = True OR tblTitles.bitOnline = False)"
                             End Select
                             ' Codes 0, 1 and 2 mean watched only, unwatched only and either. Any
                             ' other value adds no condition on bitWatched.
                             Select Case CInt(oleReader.GetValue(1))
                                 Case 0
-                                    strOnlineOnly &= " AND tblTitles.bitWatched = True"
+                                    strConditions &= " AND tblTitles.bitWatched = True"
                                 Case 1
-                                    strOnlineOnly &= " AND tblTitles.bitWatched = False"
+                                    strConditions &= " AND tblTitles.bitWatched = False"
                                 Case 2
-                                    strOnlineOnly &= " AND (tblTitles.bitWatched = True OR tblTitles.bitWatched = False)"
+                                    strConditions &= " AND (tblTitles.bitWatched = True OR tblTitles.bitWatched = False)"
                             End Select
                             Dim intMinProductionYear As Integer
                             ' A null lower year becomes 0 and a null upper year becomes 9999, so
@@ -117,34 +117,34 @@ Partial Public Class collection
                             Else
                                 intMinProductionYear = 0
                             End If
-                            strOnlineOnly &= " AND tblTitles.intProductionYear >= " & intMinProductionYear
+                            strConditions &= " AND tblTitles.intProductionYear >= " & intMinProductionYear
                             Dim intMaxProductionYear As Integer
                             If Not oleReader.IsDBNull(3) Then
                                 intMaxProductionYear = CInt(oleReader.GetValue(3))
                             Else
                                 intMaxProductionYear = 9999
                             End If
-                            strOnlineOnly &= " AND tblTitles.intProductionYear <= " & intMaxProductionYear
+                            strConditions &= " AND tblTitles.intProductionYear <= " & intMaxProductionYear
                             ' Runtime, rating and certification bounds are read with no null
                             ' check. A null in any of these columns makes CInt throw.
                             Dim intMinRuntime As Integer
                             intMinRuntime = CInt(oleReader.GetValue(4))
-                            strOnlineOnly &= " AND tblTitles.intRuntime >= " & intMinRuntime
+                            strConditions &= " AND tblTitles.intRuntime >= " & intMinRuntime
                             Dim intMaxRuntime As Integer
                             intMaxRuntime = CInt(oleReader.GetValue(5))
-                            strOnlineOnly &= " AND tblTitles.intRuntime <= " & intMaxRuntime
+                            strConditions &= " AND tblTitles.intRuntime <= " & intMaxRuntime
                             Dim intMinRating As Integer
                             intMinRating = CInt(oleReader.GetValue(6))
-                            strOnlineOnly &= " AND tblTitles.intRating >= " & intMinRating
+                            strConditions &= " AND tblTitles.intRating >= " & intMinRating
                             Dim intMaxRating As Integer
                             intMaxRating = CInt(oleReader.GetValue(7))
-                            strOnlineOnly &= " AND tblTitles.intRating <= " & intMaxRating
+                            strConditions &= " AND tblTitles.intRating <= " & intMaxRating
                             Dim intMinCertification As Integer
                             intMinCertification = CInt(oleReader.GetValue(8))
-                            strOnlineOnly &= " AND tblCertifications.intSort >= " & intMinCertification
+                            strConditions &= " AND tblCertifications.intSort >= " & intMinCertification
                             Dim intMaxCertification As Integer
                             intMaxCertification = CInt(oleReader.GetValue(9))
-                            strOnlineOnly &= " AND tblCertifications.intSort <= " & intMaxCertification
+                            strConditions &= " AND tblCertifications.intSort <= " & intMaxCertification
                         End If
                         oleReader.Close()
                         ' A new command is created after the reader has closed, and the title
@@ -152,36 +152,36 @@ Partial Public Class collection
                         cmdOleDbCommand = conOleDb.CreateCommand()
                         ' Titles must also have a genre listed for this filter in tblFilterGenre,
                         ' so a filter with no genres returns no titles.
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlineOnly & " AND tblTitles.intId IN (SELECT tblTitleGenre.intTitle FROM tblFilterGenre, tblTitleGenre WHERE tblFilterGenre.intGenre = tblTitleGenre.intGenre AND tblFilterGenre.intFilter = " & strFilterValue & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strConditions & " AND tblTitles.intId IN (SELECT tblTitleGenre.intTitle FROM tblFilterGenre, tblTitleGenre WHERE tblFilterGenre.intGenre = tblTitleGenre.intGenre AND tblFilterGenre.intFilter = " & strFilterValue & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case Else
-                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblTitles.intId, tblTitles.nvcLocalTitle, tblTitles.nvcCover, tblTitles.intCoverWidth, tblTitles.intCoverHeight, tblTitles.bitOnline, tblTitles.intOfflineNumber, tblTitles.intRating, tblTitles.nvcTagLine, tblTitles.intProductionYear, tblCertifications.nvcName As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                 End Select
             Case "DirectorAndActors"
                 Select Case strFilterType
                     Case "Title"
-                        cmdOleDbCommand.CommandText = "(SELECT tblDirectors.intId, tblDirectors.nvcName, tblDirectors.nvcImage, tblDirectors.intImageWidth, tblDirectors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblDirectors, tblTitles WHERE tblDirectors.intId = tblTitles.intDirector AND tblTitles.intId = " & strFilterValue & " AND tblDirectors.nvcName <> '' AND tblDirectors.intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlineOnly & ")) UNION ALL (SELECT tblActors.intID, tblActors.nvcName, tblActors.nvcImage, tblActors.intImageWidth, tblActors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, tblTitleActor.nvcCharacter FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = " & strFilterValue & " AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlineOnly & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ");"
+                        cmdOleDbCommand.CommandText = "(SELECT tblDirectors.intId, tblDirectors.nvcName, tblDirectors.nvcImage, tblDirectors.intImageWidth, tblDirectors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblDirectors, tblTitles WHERE tblDirectors.intId = tblTitles.intDirector AND tblTitles.intId = " & strFilterValue & " AND tblDirectors.nvcName <> '' AND tblDirectors.intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strConditions & ")) UNION ALL (SELECT tblActors.intID, tblActors.nvcName, tblActors.nvcImage, tblActors.intImageWidth, tblActors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, tblTitleActor.nvcCharacter FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = " & strFilterValue & " AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strConditions & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ");"
                 End Select
             Case "Actors"
                 Select Case strFilterType
                     Case "Title"
-                        cmdOleDbCommand.CommandText = "SELECT tblActors.intID, tblActors.nvcName, tblActors.nvcImage, tblActors.intImageWidth, tblActors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, tblTitleActor.nvcCharacter FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = " & strFilterValue & " AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlineOnly & ")  ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT tblActors.intID, tblActors.nvcName, tblActors.nvcImage, tblActors.intImageWidth, tblActors.intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, tblTitleActor.nvcCharacter FROM tblActors, tblTitleActor WHERE tblTitleActor.intActor = tblActors.intID AND tblTitleActor.intTitle = " & strFilterValue & " AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strConditions & ")  ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                     Case Else
                         ' Only actors who appear in at least two titles are listed.
-                        cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblActors WHERE (SELECT Count(intTitle) FROM tblTitleActor WHERE intActor = tblActors.IntId) >= 2 AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlineOnly & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                        cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblActors WHERE (SELECT Count(intTitle) FROM tblTitleActor WHERE intActor = tblActors.IntId) >= 2 AND tblActors.intId IN (SELECT DISTINCT tblActors.intId FROM tblActors, tblTitles, tblTitleActor WHERE tblTitles.intId = tblTitleActor.intTitle AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strConditions & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
                 End Select
             Case "Directors"
-                cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblDirectors WHERE tblDirectors.nvcName <> '' AND tblDirectors.intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strOnlineOnly & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblDirectors WHERE tblDirectors.nvcName <> '' AND tblDirectors.intId IN (SELECT intDirector FROM tblTitles WHERE tblTitles.intId <> 0" & strConditions & ") ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
             Case "TopActors"
                 ' The 100 actors with the most titles are chosen, with ties broken by actor id,
                 ' and are then sorted by strOrderBy.
-                cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblActors WHERE tblActors.intId IN (SELECT TOP 100 intActor FROM tblTitles, tblTitleActor, tblActors WHERE tblTitleActor.intTitle = tblTitles.intId AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strOnlineOnly & " GROUP BY intActor ORDER BY COUNT(intTitle) DESC, intActor) ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblActors WHERE tblActors.intId IN (SELECT TOP 100 intActor FROM tblTitles, tblTitleActor, tblActors WHERE tblTitleActor.intTitle = tblTitles.intId AND tblActors.intId = tblTitleActor.intActor AND tblTitles.intId <> 0" & strConditions & " GROUP BY intActor ORDER BY COUNT(intTitle) DESC, intActor) ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
             Case "TopDirectors"
                 ' This chooses the 100 directors with the most titles, ties broken by director id.
-                cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblDirectors WHERE tblDirectors.intId IN (SELECT TOP 100 intDirector FROM tblTitles, tblDirectors WHERE tblDirectors.intId = tblTitles.intDirector AND tblDirectors.nvcName <> ''" & strOnlineOnly & " GROUP BY intDirector ORDER BY COUNT(tblTitles.intId) DESC, intDirector) ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                cmdOleDbCommand.CommandText = "SELECT intId, nvcName, nvcImage, intImageWidth, intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblDirectors WHERE tblDirectors.intId IN (SELECT TOP 100 intDirector FROM tblTitles, tblDirectors WHERE tblDirectors.intId = tblTitles.intDirector AND tblDirectors.nvcName <> ''" & strConditions & " GROUP BY intDirector ORDER BY COUNT(tblTitles.intId) DESC, intDirector) ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
             Case "Genres"
-                cmdOleDbCommand.CommandText = "SELECT DISTINCT tblGenres.intId, tblGenres.nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblGenres, tblTitles, tblTitleGenre, tblCertifications WHERE tblTitleGenre.intTitle = tblTitles.intId AND tblTitleGenre.intGenre = tblGenres.intId AND tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                cmdOleDbCommand.CommandText = "SELECT DISTINCT tblGenres.intId, tblGenres.nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblGenres, tblTitles, tblTitleGenre, tblCertifications WHERE tblTitleGenre.intTitle = tblTitles.intId AND tblTitleGenre.intGenre = tblGenres.intId AND tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
             Case "Years"
-                cmdOleDbCommand.CommandText = "SELECT DISTINCT intProductionYear As intID, intProductionYear As nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strOnlineOnly & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
+                cmdOleDbCommand.CommandText = "SELECT DISTINCT intProductionYear As intID, intProductionYear As nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification AND tblCertifications.intSort <= " & intMaxRestriction & " AND tblTitles.intId <> 0" & strConditions & " ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
             Case "Filters"
                 cmdOleDbCommand.CommandText = "SELECT intId, nvcName, '' As nvcImage, 0 As intImageWidth, 0 As intImageHeight, 0 As bitOnline, 0 As intOfflineNumber, -1 As intRating, '' As nvcTagLine, 0 As intProductionYear, '' As nvcCertificationName, '' As nvcCharacter FROM tblFilters ORDER BY " & strOrderBy & " " & strOrderDirection & ";"
         End Select
@@ -230,11 +230,11 @@ Partial Public Class collection
         xmlNodeFirstAndSecondSeperatorTemplate = xmlNodeView.SelectSingleNode("FirstAndSecondSeperatorTemplate")
         xmlNodeTableRowEnd = xmlNodeView.SelectSingleNode("tableRowEnd")
         xmlNodeTableBottom = xmlNodeView.SelectSingleNode("tableBottom")
-        xmlNodeItemStyle = xmlNodeView.SelectSingleNode("itemFocusClass")
-        xmlNodeNoItemStyle = xmlNodeView.SelectSingleNode("itemNoFocusClass")
-        xmlNodeNoItemFocusStyle = xmlNodeView.SelectSingleNode("itemDormantClass")
-        xmlNodeStyleNoFocus = xmlNodeView.SelectSingleNode("tableNoFocusClass")
-        xmlNodeStyleDormant = xmlNodeView.SelectSingleNode("tableDormantClass")
+        xmlNodeFocusClass = xmlNodeView.SelectSingleNode("itemFocusClass")
+        xmlNodeNoFocusClass = xmlNodeView.SelectSingleNode("itemNoFocusClass")
+        xmlNodeDormantClass = xmlNodeView.SelectSingleNode("itemDormantClass")
+        xmlNodeTableNoFocusClass = xmlNodeView.SelectSingleNode("tableNoFocusClass")
+        xmlNodeTableDormantClass = xmlNodeView.SelectSingleNode("tableDormantClass")
         xmlNodeOpenItemLink = xmlNodeView.SelectSingleNode("openItemLink")
         ' The table HTML is kept in a member outside this method. The return value carries only
         ' the item arrays.
@@ -277,12 +277,12 @@ Partial Public Class collection
                     If Not (intElement = intElements Or intColumn = intColumns) Then
                         intNavigationRightId = intElement + intOrdinaryItems + 1
                     End If
-                    Dim strId As Integer
-                    strId = CInt(oleReader.GetValue(0))
+                    Dim intId As Integer
+                    intId = CInt(oleReader.GetValue(0))
                     Dim strShortTitle As String
                     Dim strShortTitleEx As String
                     If Not oleReader.IsDBNull(1) Then
-                        strShortTitle = CType(oleReader.GetValue(1), String)
+                        strShortTitle = oleReader.GetValue(1)
                         ' Genre names are localized before they are escaped and used as captions.
                         If strViewMode = "Genres" Then
                             strShortTitle = LocalizationGenreString(strShortTitle)
@@ -313,7 +313,6 @@ Partial Public Class collection
                         bolOnline = oleReader.GetBoolean(5)
                     End If
                     Dim intOfflineNumber As Integer
-                    intOfflineNumber = 0
                     intOfflineNumber = oleReader.GetInt32(6)
                     Dim strTagline As String
                     strTagline = ""
@@ -360,10 +359,9 @@ Partial Public Class collection
                     ElseIf strViewMode = "Actors" Or strViewMode = "Directors" Or strViewMode = "TopActors" Or strViewMode = "TopDirectors" Or strViewMode = "DirectorAndActors" Then
                         strCover = GetDatabasePath() & "Photos/" & strCover & ".jpg"
                     End If
-                    Dim intCertification As Integer
-                    intCertification = oleReader.GetInt32(7)
+                    Dim intRating As Integer
+                    intRating = oleReader.GetInt32(7)
                     Dim strCharacter As String
-                    strCharacter = ""
                     If Not oleReader.IsDBNull(8) Then
                         strCharacter = oleReader.GetString(8)
                     Else
@@ -372,7 +370,6 @@ Partial Public Class collection
                     Dim intYear As Integer
                     intYear = oleReader.GetInt32(9)
                     Dim strCertificationName As String
-                    strCertificationName = ""
                     If Not oleReader.IsDBNull(10) Then
                         strCertificationName = EscapeJavaScript(oleReader.GetString(10))
                     Else
@@ -430,26 +427,19 @@ Partial Public Class collection
                     Dim strItemHtml As String
                     ' Format slots: {0} navigation id, {1} element number, {2} caption, {3} cover
                     ' path, {4} and {5} box size, {6} view mode and {7} row id.
-                    strItemHtml = String.Format(xmlNodeOpenItemLink.InnerText, intElement + intOrdinaryItems, intElement, strShortTitleEx, strCover, intCoverBoxWidth, intCoverBoxHeight, strViewMode, strId)
+                    strItemHtml = String.Format(xmlNodeOpenItemLink.InnerText, intElement + intOrdinaryItems, intElement, strShortTitleEx, strCover, intCoverBoxWidth, intCoverBoxHeight, strViewMode, intId)
                     Dim strItem As String
                     ' Each item is a JavaScript array literal, and its field order is positional.
                     ' The item HTML is escaped like the other strings between single quotes.
-                    strItem = "new Array(" & intNavigationUpId & "," & intNavigationDownId & "," & intNavigationLeftId & "," & intNavigationRightId & ",'" & xmlNodeItemStyle.InnerText & "','" & xmlNodeNoItemStyle.InnerText & "','" & xmlNodeNoItemFocusStyle.InnerText & "','" & xmlNodeStyleDormant.InnerText & "','" & xmlNodeStyleNoFocus.InnerText & "','','" & EscapeJavaScript(strItemHtml) & "','" & EscapeJavaScript(strShortTitle) & "','" & EscapeJavaScript(strCharacter) & "'," & intCertification & "," & intYear & ",'" & strCertificationName & "','" & strTagline & "'," & intOrdinaryOnline & "," & strId & "," & intOfflineNumber & ")"
+                    strItem = "new Array(" & intNavigationUpId & "," & intNavigationDownId & "," & intNavigationLeftId & "," & intNavigationRightId & ",'" & xmlNodeFocusClass.InnerText & "','" & xmlNodeNoFocusClass.InnerText & "','" & xmlNodeDormantClass.InnerText & "','" & xmlNodeTableDormantClass.InnerText & "','" & xmlNodeTableNoFocusClass.InnerText & "','','" & EscapeJavaScript(strItemHtml) & "','" & EscapeJavaScript(strShortTitle) & "','" & EscapeJavaScript(strCharacter) & "'," & intRating & "," & intYear & ",'" & strCertificationName & "','" & strTagline & "'," & intOrdinaryOnline & "," & intId & "," & intOfflineNumber & ")"
                     ' Items are separated by "|". The trailing separator is removed on return.
-                    strMovieIds = strMovieIds & strItem & "|"
-                    Dim intEmptyImageWidth As Object
-                    intEmptyImageWidth = 228
-                    If intColumns = 4 Then
-                        intEmptyImageWidth = 258
-                    Else
-                        intEmptyImageWidth = 228
-                    End If
+                    strFocusList = strFocusList & strItem & "|"
                     If intColumn <> 1 Then
                         strFocusTableHtml &= xmlNodeSeperatorTemplate.InnerText
                     End If
                     ' ItemTemplate receives the same slots as the link, plus {8} the row number
                     ' and {9} strFilterParam.
-                    strFocusTableHtml &= String.Format(xmlNodeItemTemplate.InnerText, intElement + intOrdinaryItems, intElement, strShortTitleEx, strCover, intCoverBoxWidth, intCoverBoxHeight, strViewMode, strId, intRow, strFilterParam)
+                    strFocusTableHtml &= String.Format(xmlNodeItemTemplate.InnerText, intElement + intOrdinaryItems, intElement, strShortTitleEx, strCover, intCoverBoxWidth, intCoverBoxHeight, strViewMode, intId, intRow, strFilterParam)
                 Else
                     ' Cells after the last element are padded with the empty template, so every
                     ' row keeps intColumns cells.
@@ -471,7 +461,7 @@ Partial Public Class collection
         conOleDb.Close()
         ' This strips the final "|". The list is never empty here because the empty case already
         ' returned.
-        Return Mid(strMovieIds, 1, Len(strMovieIds) - 1)
+        Return Mid(strFocusList, 1, Len(strFocusList) - 1)
     End Function
 
 End Class

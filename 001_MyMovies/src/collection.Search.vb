@@ -16,7 +16,7 @@ Partial Public Class collection
         Dim OleDBCmdRS As OleDbCommand
         Dim strFocusList As String
         Dim intMaxRestriction As Integer
-        Dim lngCollectionCount As Integer
+        Dim intCollectionCount As Integer
         Dim intCollectionOffset As Integer
 
         intCollectionOffset = 1
@@ -30,7 +30,7 @@ Partial Public Class collection
             intMaxRestriction = 10
         End If
 
-        lngCollectionCount = GetSearchCollectionItems(strSearchMode, strSearchString, bolRestricted)
+        intCollectionCount = GetSearchCollectionItems(strSearchMode, strSearchString, bolRestricted)
 
 
         ' GetDatabasePath() is joined directly to the file name, so it must end with a path
@@ -45,7 +45,7 @@ Partial Public Class collection
         Dim UpNum, RightNum, DownNum, LeftNum As Integer
         Dim tempScript As String
         Dim strTitle As String
-        Dim lngTitleId As Integer
+        Dim intItemId As Integer
 
         Select Case strSearchMode
             Case "Titles"
@@ -70,12 +70,9 @@ Partial Public Class collection
 
                 ORS = OleDBCmdRS.ExecuteReader
 
-                i = 0
-
-
-                ' Read() is called without checking its result, so lngCollectionCount must not
+                ' Read() is called without checking its result, so intCollectionCount must not
                 ' exceed the rows this query returns, which is at most 50.
-                For i = 1 To lngCollectionCount
+                For i = 1 To intCollectionCount
                     ORS.Read()
 
 
@@ -94,7 +91,7 @@ Partial Public Class collection
                         UpNum = i + intCollectionOffset - 1
                     End If
 
-                    If i = lngCollectionCount Then
+                    If i = intCollectionCount Then
                         RightNum = -1
                     Else
                         RightNum = i + intCollectionOffset + 1
@@ -105,7 +102,7 @@ Partial Public Class collection
                     LeftNum = -1
 
 
-                    lngTitleId = CInt(ORS.GetValue(0))
+                    intItemId = CInt(ORS.GetValue(0))
 
 
                     If Not ORS.IsDBNull(1) Then
@@ -116,7 +113,7 @@ Partial Public Class collection
 
                     ' The name sits inside a single-quoted script string, hence EscapeJavaScript.
                     ' The id goes into openElement unquoted, as an integer.
-                    tempScript = "new Array(" & UpNum & "," & RightNum & "," & DownNum & "," & LeftNum & ",'listButton_focus','listButton_nofocus','listButton_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & lngTitleId & ")','" & EscapeJavaScript(strTitle) & "','',0,0,'')"
+                    tempScript = "new Array(" & UpNum & "," & RightNum & "," & DownNum & "," & LeftNum & ",'listButton_focus','listButton_nofocus','listButton_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strTitle) & "','',0,0,'')"
                     strFocusList = strFocusList & tempScript & "|"
 
 
@@ -145,10 +142,7 @@ Partial Public Class collection
 
                 ORS = OleDBCmdRS.ExecuteReader
 
-                i = 0
-
-
-                For i = 1 To lngCollectionCount
+                For i = 1 To intCollectionCount
                     ORS.Read()
 
 
@@ -164,7 +158,7 @@ Partial Public Class collection
                         UpNum = i + intCollectionOffset - 1
                     End If
 
-                    If i = lngCollectionCount Then
+                    If i = intCollectionCount Then
                         RightNum = -1
                     Else
                         RightNum = i + intCollectionOffset + 1
@@ -174,7 +168,7 @@ Partial Public Class collection
                     LeftNum = -1
 
 
-                    lngTitleId = CInt(ORS.GetValue(0))
+                    intItemId = CInt(ORS.GetValue(0))
 
 
                     If Not ORS.IsDBNull(1) Then
@@ -183,7 +177,7 @@ Partial Public Class collection
                         strTitle = ""
                     End If
 
-                    tempScript = "new Array(" & UpNum & "," & RightNum & "," & DownNum & "," & LeftNum & ",'listButton_focus','listButton_nofocus','listButton_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & lngTitleId & ")','" & EscapeJavaScript(strTitle) & "','',0,0,'')"
+                    tempScript = "new Array(" & UpNum & "," & RightNum & "," & DownNum & "," & LeftNum & ",'listButton_focus','listButton_nofocus','listButton_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strTitle) & "','',0,0,'')"
                     strFocusList = strFocusList & tempScript & "|"
 
 
@@ -211,10 +205,7 @@ Partial Public Class collection
 
                 ORS = OleDBCmdRS.ExecuteReader
 
-                i = 0
-
-
-                For i = 1 To lngCollectionCount
+                For i = 1 To intCollectionCount
                     ORS.Read()
 
 
@@ -230,7 +221,7 @@ Partial Public Class collection
                         UpNum = i + intCollectionOffset - 1
                     End If
 
-                    If i = lngCollectionCount Then
+                    If i = intCollectionCount Then
                         RightNum = -1
                     Else
                         RightNum = i + intCollectionOffset + 1
@@ -240,7 +231,7 @@ Partial Public Class collection
                     LeftNum = -1
 
 
-                    lngTitleId = CInt(ORS.GetValue(0))
+                    intItemId = CInt(ORS.GetValue(0))
 
 
                     If Not ORS.IsDBNull(1) Then
@@ -249,7 +240,7 @@ Partial Public Class collection
                         strTitle = ""
                     End If
 
-                    tempScript = "new Array(" & UpNum & "," & RightNum & "," & DownNum & "," & LeftNum & ",'listButton_focus','listButton_nofocus','listButton_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & lngTitleId & ")','" & EscapeJavaScript(strTitle) & "','',0,0,'')"
+                    tempScript = "new Array(" & UpNum & "," & RightNum & "," & DownNum & "," & LeftNum & ",'listButton_focus','listButton_nofocus','listButton_dormant','btnButtonTable_dormant','btnButtonTable_nofocus','','openElement(" & intItemId & ")','" & EscapeJavaScript(strTitle) & "','',0,0,'')"
                     strFocusList = strFocusList & tempScript & "|"
 
 

@@ -314,7 +314,7 @@ Public Partial Class collection
     Private Sub LoadDataProviders()
         Dim strFile As String
         Dim aryTypes() As System.Type
-        Dim aryConstructorInfo As System.Reflection.ConstructorInfo
+        Dim objConstructorInfo As System.Reflection.ConstructorInfo
         Dim objProvider As Object
         Dim i As Long
         Dim strProviderName As String
@@ -329,9 +329,9 @@ Public Partial Class collection
             aryTypes = providerAssembly.GetExportedTypes()
             For i = 0 To UBound(aryTypes)
                 ' get the constructor of the class, without any parameter
-                aryConstructorInfo = aryTypes(i).GetConstructor(System.Type.EmptyTypes)
-                If Not aryConstructorInfo Is Nothing Then
-                    objProvider = aryConstructorInfo.Invoke(System.Type.EmptyTypes)
+                objConstructorInfo = aryTypes(i).GetConstructor(System.Type.EmptyTypes)
+                If Not objConstructorInfo Is Nothing Then
+                    objProvider = objConstructorInfo.Invoke(System.Type.EmptyTypes)
                     ' These are late-bound calls. A type without ProviderName or
                     ' ProviderDescription throws here and stops loading the rest.
                     strProviderName = objProvider.ProviderName
