@@ -74,9 +74,7 @@ Partial Public Class collection
             Dim strSQL, strTitle, strOriginalTitle, strTagLine, strDescription, strDirector, strTrailerUrl As String
             Dim strReleaseDate, strMPAARating, strMPAARatingDescription As String, intDirector, intProductionYear, intMPAARating As Integer, intRunningTime As Integer, intCertificationId As Integer
             'Let's see if we have the information by now...
-            xmlTitle = New XmlDocument
-            ' The document created above is replaced here. The loader may leave this as Nothing,
-            ' which takes the failure branch at the end.
+            ' The loader may leave this as Nothing, which takes the failure branch at the end.
             xmlTitle = objLoadLocalTitleInformation.xmlDocument
             Try
                 If xmlTitle Is Nothing = False Then
@@ -88,8 +86,7 @@ Partial Public Class collection
                         strOriginalTitle = xmlNode.SelectSingleNode("OriginalTitle").InnerText
                         strTagLine = xmlNode.SelectSingleNode("TagLine").InnerText
                         strDescription = xmlNode.SelectSingleNode("Description").InnerText
-                        ' Option Strict Off turns the string "0" into the integer 0.
-                        intProductionYear = "0"
+                        intProductionYear = 0
                         ' A missing node or non-numeric text leaves the default in place. For example,
                         ' a RunningTime of "abc" stays -1.
                         Try : intProductionYear = xmlNode.SelectSingleNode("ProductionYear").InnerText : Catch excError As Exception : End Try
@@ -145,7 +142,6 @@ Partial Public Class collection
                                 Dim strRemoteDirectorIdentifier As String = collection.GetNodeAttribute(xmlChildNode, "Identifier", "")
                                 strProcessDescription = collection.LocalizationStringShared(10461) & " '" & strActualDirector & "'."
                                 Dim xmlDirector As XmlDocument
-                                xmlDirector = New XmlDocument
                                 xmlDirector = objDataProvider.RetrievePerson(strRemoteDirectorIdentifier)
                                 Dim imgImage As System.Drawing.Image, strImagePath As String, strImageIdentifier As String
                                 Dim intImageWidth As Integer, intImageHeight As Integer, strBiography As String
@@ -280,7 +276,6 @@ Partial Public Class collection
                                     strRemoteActorIdentifier = collection.GetNodeAttribute(xmlChildNode, "Identifier", "")
                                     strProcessDescription = collection.LocalizationStringShared(10460) & " '" & strActualActor & "'."
                                     Dim xmlActor As XmlDocument
-                                    xmlActor = New XmlDocument
                                     xmlActor = objDataProvider.RetrievePerson(strRemoteActorIdentifier)
                                     Dim imgImage As System.Drawing.Image, strImagePath As String, strImageIdentifier As String
                                     Dim intImageWidth As Integer, intImageHeight As Integer, strBiography As String

@@ -18,7 +18,7 @@ Partial Public Class collection
 #End Region
 
     Private Shared datCopyStarted As DateTime
-    Private Shared strLogger As StreamWriter
+    Private Shared objLogger As StreamWriter
     Private Shared strSourceDriveShared As String
     Private Shared strTargetFolderShared As String
 
@@ -33,9 +33,8 @@ Partial Public Class collection
         ' it directly.
         Dim conDatabase As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & _
                                                          "mymovies.mdb;")
-        Dim cmdInsert As OleDbCommand
+        Dim cmdTitle As OleDbCommand
         Dim strFolderPath As String
-        Dim strFolderName As String
         Dim strCover As String
 
         ' open connection
@@ -43,12 +42,12 @@ Partial Public Class collection
 
         ' create command object
         If bolRemoveFiles = True Then
-            cmdInsert = conDatabase.CreateCommand()
-            cmdInsert.CommandText = "SELECT nvcFolder FROM tblTitles WHERE intId = " & intItemId
+            cmdTitle = conDatabase.CreateCommand()
+            cmdTitle.CommandText = "SELECT nvcFolder FROM tblTitles WHERE intId = " & intItemId
             ' The folder path is read and deleted before any row is removed. If the folder cannot
             ' be deleted, for any reason including a missing path, the method returns False and
             ' the database is left unchanged.
-            strFolderPath = cmdInsert.ExecuteScalar()
+            strFolderPath = cmdTitle.ExecuteScalar()
 
             ' remove folder
             Try
@@ -60,11 +59,11 @@ Partial Public Class collection
         End If
 
         ' remove images
-        cmdInsert = conDatabase.CreateCommand()
+        cmdTitle = conDatabase.CreateCommand()
         ' The cover name must be read before the title row is deleted below, because that row is
         ' the only place it comes from.
-        cmdInsert.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & intItemId
-        strCover = cmdInsert.ExecuteScalar()
+        cmdTitle.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & intItemId
+        strCover = cmdTitle.ExecuteScalar()
         If Not strCover Is Nothing Then
             If Not strCover = "" Then
                 Try
@@ -89,12 +88,12 @@ Partial Public Class collection
         End If
 
         ' delete from database
-        cmdInsert.CommandText = "DELETE FROM tblTitles WHERE intId = " & intItemId
-        cmdInsert.ExecuteNonQuery()
+        cmdTitle.CommandText = "DELETE FROM tblTitles WHERE intId = " & intItemId
+        cmdTitle.ExecuteNonQuery()
 
         ' delete cast and crew
-        cmdInsert.CommandText = "DELETE FROM tblTitleActor WHERE intTitle = " & intItemId
-        cmdInsert.ExecuteNonQuery()
+        cmdTitle.CommandText = "DELETE FROM tblTitleActor WHERE intTitle = " & intItemId
+        cmdTitle.ExecuteNonQuery()
 
         conDatabase.Close()
 
@@ -112,9 +111,9 @@ Partial Public Class collection
         Try
             ' The file is opened in append mode and closed on every call, so the log is not held
             ' open between writes. Any error is swallowed so that logging never fails the caller.
-            strLogger = New StreamWriter(GetInstallPathShared() & "mymovies.log.txt", True, System.Text.Encoding.Default)
-            strLogger.WriteLine(Now.ToString & " - " & strString)
-            strLogger.Close()
+            objLogger = New StreamWriter(GetInstallPathShared() & "mymovies.log.txt", True, System.Text.Encoding.Default)
+            objLogger.WriteLine(Now.ToString & " - " & strString)
+            objLogger.Close()
         Catch ex As Exception
         End Try
 
@@ -405,14 +404,14 @@ Partial Public Class collection
 
     Public Function ProgressKiloBytes() As String
 
-        Dim intMBTotalFinishedBytes As Long
-        Dim intMBTotalSourceBytes As Long
+        Dim intKBTotalFinishedBytes As Long
+        Dim intKBTotalSourceBytes As Long
 
         Try
             ' This works the same way as ProgressMegaBytes, but in units of 1024 bytes.
-            intMBTotalFinishedBytes = intTotalFinishedBytes / 1024
-            intMBTotalSourceBytes = intTotalSourceBytes / 1024
-            Return intMBTotalFinishedBytes.ToString & " KB / " & intMBTotalSourceBytes.ToString & " KB"
+            intKBTotalFinishedBytes = intTotalFinishedBytes / 1024
+            intKBTotalSourceBytes = intTotalSourceBytes / 1024
+            Return intKBTotalFinishedBytes.ToString & " KB / " & intKBTotalSourceBytes.ToString & " KB"
         Catch ex As Exception
             Return "? KB"
         End Try
@@ -610,7 +609,7 @@ Partial Public Class collection
 
         Dim strFiles() As String
         Dim strFile As String
-        Dim strSourceFileInfo As FileInfo
+        Dim objSourceFileInfo As FileInfo
 
         Dim strSourceFile As String
         Dim strTargetFile As String
@@ -641,8 +640,8 @@ Partial Public Class collection
 
             ' get total file size
             For Each strSourceFile In strFiles
-                strSourceFileInfo = New FileInfo(strSourceFile)
-                intTotalSourceBytes = intTotalSourceBytes + strSourceFileInfo.Length
+                objSourceFileInfo = New FileInfo(strSourceFile)
+                intTotalSourceBytes = intTotalSourceBytes + objSourceFileInfo.Length
             Next
             WriteLog("CopyThread - Total File Size '" & intTotalSourceBytes.ToString & "'")
 

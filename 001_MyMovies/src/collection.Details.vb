@@ -32,7 +32,6 @@ Partial Public Class collection
             ' run time. The temp folder is set before each retrieval.
             objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
             ' --- Get the Title
-            xmlDoc = New XmlDocument
             xmlDoc = objDataProvider.RetrieveTitle(strIdentifier)
 
             ' A provider returning no document gives Nothing, the same as an unknown provider.

@@ -11,22 +11,22 @@ Imports System.Data.OleDb
 Partial Class collection
 
     Function CopyFolders() As String
-        Dim stringcollection As ArrayList
-        Dim Folder As String
-        Dim KeyFolder As String
+        Dim alFolders As ArrayList
+        Dim strFolder As String
+        Dim strFolders As String
 
         ' Builds a pipe-separated list of copy targets, with the trailing pipe trimmed, or "" when
         ' nothing is found.
-        stringcollection = GetConfigurationFolderCollection("Software\My Movies\MediaFolders\DVDCopy", "LocalMachine")
+        alFolders = GetConfigurationFolderCollection("Software\My Movies\MediaFolders\DVDCopy", "LocalMachine")
 
-        For Each Folder In stringcollection
-            KeyFolder = KeyFolder & Folder & "|"
+        For Each strFolder In alFolders
+            strFolders = strFolders & strFolder & "|"
         Next
 
         If GetMachineConfigurationString("DVDCopySource-VideoFolders") = 1 Then
-            stringcollection = GetConfigurationFolderCollection("Software\Microsoft\Windows\CurrentVersion\Media Center\MediaFolders\Video", "CurrentUser")
-            For Each Folder In stringcollection
-                KeyFolder = KeyFolder & Folder & "|"
+            alFolders = GetConfigurationFolderCollection("Software\Microsoft\Windows\CurrentVersion\Media Center\MediaFolders\Video", "CurrentUser")
+            For Each strFolder In alFolders
+                strFolders = strFolders & strFolder & "|"
             Next
         End If
 
@@ -34,21 +34,20 @@ Partial Class collection
             ' DriveType 3 is a local disk and 4 is a network drive.
             Dim objQuery As New SelectQuery("SELECT deviceid FROM win32_logicaldisk where DriveType = 3 or DriveType = 4")
 
-            Dim objSearch As New ManagementObjectSearcher(CType(objQuery, ObjectQuery))
+            Dim objSearch As New ManagementObjectSearcher(objQuery)
 
             Dim objFolder As ManagementObject
-            Dim strName As String = "Unknown"
 
             For Each objFolder In objSearch.Get
                 ' deviceid is like "C:", so the backslash turns it into a root path.
-                KeyFolder = KeyFolder & CType(objFolder.Properties("deviceid").Value, String) & "\|"
+                strFolders = strFolders & objFolder.Properties("deviceid").Value & "\|"
             Next
         End If
 
 
 
-        If KeyFolder <> "" Then
-            Return Mid(KeyFolder, 1, Len(KeyFolder) - 1)
+        If strFolders <> "" Then
+            Return Mid(strFolders, 1, Len(strFolders) - 1)
         Else
             Return ""
         End If
@@ -59,32 +58,31 @@ Partial Class collection
     ''' ending in a backslash.
     ''' </summary>
     Function SubDirectories(ByVal strStartDirectory As String) As String
-        Dim KeyFolder As String
+        Dim strFolders As String
 
         If strStartDirectory = "" Then
             Dim objQuery As New SelectQuery("SELECT deviceid FROM win32_logicaldisk where DriveType = 3 or DriveType = 4")
 
-            Dim objSearch As New ManagementObjectSearcher(CType(objQuery, ObjectQuery))
+            Dim objSearch As New ManagementObjectSearcher(objQuery)
 
             Dim objFolder As ManagementObject
-            Dim strName As String = "Unknown"
 
             For Each objFolder In objSearch.Get
-                KeyFolder = KeyFolder & CType(objFolder.Properties("deviceid").Value, String) & "\|"
+                strFolders = strFolders & objFolder.Properties("deviceid").Value & "\|"
             Next
         Else
-            Dim ars() As String = Directory.GetDirectories(strStartDirectory)
+            Dim aryDirectories() As String = Directory.GetDirectories(strStartDirectory)
 
             Dim strItem As String
-            For Each strItem In ars
-                KeyFolder = KeyFolder & strItem & "\|"
+            For Each strItem In aryDirectories
+                strFolders = strFolders & strItem & "\|"
             Next
 
         End If
 
 
-        If KeyFolder <> "" Then
-            Return Mid(KeyFolder, 1, Len(KeyFolder) - 1)
+        If strFolders <> "" Then
+            Return Mid(strFolders, 1, Len(strFolders) - 1)
         Else
             Return ""
         End If
@@ -93,8 +91,8 @@ Partial Class collection
     Private Shared Sub SaveTitleImages(ByVal strGuid As String, ByVal imgImage As System.Drawing.Image)
         Dim strImagePath As String
         strImagePath = strGuid + ".jpg"
-        Dim pmgCleanImagePath As String
-        pmgCleanImagePath = "tmb" + strGuid + ".jpg"
+        Dim strThumbImagePath As String
+        strThumbImagePath = "tmb" + strGuid + ".jpg"
         Dim strOnlineImagePath As String
         strOnlineImagePath = "onl" + strGuid + ".jpg"
         Dim strOutImagePath As String
@@ -102,40 +100,40 @@ Partial Class collection
 
         imgImage.Save(GetDatabasePath() & "Covers/" & strImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
 
-        Dim origWidth As Integer = 1
-        Dim origHeight As Integer = 1
-        Dim thumbWidth As Integer = imgImage.Width
-        Dim thumbHeight As Integer = imgImage.Height
+        Dim thumbWidth As Integer = 1
+        Dim thumbHeight As Integer = 1
+        Dim origWidth As Integer = imgImage.Width
+        Dim origHeight As Integer = imgImage.Height
 
         ' Fits the thumbnail within 100x140 and keeps the aspect ratio. For example, 600x400 gives
         ' 100x67 and 500x700 gives 100x140.
-        If thumbWidth / 100 > thumbHeight / 140 Then
-            origWidth = 100
-            origHeight = thumbHeight * (100 / thumbWidth)
+        If origWidth / 100 > origHeight / 140 Then
+            thumbWidth = 100
+            thumbHeight = origHeight * (100 / origWidth)
         Else
-            origWidth = thumbWidth * (140 / thumbHeight)
-            origHeight = 140
+            thumbWidth = origWidth * (140 / origHeight)
+            thumbHeight = 140
         End If
 
-        Dim thumb As New Bitmap(imgImage, origWidth, origHeight)
+        Dim thumb As New Bitmap(imgImage, thumbWidth, thumbHeight)
         Dim g As Graphics = Graphics.FromImage(thumb)
         g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        g.DrawImage(imgImage, 0, 0, origWidth, origHeight)
+        g.DrawImage(imgImage, 0, 0, thumbWidth, thumbHeight)
         g.Dispose()
 
-        thumb.Save(GetDatabasePath() & "Covers/" & pmgCleanImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
+        thumb.Save(GetDatabasePath() & "Covers/" & strThumbImagePath, System.Drawing.Imaging.ImageFormat.Jpeg)
         thumb.Dispose()
 
         ' create online image
-        Dim thumbOnline As New Bitmap(imgImage, origWidth, origHeight)
+        Dim thumbOnline As New Bitmap(imgImage, thumbWidth, thumbHeight)
         Dim g1 As Graphics = Graphics.FromImage(thumbOnline)
 
         g1.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        g1.DrawImage(imgImage, 0, 0, origWidth, origHeight)
+        g1.DrawImage(imgImage, 0, 0, thumbWidth, thumbHeight)
         ' The 56x56 badge sits in the top-right corner, which assumes the thumbnail is at least 56
         ' wide.
         Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
-            g1.DrawImage(imgBadge, origWidth - 56, 0, 56, 56)
+            g1.DrawImage(imgBadge, thumbWidth - 56, 0, 56, 56)
         End Using
         g1.Dispose()
 
@@ -143,13 +141,13 @@ Partial Class collection
         thumbOnline.Dispose()
 
         ' create out image
-        Dim thumbOut As New Bitmap(imgImage, origWidth, origHeight)
+        Dim thumbOut As New Bitmap(imgImage, thumbWidth, thumbHeight)
         Dim g2 As Graphics = Graphics.FromImage(thumbOut)
 
         g2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        g2.DrawImage(imgImage, 0, 0, origWidth, origHeight)
+        g2.DrawImage(imgImage, 0, 0, thumbWidth, thumbHeight)
         Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
-            g2.DrawImage(imgBadge, origWidth - 56, 0, 56, 56)
+            g2.DrawImage(imgBadge, thumbWidth - 56, 0, 56, 56)
         End Using
         g2.Dispose()
 

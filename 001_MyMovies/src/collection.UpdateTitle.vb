@@ -86,7 +86,6 @@ Partial Public Class collection
             ' Copied once more after the loop so the provider's last progress text is shown.
             strProcessDescription = LocalizationStringShared(10468, "") & objDataProvider.CurrentProcessDescription
 
-            XmlDoc = New XmlDocument
             XmlDoc = LoadThreadArgs.xmlDocument
 
             If Not XmlDoc Is Nothing Then
@@ -101,7 +100,7 @@ Partial Public Class collection
                     Dim intProductionYear, intRating, intRuntime As Integer
                     Dim nodCertification As XmlNode
                     Dim strCertification, strCertificationClause As String
-                    Dim astrNames As String
+                    Dim strActor As String
                     Dim xmlTrailers As XmlNodeList
                     Dim nodTrailer As XmlNode
                     Dim strTrailerUrl As String
@@ -114,7 +113,7 @@ Partial Public Class collection
                     strDescription = xmlTitle.SelectSingleNode("Description").InnerText
                     ' Defaults when the element is missing or not a whole number: year 0, runtime
                     ' -1, rating -1. The empty Catch keeps those defaults.
-                    intProductionYear = CInt("0")
+                    intProductionYear = 0
                     Try
                         intProductionYear = CInt(xmlTitle.SelectSingleNode("ProductionYear").InnerText)
                     Catch Exc As Exception
@@ -153,11 +152,11 @@ Partial Public Class collection
                     Next nodTrailer
 
                     'Rating
-                    Dim sqlCertification As String
+                    Dim sqlSelect As String
 
-                    sqlCertification = "SELECT intID FROM tblCertifications WHERE nvcName = '" & SecureSQL(strCertification) & "'"
+                    sqlSelect = "SELECT intID FROM tblCertifications WHERE nvcName = '" & SecureSQL(strCertification) & "'"
 
-                    DBRecords.Open(sqlCertification, DBConnection)
+                    DBRecords.Open(sqlSelect, DBConnection)
 
                     Dim intCertificationID As Integer
 
@@ -188,10 +187,10 @@ Partial Public Class collection
                         ' Directors are matched by name only; an existing row is reused as it is,
                         ' and photo and biography are downloaded only for a name not yet in
                         ' tblDirectors.
-                        sqlCertification = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(strName) & "'"
+                        sqlSelect = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(strName) & "'"
 
                         DBRecords.Close()
-                        DBRecords.Open(sqlCertification, DBConnection)
+                        DBRecords.Open(sqlSelect, DBConnection)
 
                         If DBRecords.EOF Then
 
@@ -204,10 +203,10 @@ Partial Public Class collection
 
                             strProcessDescription = LocalizationStringShared(10461, "") & " '" & strName & "'."
 
-                            Dim aryPersonDownloaded As New XmlDocument
+                            Dim xmlPerson As XmlDocument
                             ' When RetrievePerson returns Nothing, the person is still inserted,
                             ' with an empty photo name, size 0 x 0 and an empty biography.
-                            aryPersonDownloaded = objDataProvider.RetrievePerson(strIdentifier)
+                            xmlPerson = objDataProvider.RetrievePerson(strIdentifier)
                             Dim strPhoto As String
                             Dim strBiography As String
 
@@ -219,39 +218,37 @@ Partial Public Class collection
 
                             strBiography = ""
 
-                            If Not aryPersonDownloaded Is Nothing Then
+                            If Not xmlPerson Is Nothing Then
 
-                                Dim xmlImages As XmlNode
-                                xmlImages = aryPersonDownloaded.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
+                                Dim xmlHeadshot As XmlNode
+                                xmlHeadshot = xmlPerson.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
 
-                                If Not xmlImages Is Nothing Then
+                                If Not xmlHeadshot Is Nothing Then
                                     ' Bild laden
-                                    Dim imgPoster As Image
+                                    Dim imgHeadshot As Image
                                     ' The headshot is read from the path in Location and saved
                                     ' again as JPEG under Photos with a new GUID name; only the
                                     ' GUID, without ".jpg", goes into nvcImage.
-                                    imgPoster = Image.FromFile(xmlImages.SelectSingleNode("Location").InnerText)
+                                    imgHeadshot = Image.FromFile(xmlHeadshot.SelectSingleNode("Location").InnerText)
 
                                     ' zufälligen Filenamen erzeugen
-                                    Dim guidFilename As System.Guid = System.Guid.NewGuid()
-                                    Dim strFilename As String = guidFilename.ToString()
-                                    strPhoto = strFilename
+                                    strPhoto = System.Guid.NewGuid().ToString()
 
                                     ' und Bild abspeichern
-                                    imgPoster.Save(GetDatabasePath() & "Photos/" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    imgHeadshot.Save(GetDatabasePath() & "Photos/" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                     ' Bild darf niemals verschoben werden
 
-                                    intPhotoWidth = imgPoster.Width
+                                    intPhotoWidth = imgHeadshot.Width
                                     ' Width and height are read before Dispose, which frees the
                                     ' image.
-                                    intPhotoHeight = imgPoster.Height
+                                    intPhotoHeight = imgHeadshot.Height
 
-                                    imgPoster.Dispose()
+                                    imgHeadshot.Dispose()
                                 End If
 
-                                If Not aryPersonDownloaded.SelectSingleNode("Person/Biography") Is Nothing Then
-                                    strBiography = aryPersonDownloaded.SelectSingleNode("Person/Biography").InnerText
+                                If Not xmlPerson.SelectSingleNode("Person/Biography") Is Nothing Then
+                                    strBiography = xmlPerson.SelectSingleNode("Person/Biography").InnerText
                                 End If
                             End If
 
@@ -268,9 +265,9 @@ Partial Public Class collection
 
                             ' The new row's ID is read back by name; if it cannot be found,
                             ' intDirector stays 0.
-                            sqlCertification = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(strName) & "'"
+                            sqlSelect = "SELECT intID FROM tblDirectors WHERE nvcName = '" & SecureSQL(strName) & "'"
                             DBRecords.Close()
-                            DBRecords.Open(sqlCertification, DBConnection)
+                            DBRecords.Open(sqlSelect, DBConnection)
                             If DBRecords.EOF Then
                                 intDirector = 0
                             Else
@@ -310,23 +307,21 @@ Partial Public Class collection
                     xmlImage = xmlTitle.SelectSingleNode("Images/Image[@Type = 'FrontCover']")
                     If Not xmlImage Is Nothing Then
 
-                        Dim imgDownoadedFullsize As Image
-                        imgDownoadedFullsize = Image.FromFile(xmlImage.SelectSingleNode("Location").InnerText)
+                        Dim imgCover As Image
+                        imgCover = Image.FromFile(xmlImage.SelectSingleNode("Location").InnerText)
 
                         ' Bild umkopieren
-                        Dim guidFilename1 As System.Guid = System.Guid.NewGuid()
-                        Dim strFilename1 As String = guidFilename1.ToString()
-                        strCover = strFilename1
+                        strCover = System.Guid.NewGuid().ToString()
 
                         ' Bildgröße auslesen
-                        intCoverWidth = imgDownoadedFullsize.Width
-                        intCoverHeight = imgDownoadedFullsize.Height
+                        intCoverWidth = imgCover.Width
+                        intCoverHeight = imgCover.Height
 
                         ' The cover is handed to SaveTitleImages under the GUID name, and that
                         ' same name is stored in nvcCover.
-                        SaveTitleImages(strFilename1, imgDownoadedFullsize)
+                        SaveTitleImages(strCover, imgCover)
 
-                        imgDownoadedFullsize.Dispose()
+                        imgCover.Dispose()
 
                     End If
 
@@ -436,18 +431,18 @@ Partial Public Class collection
                         xmlActors = xmlTitle.SelectNodes("Persons/Person[@Role = 'Actor']")
 
                         For Each nodActor In xmlActors
-                            astrNames = GetNodeAttribute(nodActor, "Name", "")
+                            strActor = GetNodeAttribute(nodActor, "Name", "")
                             Dim strCharacter As String
                             ' Every actor node must have a Character element.
                             strCharacter = nodActor.SelectSingleNode("Character").InnerText
 
                             ' Actors are matched by name only, like directors; a person is
                             ' downloaded only when no row with that name exists.
-                            sqlCertification = "SELECT intID FROM tblActors WHERE nvcName = '" & SecureSQL(astrNames) & "'"
+                            sqlSelect = "SELECT intID FROM tblActors WHERE nvcName = '" & SecureSQL(strActor) & "'"
 
                             'Prüfen, ob ActorID bereits bekannt ist, das sollte nicht der Fall sein
                             DBRecords.Close()
-                            DBRecords.Open(sqlCertification, DBConnection)
+                            DBRecords.Open(sqlSelect, DBConnection)
                             If DBRecords.EOF Then
 
                                 ' This local strIdentifier shadows the class field for this actor
@@ -456,10 +451,10 @@ Partial Public Class collection
                                 Dim strIdentifier As String
                                 strIdentifier = GetNodeAttribute(nodActor, "Identifier", "")
 
-                                strProcessDescription = LocalizationStringShared(10460, "") & " '" & astrNames & "'."
+                                strProcessDescription = LocalizationStringShared(10460, "") & " '" & strActor & "'."
 
-                                Dim aryPersonDownloaded As New XmlDocument
-                                aryPersonDownloaded = objDataProvider.RetrievePerson(strIdentifier)
+                                Dim xmlPerson As XmlDocument
+                                xmlPerson = objDataProvider.RetrievePerson(strIdentifier)
                                 Dim strPhoto As String
                                 Dim strBiography As String
 
@@ -471,50 +466,48 @@ Partial Public Class collection
 
                                 strBiography = ""
 
-                                If Not aryPersonDownloaded Is Nothing Then
+                                If Not xmlPerson Is Nothing Then
 
-                                    Dim xmlImages As XmlNode
-                                    xmlImages = aryPersonDownloaded.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
+                                    Dim xmlHeadshot As XmlNode
+                                    xmlHeadshot = xmlPerson.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
 
-                                    If Not xmlImages Is Nothing Then
+                                    If Not xmlHeadshot Is Nothing Then
                                         ' Bild laden
-                                        Dim imgPoster As Image
-                                        imgPoster = Image.FromFile(xmlImages.SelectSingleNode("Location").InnerText)
+                                        Dim imgHeadshot As Image
+                                        imgHeadshot = Image.FromFile(xmlHeadshot.SelectSingleNode("Location").InnerText)
 
                                         ' zufälligen Filenamen erzeugen
-                                        Dim guidFilename As System.Guid = System.Guid.NewGuid()
-                                        Dim strFilename As String = guidFilename.ToString()
-                                        strPhoto = strFilename
+                                        strPhoto = System.Guid.NewGuid().ToString()
 
                                         ' und Bild abspeichern
-                                        imgPoster.Save(GetDatabasePath() & "Photos/" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgHeadshot.Save(GetDatabasePath() & "Photos/" & strPhoto & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                         ' Bild nicht verschieben
 
-                                        intPhotoWidth = imgPoster.Width
-                                        intPhotoHeight = imgPoster.Height
+                                        intPhotoWidth = imgHeadshot.Width
+                                        intPhotoHeight = imgHeadshot.Height
 
-                                        imgPoster.Dispose()
+                                        imgHeadshot.Dispose()
                                     End If
 
-                                    If Not aryPersonDownloaded.SelectSingleNode("Person/Biography") Is Nothing Then
-                                        strBiography = aryPersonDownloaded.SelectSingleNode("Person/Biography").InnerText
+                                    If Not xmlPerson.SelectSingleNode("Person/Biography") Is Nothing Then
+                                        strBiography = xmlPerson.SelectSingleNode("Person/Biography").InnerText
                                     End If
                                 End If
 
-                                strProcessDescription = LocalizationStringShared(10462, "") & " '" & astrNames & "'."
+                                strProcessDescription = LocalizationStringShared(10462, "") & " '" & strActor & "'."
 
                                 objDataProvider.ReleasePerson(strIdentifier)
 
                                 Dim strSql As String
-                                strSql = "INSERT INTO tblActors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography, nvcDataProvider, nvcDataProviderId) VALUES ('" & SecureSQL(astrNames) & "', '" & SecureSQL(strPhoto) & "', " & intPhotoWidth & ", " & intPhotoHeight & ",'" & SecureSQL(strBiography) & "', '" & SecureSQL(objDataProvider.ProviderName) & "', '" & SecureSQL(strIdentifier) & "')"
+                                strSql = "INSERT INTO tblActors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography, nvcDataProvider, nvcDataProviderId) VALUES ('" & SecureSQL(strActor) & "', '" & SecureSQL(strPhoto) & "', " & intPhotoWidth & ", " & intPhotoHeight & ",'" & SecureSQL(strBiography) & "', '" & SecureSQL(objDataProvider.ProviderName) & "', '" & SecureSQL(strIdentifier) & "')"
                                 DBConnection.Execute(strSql)
 
                                 ' The new actor's ID is read back by name; 0 means it was not
                                 ' found, and then no cast link is written.
-                                sqlCertification = "SELECT intID FROM tblActors WHERE nvcName = '" & SecureSQL(astrNames) & "'"
+                                sqlSelect = "SELECT intID FROM tblActors WHERE nvcName = '" & SecureSQL(strActor) & "'"
                                 DBRecords.Close()
-                                DBRecords.Open(sqlCertification, DBConnection)
+                                DBRecords.Open(sqlSelect, DBConnection)
                                 If DBRecords.EOF Then
                                     intActor = 0
                                 Else
