@@ -118,8 +118,6 @@ Public Class IMDB
     Dim nodTitles As XmlNode
     nodTitles = xmlResultDocument.CreateElement("Titles")
 
-    ' Initialize web client.
-    Dim objHttpClient As New WebClient
     Dim strHtmlCode As String = ""
     Dim nvcUploadValues As New NameValueCollection
     Try
@@ -166,7 +164,6 @@ Public Class IMDB
         intEndPosition = InStr(intStartPosition, strHtmlCode, "<")
 
         Dim strMovieTitle As String = Mid(strHtmlCode, intStartPosition + 1, intEndPosition - intStartPosition - 1)
-        strMovieTitle = strMovieTitle
 
         ' Moves one character past the current match so the next pass finds the following link.
         ' Without the +1 the loop would never advance.
@@ -502,21 +499,21 @@ Public Class IMDB
 
         ' Declared Integer, so the doubled star value is rounded to a whole number. "3.5" becomes
         ' 7, and a value that cannot be converted gives 0. The result is then held to 0..10.
-        Dim dblStarRating As Integer
+        Dim intStarRating As Integer
         Try
-          dblStarRating = (CType(strStarRating, Double)) * 2
+          intStarRating = (CType(strStarRating, Double)) * 2
         Catch ex As Exception
-          dblStarRating = 0
+          intStarRating = 0
         End Try
 
-        If dblStarRating < 0 Then
-          dblStarRating = 0
-        ElseIf dblStarRating > 10 Then
-          dblStarRating = 10
+        If intStarRating < 0 Then
+          intStarRating = 0
+        ElseIf intStarRating > 10 Then
+          intStarRating = 10
         End If
 
         nodRating = xmlResultDocument.CreateElement("Rating")
-        nodRating.InnerText = dblStarRating.ToString
+        nodRating.InnerText = intStarRating.ToString
         nodTitle.AppendChild(nodRating)
 
         '13.	PersonalRating
@@ -920,9 +917,7 @@ Public Class IMDB
                 aryAmazoneItemIDs = strAmazonItemID.Split("|"c)
 
                 For Each strItemID In aryAmazoneItemIDs
-                  strAmazonItemID = strItemID
-
-                  strAmazonItemID = Trim(strAmazonItemID)
+                  strAmazonItemID = Trim(strItemID)
                   Dim xmlResponseDocument As New XmlDocument
                   ' External DTDs and entities are not resolved while parsing the response.
                   xmlResponseDocument.XmlResolver = Nothing
@@ -932,7 +927,6 @@ Public Class IMDB
                   Dim strImageUrl As String
                   Dim strUniqueFileName As String
                   Dim strTempImageFileFullName As String
-                  Dim guid As System.Guid
                   Dim imgCover As System.Drawing.Image
                   Dim stmData As Stream
 
@@ -975,8 +969,7 @@ Public Class IMDB
                         If Not stmData Is Nothing Then
                           imgCover = System.Drawing.Image.FromStream(stmData)
 
-                          guid = System.Guid.NewGuid()
-                          strUniqueFileName = guid.ToString()
+                          strUniqueFileName = System.Guid.NewGuid().ToString()
                           ' A GUID file name keeps concurrent or repeated downloads from
                           ' overwriting each other. The path is recorded so ReleaseTitle can
                           ' delete the file.
