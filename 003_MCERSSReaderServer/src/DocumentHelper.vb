@@ -19,9 +19,9 @@ Partial Friend Module DocumentHelper
         End If
         If Not IsNothing(oItem) Then
             oChannel = oItem.Item("channel")
-            mwChannelWrite(LoadReport, oChannel)
+            AddChannelItems(LoadReport, oChannel)
             If LoadReport.ItemCount() = 0 Then
-                mwChannelWrite(LoadReport, oItem)
+                AddChannelItems(LoadReport, oItem)
             End If
         End If
         Exit Function

@@ -120,11 +120,11 @@ Public Class MainForm
 
         If (Me.FeedsListView.SelectedItems.Count > 0) Then
 
-            Dim itemIndex As ListViewItem
+            Dim selectedItem As ListViewItem
 
-            For Each itemIndex In Me.FeedsListView.SelectedItems
-                Me._manager.RemoveFeed(itemIndex.Tag)
-                itemIndex.Remove()
+            For Each selectedItem In Me.FeedsListView.SelectedItems
+                Me._manager.RemoveFeed(selectedItem.Tag)
+                selectedItem.Remove()
             Next
 
             Me._isModified = True
@@ -187,14 +187,14 @@ Public Class MainForm
 
         If (Me.FeedsListView.SelectedItems.Count > 0) Then
 
-            Dim itemIndex As ListViewItem
+            Dim selectedItem As ListViewItem
             Dim feed As FeedEntry
 
-            For Each itemIndex In Me.FeedsListView.SelectedItems
-                feed = Me._manager.FindFeed(itemIndex.Tag)
+            For Each selectedItem In Me.FeedsListView.SelectedItems
+                feed = Me._manager.FindFeed(selectedItem.Tag)
                 feed.StartDate = DateTime.Now.AddDays(-1)
                 feed.Statistics = New ReportData()
-                itemIndex.SubItems(1).Text = ""
+                selectedItem.SubItems(1).Text = ""
             Next
 
             Me._isModified = True

@@ -14,7 +14,7 @@ Friend Class WebFetcher
     Private Const INTERNET_FLAG_RELOAD As Integer = &H80000000
     Private Const USER_AGENT As String = "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.0)"
 
-    Friend Function TryDownload(ByVal strMonURL As String, ByRef strResult As String) As Boolean
+    Friend Function TryDownload(ByVal strURL As String, ByRef strResult As String) As Boolean
         Dim bufRead(262146) As Byte
         Dim lngBytesRead As Integer
         Dim lngUrlHandle As Integer = 0
@@ -35,11 +35,10 @@ Friend Class WebFetcher
             ' The bytes are gathered and decoded once, so a character of several bytes stays whole.
             Dim stmData As New IO.MemoryStream
             Dim hURL As Integer
-            hURL = InternetOpenUrl(hInternet, strMonURL, strHeader, strHeader.Length, INTERNET_FLAG_RELOAD, lngUrlHandle)
+            hURL = InternetOpenUrl(hInternet, strURL, strHeader, strHeader.Length, INTERNET_FLAG_RELOAD, lngUrlHandle)
             If hURL <> 0 Then
                 Do
-                    Dim hFile As Integer = hURL
-                    TryDownload = InternetReadFile(hFile, bufRead, 262144, lngBytesRead) <> 0
+                    TryDownload = InternetReadFile(hURL, bufRead, 262144, lngBytesRead) <> 0
                     If TryDownload And lngBytesRead > 0 Then
                         stmData.Write(bufRead, 0, lngBytesRead)
                         System.Windows.Forms.Application.DoEvents()

@@ -5,7 +5,7 @@ Partial Friend Module DocumentHelper
     ''' Adds one article for each item element under the element given (the channel of RSS 2.0, the
     ''' rdf:RDF root of RSS 1.0); Nothing adds none.
     ''' </summary>
-    Friend Sub mwChannelWrite(ByVal oReport As ReportData, ByVal oElement As XmlElement)
+    Friend Sub AddChannelItems(ByVal oReport As ReportData, ByVal oElement As XmlElement)
         If oElement Is Nothing Then Return
         For Each oItem As XmlNode In oElement.ChildNodes
             If oItem.LocalName = "item" Then
