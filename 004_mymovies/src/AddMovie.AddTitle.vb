@@ -160,10 +160,10 @@ Partial Public Class AddMovie
             ' Lets the status text repaint before the provider call, which may be slow.
             Application.DoEvents()
 
-            Dim xdcDataProvider As New XmlDocument
+            Dim xdcPerson As XmlDocument
 
             'object objDataProvider is declared before the If above
-            xdcDataProvider = objDataProvider.RetrievePerson(strDirectorIdentifier)
+            xdcPerson = objDataProvider.RetrievePerson(strDirectorIdentifier)
 
             Dim strDirectorImage As String = ""
             Dim intImageWidth As Integer = 0
@@ -172,9 +172,9 @@ Partial Public Class AddMovie
 
             ' With no document, the director is still added, with no photo, no biography and 0x0
             ' size.
-            If Not xdcDataProvider Is Nothing Then
+            If Not xdcPerson Is Nothing Then
                 Dim xndImage As XmlNode
-                xndImage = xdcDataProvider.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
+                xndImage = xdcPerson.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
 
                 If Not xndImage Is Nothing Then
                     Dim imgPhoto As Image
@@ -192,8 +192,8 @@ Partial Public Class AddMovie
                     imgPhoto.Dispose()
                 End If
 
-                If Not xdcDataProvider.SelectSingleNode("Person/Biography") Is Nothing Then
-                    strBiography = xdcDataProvider.SelectSingleNode("Person/Biography").InnerText
+                If Not xdcPerson.SelectSingleNode("Person/Biography") Is Nothing Then
+                    strBiography = xdcPerson.SelectSingleNode("Person/Biography").InnerText
                 End If
             End If
 
@@ -226,7 +226,6 @@ Partial Public Class AddMovie
             strSQL = "SELECT intID FROM tblCertifications WHERE nvcName = 'Unrated'"
         End If
 
-        Dim strMPAARating As Object
         Dim intMPAARatingID As Integer
 
         objRecordSet.Close()
@@ -234,13 +233,11 @@ Partial Public Class AddMovie
         ' An unknown certification is added first and then looked up again to get its ID.
         If objRecordSet.EOF Then
             If cmbMPAARating.SelectedIndex > 0 Then
-                strMPAARating = "INSERT INTO tblCertifications (nvcName) VALUES ('" & SecureSQL(cmbMPAARating.Items(cmbMPAARating.SelectedIndex)) & "')"
-                objConnection.Execute(strMPAARating)
+                objConnection.Execute("INSERT INTO tblCertifications (nvcName) VALUES ('" & SecureSQL(cmbMPAARating.Items(cmbMPAARating.SelectedIndex)) & "')")
 
                 strSQL = "SELECT intID FROM tblCertifications WHERE nvcName = '" & SecureSQL(cmbMPAARating.Items(cmbMPAARating.SelectedIndex)) & "'"
             Else
-                strMPAARating = "INSERT INTO tblCertifications (nvcName) VALUES ('Unrated')"
-                objConnection.Execute(strMPAARating)
+                objConnection.Execute("INSERT INTO tblCertifications (nvcName) VALUES ('Unrated')")
 
                 strSQL = "SELECT intID FROM tblCertifications WHERE nvcName = 'Unrated'"
             End If
@@ -314,14 +311,14 @@ Partial Public Class AddMovie
 
             ' Genres are pipe-separated, so "Action|Drama" gives two. An empty field gives one
             ' empty entry, which is skipped as UpdateTitle skips it.
-            Dim strGanres() As String = txtGenre.Text.Split("|")
-            Dim strTempGanre As String
+            Dim strGenres() As String = txtGenre.Text.Split("|")
+            Dim strGenre As String
 
-            For Each strTempGanre In strGanres
+            For Each strGenre In strGenres
                 ' Contains needs an exact, case-sensitive match.
                 Dim arlTemp As ArrayList = New ArrayList(aryGenres)
-                If arlTemp.Contains(strTempGanre) Then
-                    strSQL = "SELECT intID FROM tblGenres WHERE nvcName = '" & SecureSQL(strTempGanre) & "'"
+                If arlTemp.Contains(strGenre) Then
+                    strSQL = "SELECT intID FROM tblGenres WHERE nvcName = '" & SecureSQL(strGenre) & "'"
 
                     objRecordSet.Close()
                     objRecordSet.Open(strSQL, objConnection)
@@ -334,8 +331,8 @@ Partial Public Class AddMovie
 
                         objConnection.Execute(strSQL)
                     End If
-                ElseIf strTempGanre <> "" Then
-                    MsgBox("The genre '" & strTempGanre & "' is not a valid genre. The genre won't be stored.")
+                ElseIf strGenre <> "" Then
+                    MsgBox("The genre '" & strGenre & "' is not a valid genre. The genre won't be stored.")
                 End If
             Next
 
@@ -358,18 +355,18 @@ Partial Public Class AddMovie
                     ' Actors, like directors, are looked up by name; the identifier is only used
                     ' when the actor is new.
                     Dim strActorIdentifier As String = aryActorIdentifiers(intCount)
-                    Dim xdcDataProvider As New XmlDocument
+                    Dim xdcPerson As XmlDocument
 
                     'object objDataProvider is declared before the If above
-                    xdcDataProvider = objDataProvider.RetrievePerson(strActorIdentifier)
+                    xdcPerson = objDataProvider.RetrievePerson(strActorIdentifier)
 
                     Dim strActorImage As String = ""
                     Dim intImageWidth As Integer = 0
                     Dim intImageHeight As Integer = 0
                     Dim strBiography As String = ""
 
-                    If Not xdcDataProvider Is Nothing Then
-                        Dim xndImage As XmlNode = xdcDataProvider.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
+                    If Not xdcPerson Is Nothing Then
+                        Dim xndImage As XmlNode = xdcPerson.SelectSingleNode("Person/Images/Image[@Type = 'Headshot']")
 
                         If Not xndImage Is Nothing Then
                             Dim imgPhoto As Image = System.Drawing.Image.FromFile(xndImage.SelectSingleNode("Location").InnerText)
@@ -385,8 +382,8 @@ Partial Public Class AddMovie
                             imgPhoto.Dispose()
                         End If
 
-                        If Not xdcDataProvider.SelectSingleNode("Person/Biography") Is Nothing Then
-                            strBiography = xdcDataProvider.SelectSingleNode("Person/Biography").InnerText
+                        If Not xdcPerson.SelectSingleNode("Person/Biography") Is Nothing Then
+                            strBiography = xdcPerson.SelectSingleNode("Person/Biography").InnerText
                         End If
                     End If
 

@@ -69,24 +69,24 @@ Partial Public Class AddMovie
                             ' The ratio that is larger decides which side is fixed. A 400x500
                             ' cover gives 4 against about 3.57, so it becomes 100x125. A 300x600
                             ' cover gives 3 against about 4.29, so it becomes 70x140.
-                            Dim parts As Double = width / CInt(100)
-                            Dim parts1 As Double = Height / CInt(140)
+                            Dim parts As Double = width / 100
+                            Dim parts1 As Double = Height / 140
 
                             If (parts > parts1) Then
-                                imgWidth = CInt(100)
-                                imgHeight = CInt(Height * (CInt(100) / width))
+                                imgWidth = 100
+                                imgHeight = CInt(Height * (100 / width))
                             Else
-                                imgWidth = CInt(width * (CInt(140) / Height))
-                                imgHeight = CInt(140)
+                                imgWidth = CInt(width * (140 / Height))
+                                imgHeight = 140
                             End If
 
                             Dim myNewBitmap1 As System.Drawing.Bitmap
 
                             Dim gr As System.Drawing.Graphics
-                            myNewBitmap1 = New System.Drawing.Bitmap(picCover.Image, CInt(imgWidth), CInt(imgHeight))
+                            myNewBitmap1 = New System.Drawing.Bitmap(picCover.Image, imgWidth, imgHeight)
                             gr = System.Drawing.Graphics.FromImage(myNewBitmap1)
                             gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                            gr.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
+                            gr.DrawImage(picCover.Image, 0, 0, imgWidth, imgHeight)
                             myNewBitmap1.Save(GetDatabasePath() & "Covers/" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
                             gr.Dispose()
                             myNewBitmap1.Dispose()
@@ -94,10 +94,10 @@ Partial Public Class AddMovie
 
                             Dim p As System.Drawing.Bitmap
                             Dim gr3 As System.Drawing.Graphics
-                            p = New System.Drawing.Bitmap(picCover.Image, CInt(imgWidth), CInt(imgHeight))
+                            p = New System.Drawing.Bitmap(picCover.Image, imgWidth, imgHeight)
                             gr3 = System.Drawing.Graphics.FromImage(p)
                             gr3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                            gr3.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
+                            gr3.DrawImage(picCover.Image, 0, 0, imgWidth, imgHeight)
                             ' The 56x56 badge is placed in the top-right corner of the thumbnail.
                             ' On a thumbnail narrower than 56 pixels the badge runs past the left
                             ' edge and is clipped.
@@ -110,10 +110,10 @@ Partial Public Class AddMovie
 
                             Dim p1 As System.Drawing.Bitmap
                             Dim gr4 As System.Drawing.Graphics
-                            p1 = New System.Drawing.Bitmap(picCover.Image, CInt(imgWidth), CInt(imgHeight))
+                            p1 = New System.Drawing.Bitmap(picCover.Image, imgWidth, imgHeight)
                             gr4 = System.Drawing.Graphics.FromImage(p1)
                             gr4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                            gr4.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
+                            gr4.DrawImage(picCover.Image, 0, 0, imgWidth, imgHeight)
                             Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
                                 gr4.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
                             End Using
@@ -146,24 +146,24 @@ Partial Public Class AddMovie
                             Dim imgHeight As Integer = 1
                             Dim width As Integer = picCover.Image.Width
                             Dim Height As Integer = picCover.Image.Height
-                            Dim parts As Double = width / CInt(100)
-                            Dim parts1 As Double = Height / CInt(140)
+                            Dim parts As Double = width / 100
+                            Dim parts1 As Double = Height / 140
 
                             If (parts > parts1) Then
-                                imgWidth = CInt(100)
-                                imgHeight = CInt(Height * (CInt(100) / width))
+                                imgWidth = 100
+                                imgHeight = CInt(Height * (100 / width))
                             Else
-                                imgWidth = CInt(width * (CInt(140) / Height))
-                                imgHeight = CInt(140)
+                                imgWidth = CInt(width * (140 / Height))
+                                imgHeight = 140
                             End If
 
                             Dim myNewBitmap1 As System.Drawing.Bitmap
 
                             Dim gr As System.Drawing.Graphics
-                            myNewBitmap1 = New System.Drawing.Bitmap(picCover.Image, CInt(imgWidth), CInt(imgHeight))
+                            myNewBitmap1 = New System.Drawing.Bitmap(picCover.Image, imgWidth, imgHeight)
                             gr = System.Drawing.Graphics.FromImage(myNewBitmap1)
                             gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                            gr.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
+                            gr.DrawImage(picCover.Image, 0, 0, imgWidth, imgHeight)
                             myNewBitmap1.Save(GetDatabasePath() & "Covers/" & filename_tmb, System.Drawing.Imaging.ImageFormat.Jpeg)
                             gr.Dispose()
                             myNewBitmap1.Dispose()
@@ -171,10 +171,10 @@ Partial Public Class AddMovie
 
                             Dim p As System.Drawing.Bitmap
                             Dim gr3 As System.Drawing.Graphics
-                            p = New System.Drawing.Bitmap(picCover.Image, CInt(imgWidth), CInt(imgHeight))
+                            p = New System.Drawing.Bitmap(picCover.Image, imgWidth, imgHeight)
                             gr3 = System.Drawing.Graphics.FromImage(p)
                             gr3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                            gr3.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
+                            gr3.DrawImage(picCover.Image, 0, 0, imgWidth, imgHeight)
                             Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Online.png")
                                 gr3.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
                             End Using
@@ -184,10 +184,10 @@ Partial Public Class AddMovie
 
                             Dim p1 As System.Drawing.Bitmap
                             Dim gr4 As System.Drawing.Graphics
-                            p1 = New System.Drawing.Bitmap(picCover.Image, CInt(imgWidth), CInt(imgHeight))
+                            p1 = New System.Drawing.Bitmap(picCover.Image, imgWidth, imgHeight)
                             gr4 = System.Drawing.Graphics.FromImage(p1)
                             gr4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                            gr4.DrawImage(picCover.Image, 0, 0, CInt(imgWidth), CInt(imgHeight))
+                            gr4.DrawImage(picCover.Image, 0, 0, imgWidth, imgHeight)
                             Using imgBadge As System.Drawing.Image = System.Drawing.Image.FromFile(GetInstallPath() & "Images/Out.png")
                                 gr4.DrawImage(imgBadge, imgWidth - 56, 0, 56, 56)
                             End Using
@@ -219,22 +219,22 @@ CancelOffl2:
             ' A search term is suggested only when the field is empty, so a term the user typed is
             ' kept.
             If txtSearch.Text = "" Then
-                Dim thisvid_path As String = OpenCoverFile.FileName
-                If thisvid_path IsNot Nothing Then
-                    If thisvid_path <> "" Then
+                Dim strFolderName As String = OpenCoverFile.FileName
+                If strFolderName IsNot Nothing Then
+                    If strFolderName <> "" Then
                         ' Cuts off the file name and the separator before it, leaving the folder
                         ' that holds the cover.
-                        thisvid_path = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, IO.Path.DirectorySeparatorChar) - 1)
+                        strFolderName = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, IO.Path.DirectorySeparatorChar) - 1)
                     End If
-                    If thisvid_path <> "" Then
+                    If strFolderName <> "" Then
                         ' Keeps only the last folder name as the suggested search term. For
                         ' example, C:\Films\Alien\cover.jpg gives Alien.
-                        thisvid_path = Mid(thisvid_path, InStrRev(thisvid_path, IO.Path.DirectorySeparatorChar) + 1, Len(thisvid_path) - InStrRev(thisvid_path, IO.Path.DirectorySeparatorChar))
+                        strFolderName = Mid(strFolderName, InStrRev(strFolderName, IO.Path.DirectorySeparatorChar) + 1, Len(strFolderName) - InStrRev(strFolderName, IO.Path.DirectorySeparatorChar))
                     End If
                 Else
-                    thisvid_path = ""
+                    strFolderName = ""
                 End If
-                txtSearch.Text = thisvid_path
+                txtSearch.Text = strFolderName
             End If
         End If
     End Sub

@@ -151,9 +151,9 @@ Partial Public Class AddMovie
                                         End If
 
                                         Dim txtRating As Integer = 0
-                                        Dim Rating2 As XmlNode = DVD.SelectSingleNode("Review")
-                                        If Not Rating2 Is Nothing Then
-                                            Dim ReviewFilm As XmlNode = Rating2.SelectSingleNode("ReviewFilm")
+                                        Dim Review As XmlNode = DVD.SelectSingleNode("Review")
+                                        If Not Review Is Nothing Then
+                                            Dim ReviewFilm As XmlNode = Review.SelectSingleNode("ReviewFilm")
                                             If Not ReviewFilm Is Nothing Then
                                                 If IsNumeric(ReviewFilm.InnerText) Then
                                                     ' Only ratings from 0 to 10 are kept. Assigning the
@@ -217,73 +217,73 @@ Partial Public Class AddMovie
                                                 txtCollectionNumber = CollectionNumber.InnerText
                                             End If
                                         End If
-                                        ' txtRating2 only ever holds one of "Unrated", "G", "PG",
+                                        ' txtCertificationName only ever holds one of "Unrated", "G", "PG",
                                         ' "PG-13", "R" or "NC-17". A missing Rating element leaves
                                         ' "Unrated".
-                                        Dim txtRating2 As String = "Unrated"
+                                        Dim txtCertificationName As String = "Unrated"
                                         Dim Rating As XmlNode = DVD.SelectSingleNode("Rating")
                                         If Not Rating Is Nothing Then
-                                            Dim txStr As String = Rating.InnerText
+                                            Dim txtRatingCode As String = Rating.InnerText
                                             ' US codes are matched case-insensitively and stored
                                             ' upper-case. "adult" is treated as NC-17.
-                                            If LCase(txStr) = "g" Or LCase(txStr) = "pg" Or LCase(txStr) = "pg-13" Or LCase(txStr) = "r" Or LCase(txStr) = "nc-17" Then
-                                                txtRating2 = UCase(txStr)
-                                            ElseIf LCase(txStr) = "adult" Then
-                                                txtRating2 = "NC-17"
+                                            If LCase(txtRatingCode) = "g" Or LCase(txtRatingCode) = "pg" Or LCase(txtRatingCode) = "pg-13" Or LCase(txtRatingCode) = "r" Or LCase(txtRatingCode) = "nc-17" Then
+                                                txtCertificationName = UCase(txtRatingCode)
+                                            ElseIf LCase(txtRatingCode) = "adult" Then
+                                                txtCertificationName = "NC-17"
                                             End If
 
                                             ' If Unrated, translate the text to US rating
-                                            If txtRating2 = "Unrated" Then
+                                            If txtCertificationName = "Unrated" Then
 
                                                 ' The three tables below are tried in order, each
                                                 ' only while the value is still "Unrated". The first
                                                 ' match wins, so a code listed in more than one
                                                 ' place takes the earliest mapping.
-                                                Select Case LCase(txStr)
+                                                Select Case LCase(txtRatingCode)
                                                     Case "a"
-                                                        txtRating2 = "G"
+                                                        txtCertificationName = "G"
                                                     Case "7 år"
-                                                        txtRating2 = "PG"
+                                                        txtCertificationName = "PG"
                                                     Case "11 år"
-                                                        txtRating2 = "PG-13"
+                                                        txtCertificationName = "PG-13"
                                                     Case "15 år"
-                                                        txtRating2 = "R"
+                                                        txtCertificationName = "R"
                                                     Case "18 år"
-                                                        txtRating2 = "NC-17"
+                                                        txtCertificationName = "NC-17"
                                                 End Select
                                             End If
 
                                             ' If Unrated, translate the text to US rating
-                                            If txtRating2 = "Unrated" Then
+                                            If txtCertificationName = "Unrated" Then
 
-                                                Select Case LCase(txStr)
+                                                Select Case LCase(txtRatingCode)
                                                     Case "u"
-                                                        txtRating2 = "G"
+                                                        txtCertificationName = "G"
                                                     Case "pg"
-                                                        txtRating2 = "PG"
+                                                        txtCertificationName = "PG"
                                                     Case "12"
-                                                        txtRating2 = "PG-13"
+                                                        txtCertificationName = "PG-13"
                                                     Case "15"
-                                                        txtRating2 = "R"
+                                                        txtCertificationName = "R"
                                                     Case "18"
-                                                        txtRating2 = "NC-17"
+                                                        txtCertificationName = "NC-17"
                                                 End Select
                                             End If
 
                                             ' If Unrated, translate the text to US rating
-                                            If txtRating2 = "Unrated" Then
+                                            If txtCertificationName = "Unrated" Then
 
-                                                Select Case LCase(txStr)
+                                                Select Case LCase(txtRatingCode)
                                                     Case "g"
-                                                        txtRating2 = "G"
+                                                        txtCertificationName = "G"
                                                     Case "pg"
-                                                        txtRating2 = "PG"
+                                                        txtCertificationName = "PG"
                                                     Case "m"
-                                                        txtRating2 = "PG-13"
+                                                        txtCertificationName = "PG-13"
                                                     Case "ma"
-                                                        txtRating2 = "R"
+                                                        txtCertificationName = "R"
                                                     Case "r"
-                                                        txtRating2 = "NC-17"
+                                                        txtCertificationName = "NC-17"
                                                 End Select
                                             End If
 
@@ -380,17 +380,17 @@ Partial Public Class AddMovie
                                         End If
 
                                         movieDBCommand = movieDBConnection.CreateCommand
-                                        ' txtRating2 is one of the fixed values listed above, so
+                                        ' txtCertificationName is one of the fixed values listed above, so
                                         ' it is concatenated without SecureSQL.
-                                        movieDBCommand.CommandText = "SELECT intID FROM tblCertifications WHERE nvcName = '" & txtRating2 & "'"
+                                        movieDBCommand.CommandText = "SELECT intID FROM tblCertifications WHERE nvcName = '" & txtCertificationName & "'"
                                         movieDBReader = movieDBCommand.ExecuteReader
                                         Dim txtCertification As Integer
                                         If Not movieDBReader.Read Then
                                             movieDBReader.Close()
-                                            movieDBCommand.CommandText = "INSERT INTO tblCertifications (nvcName) VALUES ('" & txtRating2 & "')"
+                                            movieDBCommand.CommandText = "INSERT INTO tblCertifications (nvcName) VALUES ('" & txtCertificationName & "')"
                                             movieDBCommand.ExecuteNonQuery()
 
-                                            movieDBCommand.CommandText = "SELECT intID FROM tblCertifications WHERE nvcName = '" & txtRating2 & "'"
+                                            movieDBCommand.CommandText = "SELECT intID FROM tblCertifications WHERE nvcName = '" & txtCertificationName & "'"
                                             movieDBReader = movieDBCommand.ExecuteReader
 
                                             If movieDBReader.Read Then
@@ -797,13 +797,13 @@ Partial Public Class AddMovie
                         ' The folder and extension are stripped, then a "tmb", "onl" or "out"
                         ' prefix. For example, ...\Covers\tmbABC.jpg becomes tmbABC and then ABC,
                         ' the value matched against nvcCover.
-                        Dim Test As String = Strings.Right(Path, Len(Path) - InStrRev(Path, IO.Path.DirectorySeparatorChar, -1, CompareMethod.Binary))
-                        Test = Strings.Left(Test, InStrRev(Test, ".", -1, CompareMethod.Binary) - 1)
-                        If Strings.Left(Test, 3) = "tmb" Or Strings.Left(Test, 3) = "onl" Or Strings.Left(Test, 3) = "out" Then
-                            Test = Strings.Right(Test, Len(Test) - 3)
+                        Dim strCoverName As String = Strings.Right(Path, Len(Path) - InStrRev(Path, IO.Path.DirectorySeparatorChar, -1, CompareMethod.Binary))
+                        strCoverName = Strings.Left(strCoverName, InStrRev(strCoverName, ".", -1, CompareMethod.Binary) - 1)
+                        If Strings.Left(strCoverName, 3) = "tmb" Or Strings.Left(strCoverName, 3) = "onl" Or Strings.Left(strCoverName, 3) = "out" Then
+                            strCoverName = Strings.Right(strCoverName, Len(strCoverName) - 3)
                         End If
                         movieDBCommand = movieDBConnection.CreateCommand
-                        movieDBCommand.CommandText = "SELECT intID FROM tblTitles WHERE nvcCover = '" & SecureSQL(Test) & "'"
+                        movieDBCommand.CommandText = "SELECT intID FROM tblTitles WHERE nvcCover = '" & SecureSQL(strCoverName) & "'"
                         movieDBReader = movieDBCommand.ExecuteReader
                         If Not movieDBReader.Read Then
                             ' Any file in Covers without a matching title is deleted, including

@@ -9,18 +9,18 @@ Partial Public Class AddMovie
 #Region "Subs"
     Private Sub btnImportCover_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnImportCover.Click
 
-        Dim ic As New ImportCover
+        Dim frmImportCover As New ImportCover
         Dim ctrl As Control
 
-        If ic.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-            For Each ctrl In ic.Controls
+        If frmImportCover.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+            For Each ctrl In frmImportCover.Controls
                 ' An empty search box in the dialog leaves this form's search text unchanged.
                 If TypeOf ctrl Is TextBox And ctrl.Name = "txtSearch" And Not ctrl.Text = "" Then
                     txtSearch.Text = ctrl.Text
                 End If
             Next
-            If Not ic.picCover.Image Is Nothing Then
-                picCover.Image = ic.picCover.Image
+            If Not frmImportCover.picCover.Image Is Nothing Then
+                picCover.Image = frmImportCover.picCover.Image
                 ' The cover now comes from the dialog, so the earlier picked file name no longer
                 ' applies.
                 OpenCoverFile.FileName = ""

@@ -112,28 +112,28 @@ Partial Public Class AddMovie
 
         ' A Double, so that a version differing only in its last digit (a tenth here) compares
         ' as newer.
-        Dim intDifference As Double
-        Dim strUpdatedVersion As String
-        Dim strCurrentVersion As String = ""
+        Dim dblSiteVersion As Double
+        Dim strInstalledVersion As String
+        Dim strSiteVersion As String = ""
 
-        intDifference = 0
+        dblSiteVersion = 0
 
         'Parse current version number, which is in x.x.x.x format eg 1.4.2.0
         Dim strAssemblyVersion As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
-        strUpdatedVersion = CStr((Integer.Parse(strAssemblyVersion.Replace(".", "")) / 10) - 100)
+        strInstalledVersion = CStr((Integer.Parse(strAssemblyVersion.Replace(".", "")) / 10) - 100)
 
         Try
-            strCurrentVersion = DownloadWebDataString("http://www.filmshelf.example/version")
+            strSiteVersion = DownloadWebDataString("http://www.filmshelf.example/version")
         Catch ex As Exception
             MsgBox(LocalizationString(10490), MsgBoxStyle.OkOnly)
         End Try
 
         ' A failed download leaves this empty, so no comparison and no second message follow the
         ' error box.
-        If Not strCurrentVersion = "" Then
+        If Not strSiteVersion = "" Then
 
-            intDifference = CDbl(Integer.Parse(strCurrentVersion.Replace(".", "")) / 10) - 100
-            If intDifference > CDbl(strUpdatedVersion) Then
+            dblSiteVersion = CDbl(Integer.Parse(strSiteVersion.Replace(".", "")) / 10) - 100
+            If dblSiteVersion > CDbl(strInstalledVersion) Then
                 If MsgBox(LocalizationString(10491), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     'Launch website
                     OpenWebPage("http://www.filmshelf.example/")
@@ -146,7 +146,7 @@ Partial Public Class AddMovie
     End Sub
 
 #Region " Import Folders "
-    Private Sub mitAllolders_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mitAllFolders.Click
+    Private Sub mitAllFolders_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mitAllFolders.Click
         ImportFolders(True)
     End Sub
     '#############################################################
@@ -389,7 +389,6 @@ Partial Public Class AddMovie
 
                     Dim intTitleId As Integer
                     Dim strSearchTerm As String
-                    strSearchTerm = ""
                     intTitleId = 0
 
                     strSearchTerm = strData(0)

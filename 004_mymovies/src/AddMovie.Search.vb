@@ -239,8 +239,7 @@ Partial Public Class AddMovie
             StatusBar.progressBar.Value = 0
             Application.DoEvents()
 
-            Dim xmlTitleDocument As New XmlDocument
-            xmlTitleDocument = objThreadArguments.xmlDocument
+            Dim xmlTitleDocument As XmlDocument = objThreadArguments.xmlDocument
 
             If xmlTitleDocument IsNot Nothing Then
 
@@ -249,7 +248,7 @@ Partial Public Class AddMovie
 
                     Dim strLocalTitle As String, strOriginalTitle As String, strTagLine As String
                     Dim strDescription As String, intYear As Integer, intLength As Integer
-                    Dim intRating As Integer, strMPAIRating As String, strMPAIDescription As String
+                    Dim intRating As Integer, strMPAARating As String, strMPAADescription As String
                     Dim strDVDReleaseDate As String, strGenre As String
                     Dim strTrailerUrl As String = ""
 
@@ -260,7 +259,7 @@ Partial Public Class AddMovie
 
                     ' 1900 means "no year". It stays when ProductionYear is missing or not
                     ' numeric, and shows as an empty box, so a real year of 1900 also shows empty.
-                    intYear = CType("1900", Integer)
+                    intYear = 1900
                     Try
                         intYear = CType(xmlMovieDetails.SelectSingleNode("ProductionYear").InnerText, Integer)
                     Catch e As Exception
@@ -285,12 +284,12 @@ Partial Public Class AddMovie
 
                     ' Defaults used when the movie has no MPAARating node. SetMPAARating leaves no
                     ' selection when a value is not among the combo items.
-                    strMPAIRating = "Unrated"
-                    strMPAIDescription = ""
-                    Dim xmlMPAIRating As XmlNode = xmlMovieDetails.SelectSingleNode("MPAARating")
-                    If xmlMPAIRating IsNot Nothing Then
-                        strMPAIRating = xmlMPAIRating.SelectSingleNode("Value").InnerText
-                        strMPAIDescription = xmlMPAIRating.SelectSingleNode("Description").InnerText
+                    strMPAARating = "Unrated"
+                    strMPAADescription = ""
+                    Dim xmlMPAARating As XmlNode = xmlMovieDetails.SelectSingleNode("MPAARating")
+                    If xmlMPAARating IsNot Nothing Then
+                        strMPAARating = xmlMPAARating.SelectSingleNode("Value").InnerText
+                        strMPAADescription = xmlMPAARating.SelectSingleNode("Description").InnerText
                     End If
 
                     Dim nodeTrailers As XmlNodeList = xmlMovieDetails.SelectNodes("Trailers/Trailer")
@@ -400,8 +399,8 @@ Partial Public Class AddMovie
                     txtDirector.Text = StripeString(strDirectorName)
 
                     cmbMPAARating.ResetText()
-                    SetMPAARating(strMPAIRating)
-                    txtMPAARatingCause.Text = StripeString(strMPAIDescription)
+                    SetMPAARating(strMPAARating)
+                    txtMPAARatingCause.Text = StripeString(strMPAADescription)
 
                 End If
 

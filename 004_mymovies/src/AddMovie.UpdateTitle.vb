@@ -400,7 +400,7 @@ Partial Public Class AddMovie
     Private Sub LoadDataProviders()
 
         Dim objConstructor As System.Reflection.ConstructorInfo
-        Dim objAbstractClass As Object
+        Dim objProvider As Object
         Dim strProviderName, strProviderDescription As String
 
         ' Load data provider modules
@@ -424,12 +424,12 @@ Partial Public Class AddMovie
 
                 If Not objConstructor Is Nothing Then
 
-                    objAbstractClass = objConstructor.Invoke(Type.EmptyTypes)
-                    strProviderName = CStr(objAbstractClass.ProviderName())
-                    strProviderDescription = CStr(objAbstractClass.ProviderDescription())
+                    objProvider = objConstructor.Invoke(Type.EmptyTypes)
+                    strProviderName = CStr(objProvider.ProviderName())
+                    strProviderDescription = CStr(objProvider.ProviderDescription())
 
                     ' Hashtable.Add throws if two modules report the same provider name.
-                    hshDataProviders.Add(strProviderName, objAbstractClass)
+                    hshDataProviders.Add(strProviderName, objProvider)
 
                 End If
 

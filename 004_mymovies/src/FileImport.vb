@@ -38,22 +38,22 @@ Public Class FileImport
                 If Not sValue Is Nothing Then
                     Dim sValues() As String = Strings.Split(sValue, Chr(9))
                     Dim sTitle As String = ""
-                    Dim iDaf As Integer = 0
+                    Dim intDisc As Integer = 0
                     sTitle = sValues(0)
                     ' A line without a tab splits into one element, so the bound is checked before
                     ' reading the disc column; a missing or non-numeric disc leaves 0.
                     If UBound(sValues) > 0 AndAlso IsNumeric(sValues(1)) Then
-                        iDaf = CInt(sValues(1))
+                        intDisc = CInt(sValues(1))
                     End If
                     ' Blank lines and lines starting with a tab have an empty title and are
                     ' skipped.
                     If Not sTitle = "" Then
                         ' Disc 0 means no disc, so "Alien<tab>0" lists as "Alien" and
                         ' "Alien<tab>3" as "Alien (Disc 3)".
-                        If Not iDaf = 0 Then
+                        If Not intDisc = 0 Then
                             ' Titles are appended, so choosing a second file adds to the list
                             ' already shown.
-                            txtTitles.Text &= (sTitle & " (Disc " & iDaf & ")" & vbCrLf)
+                            txtTitles.Text &= (sTitle & " (Disc " & intDisc & ")" & vbCrLf)
                         Else
                             txtTitles.Text &= (sTitle & vbCrLf)
                         End If
