@@ -15,7 +15,6 @@ Public Class About
       ' Format new version string
       ' convert 250 to 2.50
       version = Integer.Parse(version.Replace(".", "")) / 10 - 100
-      version = version.ToString
       ' The dot goes after the first digit, so 250 shows as 2.50.
       version = version.Insert(1, ".")
       lblVersion.Text = "My Movies - Version " + version

@@ -171,11 +171,11 @@ Partial Public Class AddMovie
     ''' </summary>
     Function GetInstallPath()
         Dim regLocal As RegistryKey = Registry.LocalMachine
-        Dim regSubkey As RegistryKey = regLocal.OpenSubKey("Software")
-        Dim regLogin As RegistryKey = regSubkey.OpenSubKey("My Movies")
+        Dim regSoftware As RegistryKey = regLocal.OpenSubKey("Software")
+        Dim regData As RegistryKey = regSoftware.OpenSubKey("My Movies")
 
-        If (Not regLogin Is Nothing) Then
-            Dim regValue As Object = regLogin.GetValue("InstallPath") ' Needs to return null
+        If (Not regData Is Nothing) Then
+            Dim regValue As Object = regData.GetValue("InstallPath") ' Needs to return null
             Return regValue
         End If
 
@@ -188,11 +188,11 @@ Partial Public Class AddMovie
     ''' </summary>
     Function GetDatabasePath()
         Dim regLocal As RegistryKey = Registry.LocalMachine
-        Dim regSubkey As RegistryKey = regLocal.OpenSubKey("Software")
-        Dim regLogin As RegistryKey = regSubkey.OpenSubKey("My Movies")
+        Dim regSoftware As RegistryKey = regLocal.OpenSubKey("Software")
+        Dim regData As RegistryKey = regSoftware.OpenSubKey("My Movies")
 
-        If (Not regLogin Is Nothing) Then
-            Dim regValue As Object = regLogin.GetValue("DatabasePath") ' Needs to return null
+        If (Not regData Is Nothing) Then
+            Dim regValue As Object = regData.GetValue("DatabasePath") ' Needs to return null
             Return regValue
         End If
 
@@ -204,11 +204,11 @@ Partial Public Class AddMovie
     ''' </summary>
     Sub SetDatabasePath(ByVal strPath As String)
         Dim regLocal As RegistryKey = Registry.LocalMachine
-        Dim regSubkey As RegistryKey = regLocal.OpenSubKey("Software")
-        Dim regLogin As RegistryKey = regSubkey.OpenSubKey("My Movies", True)
+        Dim regSoftware As RegistryKey = regLocal.OpenSubKey("Software")
+        Dim regData As RegistryKey = regSoftware.OpenSubKey("My Movies", True)
 
-        If (Not regLogin Is Nothing) Then
-            regLogin.SetValue("DatabasePath", strPath)
+        If (Not regData Is Nothing) Then
+            regData.SetValue("DatabasePath", strPath)
         End If
     End Sub
 
