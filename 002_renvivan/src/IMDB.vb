@@ -1060,7 +1060,7 @@ Public Class IMDB
     End If
 
     ' Set to the final step on success even when steps were skipped, so the percentage reads 100.
-    intCurrentProcessNumber = 8
+    intCurrentProcessNumber = intTotalProcesses
 
     ' Append TITLE.
     xmlResultDocument.AppendChild(nodTitle)
